@@ -1,0 +1,22 @@
+Namespace FormsBase
+
+    <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+    Partial Class FormShadowEffect
+        Inherits FormDirectDraw
+
+        <System.Diagnostics.DebuggerNonUserCode()> _
+        Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
+            If disposing AndAlso (components IsNot Nothing) Then
+                components.Dispose()
+            End If
+            MyBase.Dispose(disposing)
+        End Sub
+
+        Private components As System.ComponentModel.IContainer
+
+        <System.Diagnostics.DebuggerStepThrough()> _
+        Private Sub InitializeComponent()
+            components = New System.ComponentModel.Container()
+        End Sub
+    End Class
+End Namespace

@@ -1,0 +1,184 @@
+Imports System.ComponentModel
+Imports System.IO
+Imports System.Threading
+
+Partial Public Class FrmUpdate
+	Private Delegate Sub StatusTextHandler(ByVal text As String)
+	Private Delegate Sub BusyStateHandler(ByVal isC As Boolean)
+	Private Delegate Sub ProgressHandler(ByVal R As Integer) 'Ham nay dung de cap nhat tien trinh update
+	Private FileDownload As String = "" 'Kieu string nay dung de chua tam dia chi cua file download
+	'Bien nay la doi tuong webclient dung de download file
+	Private webClient As Net.WebClient = Nothing
+
+	Public Sub New()
+		MyBase.New()
+		InitializeComponent()
+	End Sub
+
+    ''' <summary>
+    ''' Ham xu ly khi nhan nut Update
+    ''' </summary>
+    ''' <remarks></remarks>
+    Private Sub btnUpdate_Click(ByVal e As Object, ByVal g As EventArgs) Handles btnUpdate.Click
+        Dim updateThread As System.Threading.Thread
+        btnUpdate.Enabled = False
+        btnCancel.Enabled = False
+
+        updateThread = New System.Threading.Thread(New System.Threading.ThreadStart(AddressOf StartUpdate))
+        updateThread.IsBackground = True
+        updateThread.Start()
+    End Sub
+    ''' <summary>
+    ''' Tien trinh cho nut cancel
+    '''  Neu nguoi dung huy bo khong cap nhat du lieu ve nua
+    '''  thi tien cancel Form luon 
+    ''' </summary>
+    ''' <remarks></remarks>
+    Private Sub btnCancel_Click(ByVal e As Object, ByVal g As EventArgs) Handles btnCancel.Click
+        Me.Close()
+    End Sub
+#Region " My Custom Procedure "
+	''' <summary>
+	''' Ham xu ly khi Form load
+	''' </summary>
+	''' <remarks></remarks>
+	Private Sub FrmUpdate_Load(ByVal e As Object, ByVal g As EventArgs) Handles MyBase.Load
+		FileDownload = Path.Combine(Path.GetTempPath(), String.Format("{0}", Utils.MD5(UpdateInfo.DownloadURL & UpdateInfo.DownloadVersion, 32)))
+		Dim updater As String
+		updater = Application.StartupPath & "\Updater.exe"
+		Dim update As String
+		update = Application.StartupPath & "\Updater.exe"
+		Dim noupdate As String
+		noupdate = Application.StartupPath & "\Updater.exe"
+		If File.Exists(updater) Then
+			Me.imgUpdate.Image = Image.FromFile(updater)
+		ElseIf File.Exists(update) Then
+			Me.imgUpdate.Image = Image.FromFile(update)
+		ElseIf File.Exists(noupdate) Then
+			Me.imgUpdate.Image = Image.FromFile(noupdate)
+		End If
+
+		If Not String.IsNullOrEmpty(UpdateInfo.DownloadURL) Then
+			Me.pbDownFile.Style = ProgressBarStyle.Continuous
+			SetStatusText("Update new ..." & UpdateInfo.DownloadVersion)
+			Me.btnUpdate.Enabled = True
+		End If
+
+		Me.webBrowser1.ScriptErrorsSuppressed = False
+	End Sub ' FrmUpdate_Load
+	''' <summary>
+	''' xu ly tien trinh thoat
+	''' </summary>
+	''' <remarks></remarks>
+	Private Sub FrmUpdate_Closing(ByVal e As Object, ByVal g As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+		Try
+			webClient.CancelAsync()
+			Application.Exit()
+		Catch ex As Exception
+		End Try
+	End Sub
+
+	''' <summary>
+	''' Ham nay dung de an Form khi download xong
+	''' </summary>
+	''' <param name="isC"></param>
+	''' <remarks></remarks>
+	Private Sub SetBusyState(ByVal isC As Boolean)
+		Dim defaultEnable As Boolean = isC
+
+		If defaultEnable = True Then
+			Me.Hide()
+		End If
+	End Sub
+
+
+    ''' <summary>
+    ''' Ham cap nhat gia tri cua progressbar
+    ''' </summary>
+    ''' <param name="R"></param>
+    ''' <remarks></remarks>
+    Private Sub UpdateProgressValue(ByVal R As Integer)
+		Try
+			pbDownFile.Value = R
+		Catch ex As Exception
+		End Try
+	End Sub
+
+	''' <summary>
+	''' Ham cap nhat trang thai
+	''' </summary>
+	''' <param name="text"></param>
+	''' <remarks></remarks>
+	Private Sub SetStatusText(ByVal text As String)
+		lbState.Text = text
+	End Sub
+
+    Private Sub OnDownloadFinished(Optional ByVal isC As Boolean = True)
+		Me.BeginInvoke(New StatusTextHandler(AddressOf SetStatusText), "Downloading file update...")
+		Me.BeginInvoke(New BusyStateHandler(AddressOf SetBusyState), True)
+	End Sub
+
+#End Region
+    ''' <summary>
+    ''' Ham download file update
+    ''' </summary>
+    ''' <remarks></remarks>
+    Public Sub StartUpdate()
+
+		Dim lock_ As New AutoResetEvent(False)
+        Try
+            webClient = New System.Net.WebClient
+			If webClient.IsBusy Then
+				webClient.CancelAsync()
+			End If
+            AddHandler webClient.DownloadProgressChanged, AddressOf webClient_DownloadProgressChanged
+            AddHandler webClient.DownloadFileCompleted, AddressOf webClient_DownloadFileCompleted
+			webClient.DownloadFileAsync(New Uri(UpdateInfo.DownloadURL), FileDownload, lock_)
+            lock_.WaitOne()
+			lock_.Close()
+        Catch ex As Exception
+			MessageBox.Show(ex.Message)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Ham xu ly khi download file xong
+    ''' </summary>
+    ''' <remarks></remarks>
+    Private Sub webClient_DownloadFileCompleted(ByVal e As Object, ByVal g As ComponentModel.AsyncCompletedEventArgs)
+        RemoveHandler webClient.DownloadFileCompleted, AddressOf webClient_DownloadFileCompleted
+
+        Try
+            Dim lock_ As Threading.EventWaitHandle
+            If IsNothing(g.Error) AndAlso Not g.Cancelled Then
+                Me.OnDownloadFinished(True)
+                UpdaterLauncher.UpdaterStartup.WaitSeconds(1)
+                Me.Close()
+            ElseIf Not IsNothing(g.Error) Then
+                MessageBox.Show(g.Error.Message)
+            Else
+                MessageBox.Show("System is too late ???")
+            End If
+            lock_ = CType(g.UserState, Threading.EventWaitHandle)
+            lock_.Set()
+        Catch ex As Exception
+            MessageBox.Show(ex.Message)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Ham xu ly tien trinh download
+    ''' </summary>
+    ''' <remarks></remarks>
+    Private Sub webClient_DownloadProgressChanged(ByVal e As Object, ByVal g As System.Net.DownloadProgressChangedEventArgs)
+        Try
+			Me.BeginInvoke(New ProgressHandler(AddressOf UpdateProgressValue), CInt(g.ProgressPercentage))
+
+			Dim StateDetails As String
+			StateDetails = String.Format("Update Pack = {0}/{1}", StringHelper.GetFileSize(g.BytesReceived), StringHelper.GetFileSize(g.TotalBytesToReceive))
+            Me.BeginInvoke(New StatusTextHandler(AddressOf SetStatusText), StateDetails)
+        Catch ex As Exception
+        End Try
+    End Sub
+
+End Class

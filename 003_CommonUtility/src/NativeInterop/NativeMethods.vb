@@ -1,0 +1,71 @@
+Imports CommonUtility
+Imports System.Runtime.InteropServices
+
+Namespace Global.NativeInterop
+Friend Class NativeMethods
+
+    <StructLayout(LayoutKind.Sequential)> _
+    Public Structure COPYDATASTRUCT
+        Public dwData As IntPtr
+        Public cbData As Integer
+        Public lpData As IntPtr
+    End Structure
+
+    Public Delegate Function EnumWindowsProc(ByVal hWnd As IntPtr, ByVal lparam As IntPtr) As Boolean
+
+    <DllImport("user32.dll")> _
+    <System.Security.SuppressUnmanagedCodeSecurity> _
+    Public Shared Function EnumWindows(ByVal p0 As EnumWindowsProc, ByVal p1 As IntPtr) As Boolean
+    End Function
+
+    <DllImport("user32.dll", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)> _
+    Public Shared Function FindWindowA(ByRef lpClassName As String, ByRef lpWindowName As String) As IntPtr
+    End Function
+
+    <DllImport("user32.dll", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)> _
+    Public Shared Function FindWindowExA(ByVal hWndParent As IntPtr, ByVal hWndChildAfter As Integer, ByRef lpszClassName As String, ByRef lpszWindowName As String) As IntPtr
+    End Function
+
+    <DllImport("user32.dll", CharSet:=CharSet.Auto, SetLastError:=True)> _
+    Public Shared Function GetClassName(ByVal p0 As IntPtr, ByVal p1 As System.Text.StringBuilder, ByVal p2 As Integer) As Integer
+    End Function
+
+    <DllImport("user32.dll", SetLastError:=True)> _
+    Public Shared Function GetDC(ByVal p0 As IntPtr) As IntPtr
+    End Function
+
+    <DllImport("gdi32.dll", SetLastError:=True)> _
+    Public Shared Function GetDeviceCaps(ByVal p0 As IntPtr, ByVal p1 As Integer) As Integer
+    End Function
+
+    <DllImport("user32.dll", CharSet:=CharSet.Ansi)> _
+    Public Shared Function GetWindowText(ByVal p0 As IntPtr, <Out> ByVal p1 As System.Text.StringBuilder, ByVal p2 As Integer) As Boolean
+    End Function
+
+    <DllImport("user32.dll", CharSet:=CharSet.Auto, SetLastError:=True)> _
+    Public Shared Function GetWindowTextLength(ByVal p0 As IntPtr) As Integer
+    End Function
+
+    <DllImport("user32.dll", SetLastError:=True)> _
+    Public Shared Function GetWindowThreadProcessId(ByVal p0 As IntPtr, ByRef p1 As Integer) As Integer
+    End Function
+
+    <DllImport("user32.dll", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)> _
+    Public Shared Function PostMessageA(ByVal hWnd As IntPtr, ByVal Msg As Integer, ByVal wParam As Integer, ByVal lParam As IntPtr) As IntPtr
+
+    End Function
+
+    <DllImport("user32.dll")> _
+    Public Shared Function ReleaseDC(ByVal p0 As IntPtr, ByVal p1 As IntPtr) As IntPtr
+    End Function
+
+    <DllImport("user32.dll", CharSet:=CharSet.Auto, SetLastError:=True)> _
+    Public Shared Function SendMessage(ByVal p0 As IntPtr, ByVal p1 As UInteger, ByVal p2 As IntPtr, ByVal p3 As String) As IntPtr
+    End Function
+
+    <DllImport("user32.dll", SetLastError:=True)> _
+    Public Shared Function SetProcessDPIAware() As Boolean
+    End Function
+
+End Class
+End Namespace

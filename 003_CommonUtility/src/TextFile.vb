@@ -1,0 +1,70 @@
+Imports System.IO
+
+Public Module TextFile
+
+    Public Function ReadTemp(ByVal user As String) As String
+        Dim text As String
+        Dim path As String
+        path = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData)
+        Dim file As FileInfo
+        file = New FileInfo(path + "\" + "Simulator\USER\" + user + ".binary")
+        Dim blnNotExist As Boolean
+        blnNotExist = Not file.Exists
+        Dim strReader As StreamReader
+        Dim obj1
+
+        If blnNotExist = True Then
+            obj1 = Nothing
+            text = obj1
+            Return obj1
+        Else
+            strReader = New StreamReader(New FileStream(file.ToString, FileMode.Open))
+            text = strReader.ReadToEnd
+            strReader.Close()
+            Return text
+        End If
+    End Function
+
+    Public Function WriteLog(ByVal _LogFile As String, ByVal Msg As String) As Boolean
+        Dim isSuccess As Boolean
+        Dim streamWrite As StreamWriter = Nothing
+        Dim now0 As DateTime
+
+        isSuccess = False
+        Try
+            If File.Exists(_LogFile) Then
+                streamWrite = File.AppendText(_LogFile)
+            Else
+                streamWrite = File.CreateText(_LogFile)
+            End If
+            now0 = DateTime.Now
+            streamWrite.WriteLine("" + now0.ToString + "::" + Msg)
+            isSuccess = True
+        Catch ex As Exception
+        End Try
+        If streamWrite IsNot Nothing Then
+            streamWrite.Close()
+        End If
+        Return isSuccess
+    End Function
+
+    Public Sub WriteTemp(ByVal user As String, ByVal password As String)
+        Dim path As String
+        Dim binaryfolder As String
+        path = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData)
+        binaryfolder = path + "\" + "Simulator\USER\" + user + ".binary"
+        Dim fs As FileStream
+        Dim sw As StreamWriter
+        Dim fileExist As Boolean
+        fileExist = Not File.Exists(binaryfolder)
+        If fileExist = True Then
+            File.Create(binaryfolder).Close()
+        End If
+        fs = New FileStream(binaryfolder.ToString, FileMode.Truncate)
+        sw = New StreamWriter(fs, System.Text.Encoding.Unicode)
+        sw.Write(password)
+        sw.Flush()
+        sw.Close()
+    End Sub
+
+End Module

@@ -1,0 +1,12 @@
+namespace Framework
+{
+    /// <summary>
+    /// Holds no state; constructing it has no side effects.
+    /// </summary>
+    public class Bootstrapper
+    {
+        public Bootstrapper()
+        {
+        }
+    }
+}

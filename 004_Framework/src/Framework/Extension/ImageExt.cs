@@ -1,0 +1,253 @@
+using System;
+using System.Drawing;
+using System.Drawing.Imaging;
+using System.Drawing.Drawing2D;
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
+
+namespace Framework.Extension
+{
+    public static class ImageExt
+    {
+        /// <summary>
+        /// Graphics.FromImage cannot draw onto indexed pixel formats, so any image in this list
+        /// gets a 32bpp ARGB copy instead of a copy in its own format.
+        /// </summary>
+        static readonly PixelFormat[] indexedPixelFormats = { PixelFormat.Undefined, PixelFormat.DontCare, PixelFormat.Format16bppArgb1555, PixelFormat.Format1bppIndexed, PixelFormat.Format4bppIndexed, PixelFormat.Format8bppIndexed, (PixelFormat)8207 };
+        /// <summary>
+        /// Only formats with an installed encoder can be saved as they are; an in-memory bitmap's
+        /// RawFormat has no encoder and would make Save throw.
+        /// </summary>
+        static readonly Guid[] imageFormatIDs = Enumerable.Select(ImageCodecInfo.GetImageEncoders(), info => info.FormatID).ToArray();
+
+        public static MemoryStream ToMemoryStream(this Image image)
+        {
+            MemoryStream imgStream;
+            if (image != null)
+            {
+                imgStream = new MemoryStream();
+
+                // Save leaves the stream positioned at its end, so a caller must seek to 0 before
+                // reading; the caller owns and disposes the stream.
+                image.Save(imgStream, imageFormatIDs.Contains(image.RawFormat.Guid) ? image.RawFormat : ImageFormat.Bmp);
+
+                return imgStream;
+
+            }
+            else
+            {
+                return null;
+            }
+        }
+
+        public static byte[] ToBytes(this Image image)
+        {
+            MemoryStream str = null;
+            byte[] b;
+
+            try
+            {
+                // A null image yields null instead of an empty array.
+                str = image?.ToMemoryStream();
+                b = str?.ToArray();
+            }
+            finally
+            {
+                str?.Dispose();
+            }
+
+            return b;
+        }
+
+        public static byte[] ToBytes(this Icon icon)
+        {
+            byte[] b;
+            MemoryStream stream = null;
+
+            if (icon == null) { return null; }
+
+            try
+            {
+                stream = new MemoryStream();
+                icon.Save(stream);
+                b = stream.ToArray();
+            }
+            finally
+            {
+                stream?.Dispose();
+            }
+
+            return b;
+        }
+
+        public static Image AlphaImage(this Image image, float alpha)
+        {
+            Image img;
+
+            // There is no null check, so a null image throws here.
+            img = new Bitmap(image.Width, image.Height, indexedPixelFormats.Contains(image.PixelFormat) ? PixelFormat.Format32bppArgb : image.PixelFormat);
+
+            using (Graphics g = Graphics.FromImage(img))
+            {
+                using (var attributes = new ImageAttributes())
+                {
+                    float[][] matrixItems;
+
+                    matrixItems = new float[5][];
+                    matrixItems[0] = new float[5];
+                    matrixItems[0][0] = 1;
+
+                    float[] array = new float[5];
+                    array[1] = 1;
+                    matrixItems[1] = array;
+
+                    float[] array2 = new float[5];
+                    array2[2] = 1;
+                    matrixItems[2] = array2;
+
+                    float[] array3 = new float[5];
+                    // Alpha is clamped to 0..255 and scaled to a 0..1 factor on the source alpha,
+                    // e.g. 128 gives about 0.502 opacity and 255 leaves alpha as it is.
+                    array3[3] = MathExt.EnsureRange(alpha, 0, 0xff) / 0xff;
+                    matrixItems[3] = array3;
+
+                    matrixItems[4] = new float[] { 0, 0, 0, 0, 1 };
+
+                    attributes.SetColorMatrix(new ColorMatrix(matrixItems), ColorMatrixFlag.Default, ColorAdjustType.Bitmap);
+
+                    g.DrawImage(image, new Rectangle(Point.Empty, img.Size), 0, 0, image.Width, image.Height, GraphicsUnit.Pixel, attributes);
+                }
+            }
+            return img;
+        }
+
+        public static Image ScaleImage(this Image image, Size size, ImageLayout sizeMode = ImageLayout.Zoom, InterpolationMode interpolationMode = InterpolationMode.HighQualityBicubic)
+        {
+            Image img;
+
+            RectangleF srcRect = new Rectangle(Point.Empty, image.Size);
+            var size2 = image.Size;
+
+            // A matching size always returns a clone, whatever the layout mode.
+            bool flag = size2 == size;
+            if (flag)
+            {
+                img = image.Clone() as Image;
+                return img;
+            }
+
+            var dstRect = new RectangleF();
+            switch (sizeMode)
+            {
+                case ImageLayout.None:
+                    // None copies the top-left overlap without scaling.
+                    srcRect = new RectangleF(0, 0, Math.Min(size2.Width, size.Width), Math.Min(size2.Height, size.Height));
+                    dstRect = new RectangleF(0, 0, Math.Min(size2.Width, size.Width), Math.Min(size2.Height, size.Height));
+                    break;
+                case ImageLayout.Tile:
+                    throw new NotSupportedException("Not Supported");
+                case ImageLayout.Center:
+                    // Center crops the middle when the source is larger and pads when it is
+                    // smaller, e.g. a 300 px width into 200 reads from x = 50 and draws at 0.
+                    var x = (size2.Width <= size.Width) ? 0 : (size2.Width - size.Width) / 2.0f;
+                    var y = (size2.Height <= size.Height) ? 0 : (size2.Height - size.Height) / 2.0f;
+                    srcRect = new RectangleF(x, y, Math.Min(size2.Width, size.Width), Math.Min(size2.Height, size.Height));
+                    var d_x = (size2.Width >= size.Width) ? 0 : (size.Width - size2.Width) / 2.0f;
+                    var d_y = (size2.Height >= size.Height) ? 0 : (size.Height - size2.Height) / 2.0f;
+                    dstRect = new RectangleF(d_x, d_y, Math.Min(size2.Width, size.Width), Math.Min(size2.Height, size.Height));
+                    break;
+                case ImageLayout.Stretch:
+                    dstRect = new Rectangle(Point.Empty, size);
+                    break;
+                case ImageLayout.Zoom:
+                    // Zoom keeps the aspect ratio by using the smaller factor, e.g. 200x100 into
+                    // 100x100 gives factors 0.5 and 1, so it draws 100x50 at y = 25.
+                    var i_x = (float)(size.Width) / size2.Width;
+                    var i_y = (float)(size.Height) / size2.Height;
+                    var n_x = i_x < i_y ? 0.0f : (size.Width - size2.Width * i_y) / 2.0f;
+                    var n_y = i_x < i_y ? (size.Height - size2.Height * i_x) / 2.0f : 0.0f;
+                    var n_width = i_x < i_y ? size.Width : size2.Width * i_y;
+                    var n_height = i_x < i_y ? size2.Height * i_x : size.Height;
+                    dstRect = new RectangleF(n_x, n_y, n_width, n_height);
+                    break;
+                default:
+                    throw new NotSupportedException("Not Supported");
+            }
+
+            var width = size.Width;
+            var height = size.Height;
+            var format = indexedPixelFormats.Contains(image.PixelFormat) ? PixelFormat.Format32bppArgb : image.PixelFormat;
+
+            img = new Bitmap(width, height, format);
+
+            using (var g = Graphics.FromImage(img))
+            {
+                g.InterpolationMode = interpolationMode;
+
+                g.DrawImage(image, dstRect, srcRect, GraphicsUnit.Pixel);
+            }
+
+            return img;
+        }
+
+        public static Image ClipImage(this Image image, Rectangle rect)
+        {
+            Image img;
+            if (rect.Location.IsEmpty && rect.Size == image.Size)
+            {
+                img = image.Clone() as Image;
+                return img;
+            }
+
+            img = new Bitmap(rect.Width, rect.Height, indexedPixelFormats.Contains(image.PixelFormat) ? PixelFormat.Format32bppArgb : image.PixelFormat);
+
+            using (var g = Graphics.FromImage(img))
+            {
+                g.DrawImage(image, new Rectangle(Point.Empty, img.Size), rect, GraphicsUnit.Pixel);
+            }
+
+            return img;
+        }
+
+        public static Image RotateFlipImage(this Image image, RotateFlipType rotateFlip)
+        {
+            // RotateFlip changes the image in place, so the clone keeps the caller's image
+            // unchanged.
+            Image img = image.Clone() as Image;
+            if (img != null)
+            {
+                if (rotateFlip != RotateFlipType.RotateNoneFlipNone)
+                {
+                    img.RotateFlip(rotateFlip);
+                }
+            }
+
+            return img;
+        }
+
+        public static Image CombineImageUpDown(this Image imageUp, Image imageDown)
+        {
+            Image img;
+            if (imageUp == null) return null;
+            // This returns the same instance, not a copy.
+            if (imageDown == null) return imageUp;
+
+            // Only the upper image's width is used; the lower one is cut to that width.
+            var width = imageUp.Width;
+
+            var height = imageUp.Height + imageDown.Height;
+
+            img = new Bitmap(width, height, indexedPixelFormats.Contains(imageUp.PixelFormat) ? PixelFormat.Format32bppArgb : imageUp.PixelFormat);
+
+            using (Graphics g = Graphics.FromImage(img))
+            {
+                g.DrawImageUnscaled(imageUp, 0, 0);
+
+                g.DrawImage(imageDown, new Rectangle(0, imageUp.Height, img.Width, imageDown.Height), new Rectangle(0, 0, img.Width, imageDown.Height), GraphicsUnit.Pixel);
+            }
+
+            return img;
+        }
+    }
+}

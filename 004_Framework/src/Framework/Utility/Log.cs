@@ -1,0 +1,20 @@
+namespace Framework.Utility
+{
+    public sealed class Log
+    {
+        /// <summary>
+        /// Takes any number of values; callers here pass a tag string first, then details.
+        /// </summary>
+        public static void E(params object[] objects)
+        {
+        }
+
+        public static void W(params object[] objects)
+        {
+        }
+
+        public Log()
+        {
+        }
+    }
+}

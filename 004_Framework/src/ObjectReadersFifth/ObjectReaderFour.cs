@@ -1,0 +1,13 @@
+namespace ObjectReadersFifth {
+    using ReaderBases;
+    using ObjectReaders;
+    
+    
+    internal partial class ObjectReaderFour : ObjectReaders.ObjectReaderBase {
+        
+        /// <summary>
+        /// Private, so it is separate from ObjectReaderBase's own table field.
+        /// </summary>
+        private static readonly object table;
+    }
+}

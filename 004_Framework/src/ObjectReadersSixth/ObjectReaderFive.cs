@@ -1,0 +1,13 @@
+namespace ObjectReadersSixth {
+    using ReaderBases;
+    using ObjectReaders;
+    
+    
+    internal partial class ObjectReaderFive : ObjectReaders.ObjectReaderBase {
+        
+        /// <summary>
+        /// Private, so it is separate from ObjectReaderBase's own table field.
+        /// </summary>
+        private static readonly object table;
+    }
+}

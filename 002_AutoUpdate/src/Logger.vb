@@ -29,7 +29,7 @@ Public Class Logger
   End Sub
 
   'Write Error Log To Log File
-  Public Sub e(ByVal content As String)
+  Public Sub [Error](ByVal content As String)
     Dim method As String = String.Empty
     Try
       ' Frame 0 is this method and frame 1 is its direct caller. A constructor caller yields no
@@ -54,7 +54,7 @@ Public Class Logger
   End Sub
 
   'Write Error Log With Exception To Log File
-  Public Sub e(ByVal ex As Exception)
+  Public Sub [Error](ByVal ex As Exception)
     Dim method As String = String.Empty
     Try
       Dim o = TryCast(New StackTrace().GetFrames()(1).GetMethod(), MethodInfo)
@@ -75,7 +75,7 @@ Public Class Logger
   End Sub
 
   'Write Error Log To Log File
-  Public Sub e(ByVal className As String, ByVal funcName As String, ByVal content As String)
+  Public Sub [Error](ByVal className As String, ByVal funcName As String, ByVal content As String)
     ' This overload takes the tag parts from its arguments and does not walk the stack.
     WriteLog("Error", String.Format("[{0}.{1}] {2}", className, funcName, content))
   End Sub
@@ -85,7 +85,7 @@ Public Class Logger
 #Region "Log to file"
 
   'Write Info Log To Log File
-  Public Sub i(ByVal content As String)
+  Public Sub Info(ByVal content As String)
     Dim method As String = String.Empty
     Try
       Dim o = TryCast(New StackTrace().GetFrames()(1).GetMethod(), MethodInfo)
@@ -107,7 +107,7 @@ Public Class Logger
   End Sub
 
   'Write Info Log To Log File
-  Public Sub i(ByVal className As String, ByVal funcName As String, ByVal content As String)
+  Public Sub Info(ByVal className As String, ByVal funcName As String, ByVal content As String)
     WriteLog("Info", String.Format("[{0}.{1}] {2}", className, funcName, content))
   End Sub
 
@@ -135,7 +135,7 @@ Public Class Logger
 #Region "Log functions"
 
   'Write Log
-  Public Sub w(ByVal content As String)
+  Public Sub Warn(ByVal content As String)
     Dim method As String = String.Empty
     Try
       Dim o = TryCast(New StackTrace().GetFrames()(1).GetMethod(), MethodInfo)
@@ -156,7 +156,7 @@ Public Class Logger
   End Sub
 
   'Write Log
-  Public Sub w(ByVal className As String, ByVal funcName As String, ByVal content As String)
+  Public Sub Warn(ByVal className As String, ByVal funcName As String, ByVal content As String)
     WriteLog("Log", String.Format("[{0}.{1}] {2}", className, funcName, content))
   End Sub
 

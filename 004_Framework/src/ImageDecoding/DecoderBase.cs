@@ -15,6 +15,10 @@ namespace ImageDecoding
         protected object Offsets;
         protected object Label;
 
+        protected DecoderBase()
+        {
+        }
+
         public DecoderBase(BitTables.PackedBitTable source, int stride, BitTables.PackedBitTable target, int[] offsets, string label)
         {
             Source = source;

@@ -11,6 +11,10 @@ namespace ReaderBases
         protected bool Flag;
         protected object Title;
 
+        protected LookupReaderBase()
+        {
+        }
+
         public LookupReaderBase(short[] shortTable, byte[] byteData, float scale, bool flag, string title)
         {
             ShortTable = shortTable;

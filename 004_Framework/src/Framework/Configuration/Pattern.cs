@@ -1,0 +1,12 @@
+namespace Framework.Configuration
+{
+    /// <summary>
+    /// Where a configuration is stored.
+    /// </summary>
+    public enum Pattern
+    {
+        Xml,
+        Ini,
+        Registry
+    }
+}

@@ -1,0 +1,7 @@
+namespace Framework.FastReflection
+{
+    public static class FastReflectionFactories
+    {
+        public static ConstructorInvokerFactory ConstructorInvokerFactory { get; } = new ConstructorInvokerFactory();
+    }
+}

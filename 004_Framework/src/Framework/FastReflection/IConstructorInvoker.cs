@@ -1,0 +1,7 @@
+namespace Framework.FastReflection
+{
+    public interface IConstructorInvoker
+    {
+        object Invoke(params object[] parameters);
+    }
+}

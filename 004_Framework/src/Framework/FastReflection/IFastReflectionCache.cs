@@ -1,0 +1,7 @@
+namespace Framework.FastReflection
+{
+    public interface IFastReflectionCache<TKey, TValue>
+    {
+        TValue Get(TKey key);
+    }
+}

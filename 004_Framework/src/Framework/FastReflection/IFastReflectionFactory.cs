@@ -1,0 +1,7 @@
+namespace Framework.FastReflection
+{
+    public interface IFastReflectionFactory<TKey, TValue>
+    {
+        TValue Create(TKey key);
+    }
+}

@@ -27,3 +27,14 @@ Public Enum ProgramUpgradeEnum
     DoNotUpgrade '不进行升级
 End Enum
 #End Region
+
+#Region "TraceMsgType"
+''' <summary>
+''' 跟踪消息类型
+''' </summary>
+Public Enum TraceMsgType
+    Info
+    Warning
+    [Error]
+End Enum
+#End Region

@@ -113,6 +113,20 @@ Partial Public Class ImageUtility
 
 
     ''' <summary>
+    ''' 添加文字水印：30% 不透明度的黑色文字，四角各留 10 像素边距，与图片水印相同
+    ''' </summary>
+    Private Shared Sub AddTextWatermark(g As Graphics, text As String, mp As MarkPosition, width As Integer, height As Integer)
+        Using font As Font = New Font(FontFamily.GenericSansSerif, 12.0F), brush As Brush = New SolidBrush(Color.FromArgb(77, 0, 0, 0))
+            Dim markSize As SizeF = g.MeasureString(text, font)
+            Dim xpos As Single = 10
+            Dim ypos As Single = 10
+            If mp = MarkPosition.MP_Right_Top OrElse mp = MarkPosition.MP_Right_Bottom Then xpos = width - markSize.Width - 10
+            If mp = MarkPosition.MP_Left_Bottom OrElse mp = MarkPosition.MP_Right_Bottom Then ypos = height - markSize.Height - 10
+            g.DrawString(text, font, brush, xpos, ypos)
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' 图片加入图片水印
     ''' </summary>
     ''' <param name="g"></param>
@@ -210,7 +224,7 @@ Partial Public Class ImageUtility
     ''将Stream流中的图片的质量压缩
     ''stream:需要被压缩的图片流 saveFiePath:压缩后的图片保存位置 quality：压缩的质量：1~100
     Public Shared Sub CompressAsJPG(ByVal bmp As System.Drawing.Bitmap, ByVal saveFilePath As String, ByVal quality As Integer)
-        Dim myEncoderParameters As Imaging.EncoderParameters
+        Dim myEncoderParameters As System.Drawing.Imaging.EncoderParameters
         Dim myEncoderParameter As System.Drawing.Imaging.EncoderParameter
         myEncoderParameter = New System.Drawing.Imaging.EncoderParameter(System.Drawing.Imaging.Encoder.Quality, quality)
         myEncoderParameters = New System.Drawing.Imaging.EncoderParameters(1)

@@ -1,7 +1,7 @@
 Imports System.Management
 Imports System.Runtime.InteropServices
 
-Imports Utils.WinAPI
+Imports NativeInterop.NativeMethods
 
 Public Module SystemOperation
     ''' <summary>

@@ -433,4 +433,29 @@ Partial Public Class Utils
 
     End Function
 
+    ''' <summary>
+    ''' Clean the password for DES: only ASCII letters and digits are kept, and the result is
+    ''' padded with "0" or cut to the 8 characters that DES takes as key and IV.
+    ''' </summary>
+    Public Shared Function preventInject(ByVal Password As String) As String
+        Dim sb As New StringBuilder
+        For Each c As Char In If(Password, String.Empty)
+            If AscW(c) < 128 AndAlso Char.IsLetterOrDigit(c) Then sb.Append(c)
+        Next
+        Return sb.ToString().PadRight(8, "0"c).Substring(0, 8)
+    End Function
+
+    ''' <summary>
+    ''' Write the text to the file, replacing it.
+    ''' </summary>
+    ''' <returns>True if the file was written.</returns>
+    Public Shared Function WriteTextToFile(ByVal path As String, ByVal text As String) As Boolean
+        Try
+            File.WriteAllText(path, text)
+            Return True
+        Catch ex As Exception
+            Return False
+        End Try
+    End Function
+
 End Class

@@ -301,4 +301,10 @@ Partial Public Class Utils
 
     End Function
 
+    Private Shared ReadOnly logger As log4net.ILog = log4net.LogManager.GetLogger(GetType(Utils))
+
+    Public Shared Sub LogException(ByVal ex As Exception)
+        logger.Error(ex.Message, ex)
+    End Sub
+
 End Class

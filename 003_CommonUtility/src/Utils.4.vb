@@ -344,4 +344,8 @@ Partial Public Class Utils
 		Return New SHA256Managed().ComputeHash(inputBytes)
 	End Function
 
+	Public Shared Function Base64UrlEncodeNoPadding(buffer As Byte()) As String
+		Return Convert.ToBase64String(buffer).TrimEnd("="c).Replace("+"c, "-"c).Replace("/"c, "_"c)
+	End Function
+
 End Class

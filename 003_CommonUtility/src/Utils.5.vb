@@ -4,7 +4,7 @@ Imports System.Xml
 Imports System.Web
 Imports System.Collections.Specialized
 Imports System.Runtime.InteropServices
-Imports Utils.WinAPI
+Imports NativeInterop.NativeMethods
 
 Partial Public Class Utils
 
@@ -40,7 +40,7 @@ Partial Public Class Utils
     ''' <summary>
     ''' 获取本机唯一ID
     ''' </summary>
-    Private Shared Function GetLocalID() As String
+    Private Shared Function GetUid() As String
         Dim volumeSerial As Long = 0
         Dim maxComponentLength As Integer = 0
         Dim fileSystemFlags As Integer = 0
@@ -221,6 +221,25 @@ Partial Public Class Utils
 
     Public Shared Function HtmlDecode(ByVal content As String) As String
         Return HttpUtility.HtmlDecode(content)
+    End Function
+
+    Public Shared Function SaveStreamToFile(ByVal filePath As String, ByVal stream As Stream) As Boolean
+        If stream Is Nothing Then Return False
+        Try
+            Using fs As FileStream = File.Create(filePath)
+                stream.CopyTo(fs)
+            End Using
+            Return True
+        Catch ex As Exception
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' The top-left point that centres a box of the given size in the rectangle.
+    ''' </summary>
+    Public Shared Function GetCenterLocationInRectangle(ByVal size As Size, ByVal rect As Rectangle) As Point
+        Return New Point(rect.X + (rect.Width - size.Width) \ 2, rect.Y + (rect.Height - size.Height) \ 2)
     End Function
 
 End Class

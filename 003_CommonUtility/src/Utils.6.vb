@@ -261,7 +261,7 @@ Partial Public Class Utils
         Return SerializeDictionaryToJsonString(dict)
     End Function
     Public Shared Function ParaseJsonFromNameValueCollection(nvc As NameValueCollection) As String
-        Return NameValueCollectionToJsonString(nvc)
+        Return SerializeNameValueCollectionToJsonString(nvc)
     End Function
     Public Shared Function ParseHttpRequestHeaders(request As WebRequest) As Dictionary(Of String, Object)
         Dim rv As New Dictionary(Of String, Object)

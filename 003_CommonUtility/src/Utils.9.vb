@@ -266,4 +266,21 @@ Partial Public Class Utils
         Return ZipFiles(InputFiles, enumZipType.Zip, DestFile)
     End Function
 
+    Public Const REGEDIT_SOFTWARE As String = "Software"
+
+    ''' <summary>
+    ''' Chương trình 7-Zip: 7z.exe (hoặc 7z) cạnh chương trình hoặc trong PATH
+    ''' </summary>
+    ''' <returns>Đường dẫn, chuỗi rỗng nếu không tìm thấy</returns>
+    Public Shared Function GetWinDir() As String
+        Dim dirs As New List(Of String) From {PathUtils.CurrApp}
+        dirs.AddRange(If(Environment.GetEnvironmentVariable("PATH"), String.Empty).Split(Path.PathSeparator))
+        For Each dir As String In dirs
+            For Each name As String In {"7z.exe", "7z"}
+                If dir <> String.Empty AndAlso FileUtils.FileExist(Path.Combine(dir, name)) Then Return Path.Combine(dir, name)
+            Next
+        Next
+        Return String.Empty
+    End Function
+
 End Class

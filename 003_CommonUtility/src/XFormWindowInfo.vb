@@ -1,7 +1,7 @@
 Imports System
 Imports System.Linq
 Imports System.Windows.Forms
-Imports Utils.WinAPI
+Imports NativeInterop.NativeMethods
 Imports System.Windows.Threading
 
 

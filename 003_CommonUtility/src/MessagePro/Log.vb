@@ -66,9 +66,9 @@ Namespace MessagePro
             End Try
             ' The prefix is added only when both the class and method names were found.
             If String.IsNullOrEmpty(class1) = False AndAlso String.IsNullOrEmpty(name) = False Then
-                log(enumLogType.Error, [String].Format("[{0}->{1}] {2}", class1, name, content))
+                log(enumLogType.ERRO, [String].Format("[{0}->{1}] {2}", class1, name, content))
             Else
-                log(enumLogType.Error, content)
+                log(enumLogType.ERRO, content)
             End If
 
 
@@ -96,9 +96,9 @@ Namespace MessagePro
                 Catch ex1 As Exception
                 End Try
                 If String.IsNullOrEmpty(className) = False AndAlso String.IsNullOrEmpty(funcName) = False Then
-                    log(enumLogType.Error, [String].Format("[{0}->{1}] {2}", className, funcName, ex.ToString()))
+                    log(enumLogType.ERRO, [String].Format("[{0}->{1}] {2}", className, funcName, ex.ToString()))
                 Else
-                    log(enumLogType.Error, ex.ToString())
+                    log(enumLogType.ERRO, ex.ToString())
                 End If
 
             End If
@@ -111,7 +111,7 @@ Namespace MessagePro
         ''' Explicit names skip the stack walk. They are used as given, even when empty.
         ''' </summary>
         Public Sub e(ByVal className As String, ByVal funcName As String, ByVal content As String)
-            log(enumLogType.Error, [String].Format("[{0}->{1}] {2}", className, funcName, content))
+            log(enumLogType.ERRO, [String].Format("[{0}->{1}] {2}", className, funcName, content))
         End Sub
 
 
@@ -206,16 +206,16 @@ Namespace MessagePro
 
 
             If String.IsNullOrEmpty(class1) = False AndAlso String.IsNullOrEmpty(name) = False Then
-                log(enumLogType.Warning, [String].Format("[{0}->{1}] {2}", class1, name, content))
+                log(enumLogType.WARN, [String].Format("[{0}->{1}] {2}", class1, name, content))
             Else
-                log(enumLogType.Warning, content)
+                log(enumLogType.WARN, content)
             End If
         End Sub
         ''' <summary>
         ''' warnning
         ''' </summary>
         Public Sub w(ByVal className As String, ByVal funcName As String, ByVal content As String)
-            log(enumLogType.Warning, [String].Format("[{0}->{1}] {2}", className, funcName, content))
+            log(enumLogType.WARN, [String].Format("[{0}->{1}] {2}", className, funcName, content))
         End Sub
     End Class
 End Namespace

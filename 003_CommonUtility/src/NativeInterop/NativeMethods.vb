@@ -67,5 +67,33 @@ Friend Class NativeMethods
     Public Shared Function SetProcessDPIAware() As Boolean
     End Function
 
+    Public Enum ShowWindowCommand
+        Restore = 9
+    End Enum
+
+    Public Class User32
+
+        <DllImport("user32.dll", CharSet:=CharSet.Auto, SetLastError:=True)> _
+        Public Shared Function FindWindow(ByVal lpClassName As String, ByVal lpWindowName As String) As IntPtr
+        End Function
+
+        <DllImport("user32.dll", CharSet:=CharSet.Auto, SetLastError:=True)> _
+        Public Shared Function FindWindowEx(ByVal hwndParent As IntPtr, ByVal hwndChildAfter As IntPtr, ByVal lpszClass As String, ByVal lpszWindow As String) As IntPtr
+        End Function
+
+        <DllImport("user32.dll")> _
+        Public Shared Function ShowWindow(ByVal hWnd As IntPtr, ByVal nCmdShow As ShowWindowCommand) As Boolean
+        End Function
+
+        <DllImport("user32.dll", SetLastError:=True)> _
+        Public Shared Function RegisterHotKey(ByVal hWnd As IntPtr, ByVal id As Integer, ByVal fsModifiers As UInteger, ByVal vk As UInteger) As Boolean
+        End Function
+
+        <DllImport("user32.dll", SetLastError:=True)> _
+        Public Shared Function UnregisterHotKey(ByVal hWnd As IntPtr, ByVal id As Integer) As Boolean
+        End Function
+
+    End Class
+
 End Class
 End Namespace

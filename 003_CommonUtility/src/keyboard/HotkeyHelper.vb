@@ -1,6 +1,6 @@
 Imports System.Windows.Forms
 Imports log4net
-Imports Utils.WinAPI
+Imports NativeInterop.NativeMethods
 
 Namespace keyboard
 Public Module HotkeyHelper

@@ -1,5 +1,5 @@
 Imports System.Windows.Forms
-Imports Utils.WinAPI
+Imports NativeInterop.NativeMethods
 
 Namespace keyboard
     ''' <summary>

@@ -73,13 +73,14 @@ namespace Framework.Extension
             using (var provider = CodeDomProvider.CreateProvider("CSharp"))
             {
                 var parameters = new CompilerParameters { GenerateInMemory = true };
+                parameters.ReferencedAssemblies.Add(typeof(StringExt).Assembly.Location);
                 EvalFunctor = Activator.CreateInstance(provider.CompileAssemblyFromSource(parameters, @"using System;
 using Framework.Extension;
 namespace Framework.Extension
 {
-   public static class EvalClass 
+   public class EvalClass 
    {
-      public static object Eval(string statement) { return RuntimeExt.InvokeMethod(typeof(EvalClass).GetType().Assembly, statement); }
+      public object Eval(string statement) { return RuntimeExt.InvokeMethod(statement, typeof(EvalClass).GetType().Assembly); }
    }
 }").CompiledAssembly.GetType("Framework.Extension.EvalClass"));
             }

@@ -56,7 +56,7 @@ Partial Public Class FormSkinLayered
             OldhBitmap = SkinBase.Win32.SelectObject(ptrcompatibleDC, hBitmap)
 
             blender.BlendOp = 0
-            blender.SourceConstantAlpha = Byte.Parse("300")
+            blender.SourceConstantAlpha = 255
             ' AlphaFormat 1 and flag 2 make the blend use the bitmap's own per-pixel alpha.
             blender.AlphaFormat = 1
             blender.BlendFlags = 0

@@ -64,7 +64,7 @@ Public Class FormSkinNoActiveShadow
         End Set
     End Property
     Private Sub OnEnableSafeCloseChanged(ByVal sender As Object, ByVal e As System.EventArgs)
-        shadow.DisableUserClose = Me.DisableUserClose
+        If shadow IsNot Nothing Then shadow.DisableUserClose = Me.DisableUserClose
     End Sub
     ''' <summary>
     ''' Creates the shadow window when it does not exist yet.
@@ -81,7 +81,7 @@ Public Class FormSkinNoActiveShadow
         MyBase.OnClosed(e)
         ' The shadow window is closed together with the popup so it is not left on screen.
         If shadow IsNot Nothing Then
-            shadow.Close()
+            shadow.DoClose()
             shadow = Nothing
         End If
     End Sub

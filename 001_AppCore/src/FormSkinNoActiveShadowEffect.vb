@@ -11,6 +11,13 @@ Public Class FormSkinNoActiveShadowEffect
     Private _shadowSize As Padding = New Padding(5)
     Private _extraMargin As Padding
 
+    Public Sub New(ByVal owner As FormSkinNoActiveShadow)
+        InitializeComponent()
+        _owner = owner
+        UpdateOwner()
+        UpdateContent()
+    End Sub
+
     Protected Overrides ReadOnly Property CreateParams() As CreateParams
         Get
             ' The base extended style is replaced rather than combined with these flags.
@@ -86,7 +93,7 @@ Public Class FormSkinNoActiveShadowEffect
                 Using g As Graphics = Graphics.FromImage(bmp)
                     g.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
                     g.PixelOffsetMode = Drawing2D.PixelOffsetMode.HighQuality
-                    SkinDrawing.DrawShadow(g, My.Resources.Shadow, New Rectangle(_extraMargin.Left, _extraMargin.Top, ownerSize.Width, ownerSize.Height), _
+                    BorderImageRenderer.DrawBorderWithLargeCorners(g, My.Resources.Shadow, New Rectangle(_extraMargin.Left, _extraMargin.Top, ownerSize.Width, ownerSize.Height), _
                        New Rectangle(_shadowSize.Left, _shadowSize.Top, _shadowSize.Right, _shadowSize.Bottom), 4)
                     _owner.OnPaintShadow(g, New Rectangle(0, 0, bmp.Width, bmp.Height))
                     Me.UpdateLayeredWindow(bmp)

@@ -58,7 +58,7 @@ Partial Public Class FormSkinShadow
     Protected Overrides Sub OnClosed(e As EventArgs)
         MyBase.OnClosed(e)
         If Effect IsNot Nothing Then
-            Effect.Close()
+            Effect.DoClose()
             ' Clearing the field makes a later show create a new shadow.
             Effect = Nothing
         End If
@@ -93,7 +93,7 @@ Partial Public Class FormSkinShadow
                 Effect = New FormSkinShadowEffect(Me) With {.DisableUserClose = DisableUserClose}
                 ' The handler reads the Effect field when it fires, so it always updates the
                 ' shadow that is current then.
-                AddHandler EnableSafeCloseChanged, Sub(sender As Object, args As EventArgs) Effect.DisableUserClose = DisableUserClose
+                AddHandler EnableSafeCloseChanged, Sub(sender As Object, args As EventArgs) If Effect IsNot Nothing Then Effect.DisableUserClose = DisableUserClose
             End If
 
             Effect.TopMost = TopMost

@@ -17,6 +17,14 @@ Public Class FormSkinShadowEffect
     Private m_ShadowMargin As Padding
 #End Region
 
+    Public Sub New(ByVal shadow As FormSkinShadow)
+        InitializeComponent()
+        m_Shadow = shadow
+        m_ShadowMargin = New Padding(10)
+        CreateShadow()
+        UpdateWindow()
+    End Sub
+
 #Region ""
     ''' <summary>
     ''' 创建影子窗口
@@ -69,7 +77,7 @@ Public Class FormSkinShadowEffect
 
                         ' The last rectangle carries the four margin widths (left, top, right,
                         ' bottom), not a position and size.
-                        ImageDrawRect.DrawRect(g, My.Resources.Shadow, New Rectangle(0, 0, shadowMap.Width, shadowMap.Height), New Rectangle(m_ShadowMargin.Left, m_ShadowMargin.Top, m_ShadowMargin.Right, m_ShadowMargin.Bottom), 8)
+                        BorderImageRenderer.DrawBorderWithLargeCorners(g, My.Resources.Shadow, New Rectangle(0, 0, shadowMap.Width, shadowMap.Height), New Rectangle(m_ShadowMargin.Left, m_ShadowMargin.Top, m_ShadowMargin.Right, m_ShadowMargin.Bottom), 8)
 
                         UpdateLayeredWindow(shadowMap)
                     End Using

@@ -13,6 +13,16 @@ Namespace FormsBase
         Private shadowedForm As FormShadowed
         Private shadowPadding As Padding
         Private shadowStyleValue As FormShadowStyle
+
+        Public Sub New(ByVal shadowed As FormShadowed)
+            InitializeComponent()
+            shadowedForm = shadowed
+            shadowPadding = New Padding(8)
+            Me.Owner = shadowed
+            AddShadowHandle(Me.Handle)
+            CreateLink()
+        End Sub
+
         Public Property ShadowStyle() As FormShadowStyle
             Get
                 Return shadowStyleValue
@@ -99,7 +109,7 @@ Namespace FormsBase
                         ' The second rectangle carries the four paddings as its X, Y, Width and
                         ' Height, not a region; the shadow image is stretched over the whole
                         ' bitmap around those margins.
-                        ImageDrawHelper.DrawNinePatchImage(g, shadowBack, New Rectangle(0, 0, bitmap.Width, bitmap.Height), New Rectangle(shadowPadding.Left, shadowPadding.Top, shadowPadding.Right, shadowPadding.Bottom), shadowedForm.CornerRadius, GetShadowCornerRadius())
+                        BorderImageRenderer.DrawBorderWithInnerCorners(g, shadowBack, New Rectangle(0, 0, bitmap.Width, bitmap.Height), New Rectangle(shadowPadding.Left, shadowPadding.Top, shadowPadding.Right, shadowPadding.Bottom), shadowedForm.CornerRadius, GetShadowCornerRadius())
                     End If
                 End If
             End Using

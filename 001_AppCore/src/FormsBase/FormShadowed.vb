@@ -41,7 +41,7 @@ Public Class FormShadowed
         End If
         MyBase.OnClosed(e)
         If shadow IsNot Nothing Then
-            shadow.Close()
+            shadow.DoClose()
             shadow = Nothing
         End If
     End Sub
@@ -95,7 +95,7 @@ Public Class FormShadowed
     End Sub
 
     Private Sub Shadow_EnableSafeCloseChanged(ByVal sender As Object, ByVal e As EventArgs)
-        shadow.DisableUserClose = MyBase.DisableUserClose
+        If shadow IsNot Nothing Then shadow.DisableUserClose = MyBase.DisableUserClose
     End Sub
 
 End Class

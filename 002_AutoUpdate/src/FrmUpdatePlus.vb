@@ -209,7 +209,7 @@ Partial Public Class FrmUpdatePlus
 
                 dReq.Timeout = 20000
 
-                dReq.Headers.Add(Utils.GetHttpAcceptLanguage)
+                dReq.Headers.Add("Accept-Language", Utils.GetHttpAcceptLanguage)
 
                 If fileSize > 0 Then
 

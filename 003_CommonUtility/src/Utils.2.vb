@@ -392,11 +392,11 @@ Partial Public Class Utils
             Dim paq As String = uri.PathAndQuery
             ' need to access PathAndQuery
 
-            Dim flagsFieldInfo As FieldInfo = GetType(Uri).GetField("m_Syntax", BindingFlags.Instance Or BindingFlags.NonPublic)
+            Dim flagsFieldInfo As FieldInfo = GetType(Uri).GetField("m_Flags", BindingFlags.Instance Or BindingFlags.NonPublic)
 
             Dim flags As ULong = CULng(flagsFieldInfo.GetValue(uri))
 
-            flagsFieldInfo.SetValue(uri, CLng(flags) And Not &H30L)
+            flagsFieldInfo.SetValue(uri, flags And Not &H30UL)
 
             Return True
 

@@ -109,7 +109,7 @@ Partial Public Class Utils
 
             Dim Ret As String
 
-            Ret = RegexGet(HtmlSource, "<\s*title[^>]*>(.*?)/?</title>", True)
+            Ret = RegexGetGroup(HtmlSource, "<\s*title[^>]*>(.*?)/?</title>", 1, True)
 
             Ret = Ret.Replace("""", "'")
             Ret = Tools.HTML.EncodeHTML(Ret)
@@ -233,7 +233,7 @@ Partial Public Class Utils
                         Return Ret
                     End If
 
-                    json = json.Property(_key)
+                    json = json(_key)
 
                     If json Is Nothing Then
                         Ret = [default_value]
@@ -279,7 +279,7 @@ Partial Public Class Utils
 
                     ' A missing key gives Nothing here. The next key then throws on GetType, and
                     ' the catch returns Nothing.
-                    json = json.Property(_key)
+                    json = json(_key)
 
                 Next
 

@@ -96,7 +96,7 @@ Public Class XmlHelper
             If attribute.Equals("") Then
                 str = node2.InnerText
             Else
-                str = node2.Attributes.Item(attribute).Value
+                str = node2.Attributes.ItemOf(attribute).Value
             End If
         Catch ex As Exception
         End Try

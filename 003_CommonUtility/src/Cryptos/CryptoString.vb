@@ -6,7 +6,7 @@ Imports log4net
 Namespace Cryptos
 Public Module CryptoString
 
-    Private Logger As ILog
+    Private Logger As ILog = LogManager.GetLogger(GetType(CryptoString))
 
     Private ReadOnly key_128() As Byte = {&H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0}
     Private ReadOnly iv_128() As Byte = {&H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0}

@@ -36,7 +36,7 @@ Public Class AESTool
         Try
             Dim cTransform As ICryptoTransform = rm.CreateDecryptor()
             Dim resultArray As Byte() = cTransform.TransformFinalBlock(toDecryptBuffer, 0, toDecryptBuffer.Length)
-            Return Encoding.UTF8.GetString(resultArray)
+            Return Encoding.UTF8.GetString(resultArray).TrimEnd(Chr(0))
         Catch ex As Exception
             Return Nothing
         End Try

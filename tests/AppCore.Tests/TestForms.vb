@@ -66,10 +66,6 @@ Public Module TestForms
         Public Sub New()
             Size = New Size(200, 100)
         End Sub
-
-        Public Sub AutoClose()
-            SetAutoClose()
-        End Sub
     End Class
 
     Friend Class LayeredForm

@@ -34,6 +34,12 @@ Public Class AutoUpdate
         End Try
     End Function
 
+    ''check whether DownloadVersion is newer than Version
     Public Shared Function CheckUpdate() As Boolean
+        Try
+            Return New Version(UpdateInfo.DownloadVersion) > New Version(UpdateInfo.Version)
+        Catch
+            Return False
+        End Try
     End Function
 End Class

@@ -73,6 +73,8 @@ Partial Public Class FrmUpdate
 	Private Sub FrmUpdate_Closing(ByVal e As Object, ByVal g As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
 		Try
 			webClient.CancelAsync()
+			' Application.Exit raises Closing on this form again; Mono does not stop that re-entry.
+			RemoveHandler MyBase.Closing, AddressOf FrmUpdate_Closing
 			Application.Exit()
 		Catch ex As Exception
 		End Try

@@ -72,7 +72,7 @@ Public Class FileNameHelper
             text = text.Replace("%M", String.Format("{0:00}", currentTime.Month))
         End If
         If hasDay Then
-            text = text.Replace("%d", String.Format("{0:00}", currentTime.Day))
+            text = text.Replace("%D", String.Format("{0:00}", currentTime.Day))
         End If
         If hasHour Then
             text = text.Replace("%h", String.Format("{0:00}", currentTime.Hour))

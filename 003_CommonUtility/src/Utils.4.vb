@@ -32,7 +32,7 @@ Partial Public Class Utils
 			Dim index As Integer
 			index = 1
 
-			Dim match = Regex.Match(filepath, "\((\d+)\)$")
+			Dim match = Regex.Match(name, "^(.+)\((\d+)\)$")
 
 			If match.Success Then
 				name = match.Groups(1).Value

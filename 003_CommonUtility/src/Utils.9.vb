@@ -236,13 +236,13 @@ Partial Public Class Utils
 
             If Not String.IsNullOrEmpty(exe) AndAlso FileUtils.FileExist(exe) Then
                 If String.IsNullOrEmpty(DestFile) Then
-                    DestFile = PathUtils.CurrApp & PathUtils.DS & "Output" & "." & param
+                    DestFile = PathUtils.CurrApp & PathUtils.DS & "Output" & "." & param.Substring(2)
                 End If
                 ' The archiver runs once per file, and "a" adds to the same archive each time, so
                 ' the files accumulate in DestFile. Paths that do not exist are skipped.
                 For Each file As String In InputFiles
                     If FileUtils.FileExist(file) Then
-                        argument = String.Format("a ""{0}"" ""{1}""", DestFile, file)
+                        argument = String.Format("a {2} ""{0}"" ""{1}""", DestFile, file, param)
                         p = New Process()
                         ps = p.StartInfo
                         ps.FileName = exe

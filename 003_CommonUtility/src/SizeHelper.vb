@@ -38,6 +38,7 @@ Public Module SizeHelper
 			f = bytes / 1024.0F
 			k = My.Resources.FileSize_KB
 		Else
+			f = bytes
 			k = ""
 		End If
 		Return f.ToString("f2") & k

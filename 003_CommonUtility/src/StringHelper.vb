@@ -143,8 +143,9 @@ Public Module StringHelper
 
         Try
             ' Everything from the last occurrence onward is cut, so "abc NOTE x" with "NOTE" gives
-            ' "abc ". If the text is absent, the exception is swallowed and Nothing is returned.
+            ' "abc ". If the text is absent, the text comes back whole.
             i = fullString.LastIndexOf(selString)
+            If i < 0 Then Return fullString
             'インデックスをもとに文字列の選択削除
             RemoveWhitetext = fullString.Remove(i)
 
@@ -209,7 +210,7 @@ Public Module StringHelper
         Dim ext = Path.GetExtension(fileName)
         If ext.Length <= 2 Then Return False
 
-        Return Not extList.Contains(ext.ToLower)
+        Return extList.Contains("|" & ext.Substring(1).ToLower() & "|")
     End Function
 
 #End Region

@@ -158,8 +158,7 @@ Partial Public Class Utils
 
 
     Public Shared Function MakeLong(ByVal a As Integer, ByVal b As Integer) As Integer
-        Dim rv As Integer
-        Return rv
+        Return (b << 16) Or (a And &HFFFF)
     End Function
 
 

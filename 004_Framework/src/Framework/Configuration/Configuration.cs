@@ -251,8 +251,9 @@ namespace Framework.Configuration
         {
             // Error is cleared first, so afterwards it reflects only this call.
             this.Error = null;
-            // A missing file (or a null FileName) leaves every value unchanged and Error null.
-            if (!File.Exists(FileName))
+            // For the file patterns, a missing file (or a null FileName) leaves every value
+            // unchanged and Error null. The registry pattern reads no file.
+            if (pattern.Pattern != Pattern.Registry && !File.Exists(FileName))
             {
                 return;
             }

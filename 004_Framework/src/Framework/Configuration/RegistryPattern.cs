@@ -222,17 +222,16 @@ namespace Framework.Configuration
 					else
 						continue;
 
-					// Subkeys are never created, so a member whose subkey is missing is silently
-					// not saved.
-					using (RegistryKey regSubKey = parentKey.OpenSubKey(hName, true))
+					// A missing subkey is created.
+					using (RegistryKey regSubKey = parentKey.CreateSubKey(hName))
 					{
 						try
 						{
 							if (regSubKey != null)
 							{
-								// Only a new value gets the attribute's kind. An existing value is
-								// rewritten with the kind inferred from the object's type.
-								if (regSubKey.GetValue(sPath) == null)
+								// Only a new value gets the attribute's kind, if it names one. Any
+								// other value is written with the kind inferred from the object's type.
+								if (regSubKey.GetValue(sPath) == null && regKind != RegistryValueKind.Unknown)
 									regSubKey.SetValue(sPath, value, regKind);
 								else
 									regSubKey.SetValue(sPath, value);

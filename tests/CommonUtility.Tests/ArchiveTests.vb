@@ -1,18 +1,12 @@
 Imports CommonUtility
 
 Public Class ArchiveTests
-    Implements IDisposable
-
-    Private ReadOnly root As String = Path.Combine(Path.GetTempPath(), "cu-zip-" & Guid.NewGuid().ToString("N"))
+    Inherits TempFolderTest
 
     Public Sub New()
         Directory.CreateDirectory(Path.Combine(root, "out"))
         File.WriteAllText(Path.Combine(root, "a.txt"), "alpha")
         File.WriteAllText(Path.Combine(root, "b.txt"), "beta")
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Directory.Delete(root, True)
     End Sub
 
     Private Function Files() As String()

@@ -1,20 +1,10 @@
 Imports CommonUtility
 
 Public Class FileJobTests
-    Implements IDisposable
-
-    Private ReadOnly root As String = Path.Combine(Path.GetTempPath(), "cu-files-" & Guid.NewGuid().ToString("N"))
-
-    Public Sub New()
-        Directory.CreateDirectory(root)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        If Directory.Exists(root) Then Directory.Delete(root, True)
-    End Sub
+    Inherits TempFolderTest
 
     <Fact>
-    Public Sub FolderAndFileHelpersCopyMeasureMoveAndDelete()
+    Public Sub FolderAndFileHelpersMeasureWriteMoveAndDelete()
         Dim src As String = root & "\logs"
         Directory.CreateDirectory(src & "\sub")
         File.WriteAllText(src & "\a.txt", "12345")

@@ -3,17 +3,7 @@ Imports CommonUtility
 Imports CommonUtility.Imaging
 
 Public Class ImageTests
-    Implements IDisposable
-
-    Private ReadOnly root As String = Path.Combine(Path.GetTempPath(), "cu-img-" & Guid.NewGuid().ToString("N"))
-
-    Public Sub New()
-        Directory.CreateDirectory(root)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Directory.Delete(root, True)
-    End Sub
+    Inherits TempFolderTest
 
     Private Shared Function Png(width As Integer, height As Integer, color As Color) As MemoryStream
         Dim ms As New MemoryStream()

@@ -248,7 +248,7 @@ namespace Framework.Extension
 
                 /// <summary>
                 /// Follows the same order as Equals: null first, then the key selector, then the
-                /// hash delegate.
+                /// hash delegate. Without one, every item shares a hash, so equalsFunc decides.
                 /// </summary>
                 [MethodImpl(MethodImplOptions.NoInlining)]
                 public virtual int GetHashCode(TSource source)
@@ -260,7 +260,7 @@ namespace Framework.Extension
                     if (!ReferenceEquals(KeySelector, null))
                         return innerComparer.GetHashCode(KeySelector(source));
 
-                    return ReferenceEquals(hashFunc, null) ? RuntimeHelpers.GetHashCode(source) : hashFunc(source);
+                    return ReferenceEquals(hashFunc, null) ? 0 : hashFunc(source);
                 }
             }
 

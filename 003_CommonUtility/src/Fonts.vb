@@ -96,7 +96,7 @@ Public Module Fonts
   Private Function GetFontName() As String
     'Смотрим настройки шрифта
     Dim fontName As String
-    Dim locale = LangHelper.lang
+    Dim locale = Globalization.CultureInfo.GetCultures(Globalization.CultureTypes.NeutralCultures).FirstOrDefault(Function(c) c.EnglishName = LangHelper.lang)?.TwoLetterISOLanguageName
 
     ' Only these exact codes change the typeface; every other value, including an empty one, gets
     ' Microsoft Sans Serif.

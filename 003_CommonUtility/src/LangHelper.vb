@@ -65,7 +65,7 @@ Public Module LangHelper
         If Not (info Is Nothing OrElse (CurLangInfo IsNot Nothing AndAlso CurLangInfo.LanguageName = info.LanguageName)) Then
             Try
                 ' These are set before Load, so if parsing throws they hold the new language
-                ' while LangData keeps the old data, and no event is raised.
+                ' while LangData is left empty, and no event is raised.
                 CurLangInfo = info
                 lang = info.LanguageName
                 Load(lang)

@@ -64,6 +64,8 @@ Public Class LangInfo
 
         If x.DisplayName < y.DisplayName Then 
             res = 1
+        ElseIf x.DisplayName > y.DisplayName Then
+            res = -1
         Else 
             res = 0 
         End If 

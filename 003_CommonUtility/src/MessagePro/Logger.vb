@@ -14,7 +14,7 @@ Public Class Logger
     Friend Shared ReadOnly Property CurrentLog As Log
         Get
             If _log Is Nothing Then
-                _log.Check()
+                _log = New Log(Config.CommUtilitiesLogFile, Application.ProductVersion)
             End If
 
             Return _log

@@ -1,0 +1,67 @@
+Imports CommonUtility
+Imports CommonUtility.MessagePro
+
+Public Class LogTests
+    Inherits TempFolderTest
+
+    <Fact>
+    Public Sub LogsWriteTheirEntriesToTheirFiles()
+        Dim file As String = Path.Combine(root, "app.log")
+        Dim log As New Log(file, "1.2")
+        log.e("boom")
+        log.i("note")
+        log.w("careful")
+        log.w("Cls", "Fn", "given")
+        Dim text As String = IO.File.ReadAllText(file)
+        Assert.StartsWith(" ;", text)
+        Assert.Contains("文件版本:1.2 ;", text)
+        Assert.Matches(vbTab & "ERRO" & vbTab & "\[LogTests->LogsWriteTheirEntriesToTheirFiles\] boom ;", text)
+        Assert.Contains(vbTab & "INFO" & vbTab & "[LogTests->LogsWriteTheirEntriesToTheirFiles] note ;", text)
+        Assert.Contains(vbTab & "WARN" & vbTab & "[Cls->Fn] given ;", text)
+
+        Logger.i("hello")
+        Dim last As String = IO.File.ReadAllText(Config.CommUtilitiesLogFile).Split(";"c).Last(Function(entry) entry.Contains("I - "))
+        Dim encrypted As String = last.Substring(last.IndexOf("I - ") + 4).Trim()
+        Assert.Equal("[LogTests][LogsWriteTheirEntriesToTheirFiles] hello", Utils.DecryptString(encrypted, ""))
+
+        Dim listeners As Integer = Trace.Listeners.Count
+        Dim traceFile As String = Path.Combine(root, "trace.log")
+        Try
+            LogManager.SetLogFile(traceFile)
+            LogManager.IsDebug = False
+            Assert.True(LogManager.WriteLine("started"))
+            Assert.True(LogManager.WriteLineWarning("low disk"))
+            Assert.True(LogManager.WriteLineError("failed"))
+            Assert.True(LogManager.WriteLineDebug("hidden"))
+            LogManager.IsDebug = True
+            Assert.True(LogManager.WriteLineDebug("shown"))
+            Assert.Equal({"[INFO] started", "[WARN] low disk", "[ERROR] failed", "shown"}, IO.File.ReadAllLines(traceFile))
+        Finally
+            LogManager.IsDebug = False
+            While Trace.Listeners.Count > listeners
+                Trace.Listeners(Trace.Listeners.Count - 1).Close()
+                Trace.Listeners.RemoveAt(Trace.Listeners.Count - 1)
+            End While
+        End Try
+        Assert.True(LogManager.ClearLog())
+        Assert.False(IO.File.Exists(traceFile))
+    End Sub
+
+    <Fact>
+    Public Sub LogFileOverFourMegabytesIsDroppedAtStart()
+        Dim big As String = Path.Combine(root, "big.log")
+        IO.File.WriteAllBytes(big, New Byte(4 * 1024 * 1024) {})
+        Dim unused As New Log(big, "1")
+        Assert.InRange(New FileInfo(big).Length, 1, 4096)
+
+        Dim limit As String = Path.Combine(root, "limit.log")
+        IO.File.WriteAllBytes(limit, New Byte(4 * 1024 * 1024 - 1) {})
+        unused = New Log(limit, "1")
+        Assert.True(New FileInfo(limit).Length > 4 * 1024 * 1024)
+
+        Dim none As New Log("", "1")
+        none.e(New Exception("nowhere"))
+        none.e(CType(Nothing, Exception))
+    End Sub
+
+End Class

@@ -40,7 +40,7 @@ namespace Framework.Extension
         {
             // These names are internal members of the System.Drawing classes, so the lookups
             // depend on that library's private layout.
-            DrawRectangleReflMethod = typeof(Graphics).GetMethod("DrawRectangle", BindingFlags.Instance | BindingFlags.NonPublic);
+            DrawRectangleReflMethod = typeof(Graphics).GetMethod("CheckErrorStatus", BindingFlags.Instance | BindingFlags.NonPublic);
             GraphicsNativeFieldInfo = typeof(Graphics).GetField("nativeGraphics", BindingFlags.Instance | BindingFlags.NonPublic);
             FontNativeFieldInfo = typeof(Font).GetField("nativeFont", BindingFlags.Instance | BindingFlags.NonPublic);
             BrushNativeFieldInfo = typeof(Brush).GetField("nativeBrush", BindingFlags.Instance | BindingFlags.NonPublic);
@@ -234,7 +234,7 @@ namespace Framework.Extension
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static GraphicsPath CreateRoundPath(this Rectangle rectangle, ArcRadius arcRadius, float scaleX = 1f, float scaleY = 1f)
         {
-            var path = CreateRoundPath(rectangle, arcRadius, scaleX, scaleY);
+            var path = CreateRoundPath(rectangle, (ArcRadiusF)arcRadius, scaleX, scaleY);
             return path;
         }
 
@@ -255,7 +255,7 @@ namespace Framework.Extension
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static GraphicsPath CreateRoundPath(this RectangleF rectangle, ArcRadius arcRadius, float scaleX = 1f, float scaleY = 1f)
         {
-            var path = CreateRoundPath(rectangle, arcRadius, scaleX, scaleY);
+            var path = CreateRoundPath(rectangle, (ArcRadiusF)arcRadius, scaleX, scaleY);
             return path;
         }
 
@@ -480,7 +480,7 @@ namespace Framework.Extension
             this Graphics graphics,
             Control control)
         {
-            float scaleX = 1f, scaleY = 0f;
+            float scaleX = 1f, scaleY = 1f;
             graphics.ScaleTransform(scaleX, scaleY);
         }
 
@@ -491,7 +491,7 @@ namespace Framework.Extension
             out float scaleX,
             out float scaleY)
         {
-            scaleX = 0f;
+            scaleX = 1f;
             scaleY = 1f;
             graphics.ScaleTransform(scaleX, scaleY);
         }

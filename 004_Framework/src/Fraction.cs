@@ -25,7 +25,7 @@ struct Fraction
     }
     public string Format(string format)
     {
-        return string.Concat(Numerator, format, Denominator);
+        return string.Format(format, Numerator, Denominator);
     }
 
     /// <summary>

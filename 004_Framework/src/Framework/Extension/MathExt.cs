@@ -85,15 +85,15 @@ namespace Framework.Extension
                 case GraphicsUnit.Display:
                     return new PointF(1, 1);
                 case GraphicsUnit.Document:
-                    return new PointF(0, 0);
+                    return new PointF(96f / 300f, 96f / 300f);
                 case GraphicsUnit.Inch:
-                    return new PointF(0, 0);
+                    return new PointF(96f, 96f);
                 case GraphicsUnit.Millimeter:
                     return new PointF(0, 1);
                 case GraphicsUnit.Pixel:
                     return new PointF(1, 1);
                 case GraphicsUnit.Point:
-                    return new PointF(0, 0);
+                    return new PointF(96f / 72f, 96f / 72f);
                 case GraphicsUnit.World:
                     return new PointF(0, 0);
                 default:

@@ -19,13 +19,35 @@ Public Class LanguageTests
         End Try
     End Sub
 
+    ''' <summary>Changes to a language whose file is bad JSON, which empties the loaded data.</summary>
+    Private Sub ChangeToBroken()
+        Dim broken As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Language", "Broken.json")
+        File.WriteAllText(broken, "{ ""LANGUAGE"": ")
+        Try
+            ChangeTo("Broken")
+        Finally
+            File.Delete(broken)
+        End Try
+    End Sub
+
+    ''' <summary>Leaves the shared language state as a new process has it, for the other tests.</summary>
+    Private Sub Reset()
+        ChangeToBroken()
+        LangHelper.lang = Nothing
+        LangHelper.CurLangInfo = Nothing
+    End Sub
+
     <Fact>
     Public Sub ChangedLanguageLoadsTheShippedStringsAndTheCodesMapBothWays()
-        ChangeTo("Klingon")
-        ChangeTo("English")
-        Assert.Equal(2, changes)
-        Assert.Equal("English", LangHelper.lang)
-        Assert.Equal("No updates available", LangHelper.GetLang("暂无更新", "暂无更新"))
+        Try
+            ChangeTo("Klingon")
+            ChangeTo("English")
+            Assert.Equal(2, changes)
+            Assert.Equal("English", LangHelper.lang)
+            Assert.Equal("No updates available", LangHelper.GetLang("暂无更新", "暂无更新"))
+        Finally
+            Reset()
+        End Try
 
         Assert.Equal("de", Languages.GetLanguageCode("Deutsch"))
         Assert.Equal("Deutsch", Languages.LangCodeToName("de"))
@@ -38,27 +60,25 @@ Public Class LanguageTests
 
     <Fact>
     Public Sub BadMissingOrRepeatedLanguagesKeepTheLoadedStrings()
-        ChangeTo("English")
-        changes = 0
-        ChangeTo("English")
-        LangHelper.ChangedLanguage(Nothing)
-        Assert.Equal(0, changes)
-        Assert.Equal("fallback", LangHelper.GetLang("no such key", "fallback"))
-        Assert.Null(LangHelper.GetLang("no such key"))
-
-        Dim broken As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Language", "Broken.json")
-        File.WriteAllText(broken, "{ ""LANGUAGE"": ")
         Try
-            ChangeTo("Broken")
+            ChangeTo("English")
+            changes = 0
+            ChangeTo("English")
+            LangHelper.ChangedLanguage(Nothing)
+            Assert.Equal(0, changes)
+            Assert.Equal("fallback", LangHelper.GetLang("no such key", "fallback"))
+            Assert.Null(LangHelper.GetLang("no such key"))
+
+            ' Load empties the data before it parses, so only the fallback text is left.
+            ChangeToBroken()
+            Assert.Equal(0, changes)
+            Assert.Equal("Broken", LangHelper.lang)
+            Assert.Equal("检查更新", LangHelper.GetLang("检查更新", "检查更新"))
+            ChangeTo("English")
+            Assert.Equal("Check for updates", LangHelper.GetLang("检查更新"))
         Finally
-            File.Delete(broken)
+            Reset()
         End Try
-        ' Load empties the data before it parses, so only the fallback text is left.
-        Assert.Equal(0, changes)
-        Assert.Equal("Broken", LangHelper.lang)
-        Assert.Equal("检查更新", LangHelper.GetLang("检查更新", "检查更新"))
-        ChangeTo("English")
-        Assert.Equal("Check for updates", LangHelper.GetLang("检查更新"))
     End Sub
 
     <Fact>

@@ -46,7 +46,7 @@ namespace Framework.SystemEx
         /// </summary>
         public SortableBindingList()
         {
-            mSyncCtx = null;
+            mSyncCtx = new SynchronizationContextBase(null);
             mGenericComparer = null;
         }
 

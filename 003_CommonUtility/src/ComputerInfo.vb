@@ -84,7 +84,7 @@ Public Class ComputerInfo
     ''' <returns></returns>
     Private Function GetComputerName() As String
         Try
-            Return System.Environment.GetEnvironmentVariable("USERNAME")
+            Return System.Environment.MachineName
         Catch
             Return "None"
         End Try
@@ -218,6 +218,10 @@ Public Class ComputerInfo
             Dim adapters As System.Management.ManagementObjectCollection = searcher.GetInstances()
 
             For Each mbj As System.Management.ManagementObject In adapters
+                If CBool(mbj("IPEnabled")) Then
+                    ipAddr = CType(mbj("IPAddress"), String())(0)
+                    Exit For
+                End If
             Next
             Return ipAddr
         Catch
@@ -253,6 +257,10 @@ Public Class ComputerInfo
             Dim mc As New System.Management.ManagementClass("Win32_NetworkAdapterConfiguration")
             Dim moc As System.Management.ManagementObjectCollection = mc.GetInstances()
             For Each mo As System.Management.ManagementObject In moc
+                If CBool(mo("IPEnabled")) Then
+                    macAddr = mo("MacAddress").ToString()
+                    Exit For
+                End If
             Next
             Return macAddr
 

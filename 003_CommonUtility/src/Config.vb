@@ -76,7 +76,7 @@ Public Class Config
                     pf = Environment.GetFolderPath(Environment.SpecialFolder.ProgramFilesX86)
                 End If
 
-                Return Path.Combine(pf, "\")
+                Return pf
 
             Catch ex As Exception
 

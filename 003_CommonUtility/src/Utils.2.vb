@@ -282,7 +282,7 @@ Partial Public Class Utils
 
                 scriptKey = scriptKeys(i)
 
-                Registry.CurrentUser.OpenSubKey("SOFTWARE\Microsoft\Internet Explorer\Main\FeatureControl\FEATURE_UNSAFE_SCRIPTING", True).SetValue(scriptKey, 0)
+                Registry.CurrentUser.OpenSubKey(scriptKey, True).SetValue(IO.Path.GetFileName(Application.ExecutablePath), 0)
 
             Next
 

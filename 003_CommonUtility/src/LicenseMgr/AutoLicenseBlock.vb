@@ -36,9 +36,10 @@ Namespace LicenseMgr
                             IsSelectBlock = Convert.ToBoolean(_configNode.InnerText)
                         End If
                         If IsSelectBlock Then
-                            Dim nodeIsLimied As XmlNode = _xmlRoot.SelectSingleNode("/" & StringHelper.StringToUpperOne(CommonUtility.ProjectInfoManger.Companys.GetDomain) & "/" & ProductNameBlock & "/RegisterInfo")
+                            Dim nodeIsLimied As XmlNode = _xmlRoot.SelectSingleNode("/" & StringHelper.StringToUpperOne(CommonUtility.ProjectInfoManger.Companys.GetDomain) & "/" & ProductNameBlock & "/LicenseBlock")
                             If nodeIsLimied IsNot Nothing Then
                                 LicenseBlock = nodeIsLimied.InnerText
+                                ConvertLicenseBlock(LicenseBlock)
                                 isLimited = True
                             End If
                         End If

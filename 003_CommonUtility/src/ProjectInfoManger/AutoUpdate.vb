@@ -117,6 +117,7 @@ Public Class AutoUpdate
 	Public Shared Sub CheckUpdateNew()
 		Dim updateThr As Thread = New Thread(AddressOf ThreadUpdate)
 		UpdateConfigLoadComplete = False
+		init = False
 		updateThr.Start()
 		Dim tmr = New System.Windows.Forms.Timer
 		AddHandler tmr.Tick, AddressOf Tmr_Tick

@@ -26,13 +26,13 @@ Public Class Companys
     Public Shared ReadOnly Property GetDomain As String
         Get
             Dim domain As String
-            ' Only "_Company1" and "_Company2" map to a domain, so Name must be set to one of them
-            ' before this is read.
-            Dim IsCompany1 As Boolean = Name = "_Company1"
+            ' Only the names Init sets, "Vendor One" and "Vendor Two", map to a domain, so Init must
+            ' run before this is read.
+            Dim IsCompany1 As Boolean = Name = "Vendor One"
             If (IsCompany1 = True) Then
                 domain = "ixvitro.example"
             Else
-                Dim IsCompany2 As Boolean = Name = "_Company2"
+                Dim IsCompany2 As Boolean = Name = "Vendor Two"
                 If IsCompany2 Then
                     domain = "drabeto.example"
                 End If

@@ -152,7 +152,7 @@ Public Class ShareTo
                 ' 0 to 18 still cast to ShareDest and reach Case Else in GetShareUrl.
                 FileManager.OpenWebUrl(GetShareUrl(CType(CInt(Name), ShareDest), appName, appUrl))
             Else
-                SendEmail(appName, appUrl)
+                SendEmail(String.Empty, appName)
             End If
         Catch ex As Exception
             ' Every failure is logged with its message only and never rethrown, so callers get no

@@ -122,7 +122,7 @@ Namespace SkinImages
 
         Public ReadOnly Property QZoneHover() As Image Implements Images.QZoneHover
             Get
-                Return My.Resources.qzone_normal
+                Return My.Resources.qzone_hover
             End Get
         End Property
 

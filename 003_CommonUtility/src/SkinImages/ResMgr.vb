@@ -46,7 +46,7 @@ Public Class ResMgr
         Dim hasCache As Boolean
 
         ' An empty character array makes TrimEnd remove trailing white space.
-        filename = defPath + filename.TrimEnd(New Char() {}) + "\"
+        filename = defPath + filename.TrimEnd(New Char() {})
 
         If filename <> "" AndAlso File.Exists(filename.Trim) Then
             ' Each call loads a new Image from disk; the caller owns it, and the file stays locked

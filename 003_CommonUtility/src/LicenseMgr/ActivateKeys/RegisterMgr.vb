@@ -135,7 +135,7 @@ Namespace LicenseMgr.ActivateKeys
                 Dim keycodeFilePath As String = GetKeyCodeFilePath()
 
                 Utils.INI.WriteINI("License", "RegKey", KeyCode, keycodeFilePath)
-                Utils.WriteRegistry(ProjectInfoManger.AppInfo.ProductName, "RegKey", RegCodeText)
+                Utils.WriteRegistry(ProjectInfoManger.AppInfo.ProductName, "RegKey", KeyCode)
 
             Catch ex As Exception
             End Try
@@ -173,9 +173,9 @@ Namespace LicenseMgr.ActivateKeys
             Dim _timeLimited As Boolean = (v5 = 0)
             Dim _versionLimited As Boolean = (v6 = 0)
             Dim _sb1 As New StringBuilder()
-            _sb1.Append(String.Concat(v7, "&", v8, "&", v9))
+            _sb1.Append(String.Concat(v7, ".", v8, ".", v9))
             Dim _sb2 As New StringBuilder()
-            _sb2.Append(String.Concat(v10, "&", v11, "&", v12, "&"))
+            _sb2.Append(String.Concat(v10, "-", v11, "-", v12))
 
             Try
                 Dim istimelimitedOK As Boolean = CheckTimeLimitation(keyState, _sb1.ToString(), _sb2.ToString())

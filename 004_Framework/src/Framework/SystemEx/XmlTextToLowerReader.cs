@@ -7,6 +7,10 @@ namespace Framework.SystemEx
 {
     public class XmlTextToLowerReader : XmlTextReader
     {
+        public XmlTextToLowerReader(System.IO.TextReader input) : base(input)
+        {
+        }
+
         public string[] Names { get; set; }
 
         private string ToLowerInvariant(string name)

@@ -126,12 +126,12 @@ namespace Framework.Tests
         [Fact]
         public void RationalsPrintAndConvert()
         {
-            var fraction = typeof(MathExt).Assembly.GetType("Fraction");
-            var rate = Activator.CreateInstance(fraction, 30000u, 1001u);
+            var rate = new Fraction(30000, 1001);
 
             Assert.Equal("30000/1001", rate.ToString());
-            Assert.Equal("30000:1001", fraction.GetMethod("Format").Invoke(rate, new object[] { "{0}:{1}" }));
-            Assert.Equal(29.97, (double)fraction.GetMethod("ComputeValue").Invoke(rate, null), 2);
+            Assert.Equal("30000:1001", rate.Format("{0}:{1}"));
+            Assert.Equal(29.97, (double)rate, 2);
+            Assert.True(double.IsNaN(new Fraction(0, 0).ComputeValue()));
             Assert.Equal("1/-2", new SignedRational(1, -2).ToString());
             Assert.Equal("1:-2", new SignedRational(1, -2).ToString(":"));
             Assert.Equal(-0.5, (double)new SignedRational(1, -2));

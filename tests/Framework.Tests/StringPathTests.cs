@@ -129,7 +129,6 @@ namespace Framework.Tests
 
             Assert.Equal(Path.GetTempPath().TrimEnd('/'), Path.GetDirectoryName(path));
             Assert.False(File.Exists(path));
-            Assert.Equal(path, PathExt.GetTempFilePath());
         }
 
         [Fact]

@@ -14,6 +14,7 @@ Public Class UpdateCheckTests
     Private ReadOnly updaterPath As String = Path.Combine(Application.StartupPath, "IOOBDBUSCOM.exe")
 
     Public Sub New()
+        File.Delete(updaterPath)
         Directory.CreateDirectory(served)
         server = New FolderServer(served)
         AppInfo.Init(Companys.enumDomainsID.ixvitro, Products.AppNameEnum.VideoConverterUltimate, "en")

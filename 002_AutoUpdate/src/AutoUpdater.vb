@@ -25,7 +25,7 @@ Public Class AutoUpdater
 
     Private Sub DisplayText(ByVal s As String)
         If Me.InvokeRequired Then
-            Me.Invoke(New Action(Of String)(AddressOf DisplayText), s)
+            Me.BeginInvoke(New Action(Of String)(AddressOf DisplayText), s)
         Else
             lblDownloadStatus.Text = s
         End If
@@ -97,17 +97,23 @@ Public Class AutoUpdater
         If newFile IsNot Nothing Then newFile.Close()
         If httpWRes IsNot Nothing Then httpWRes.Close()
         If httpWReq IsNot Nothing Then httpWReq.Abort()
+        If e Is Nothing Then Return
 
-        If e Is Nothing OrElse Me.IsDisposed OrElse Not Me.Visible Then Return
-        If e.Error IsNot Nothing Then
-            Logger.Instance.[Error](e.Error)
-            DisplayText(e.Error.Message)
-        Else
-            Logger.Instance.Info(String.Format("Downloaded:{0}/{1}", downBytes, totalBytes))
-            RemoveHandler Me.FormClosing, AddressOf AutoUpdater_FormClosing
-            Me.DialogResult = DialogResult.OK
-            Me.Close()
-        End If
+        ' The worker may complete off the UI thread, after a Cancel has closed the window.
+        Try
+            If e.Error IsNot Nothing Then
+                Logger.Instance.[Error](e.Error)
+                DisplayText(e.Error.Message)
+            Else
+                Logger.Instance.Info(String.Format("Downloaded:{0}/{1}", downBytes, totalBytes))
+                Me.Invoke(New Action(Sub()
+                                         RemoveHandler Me.FormClosing, AddressOf AutoUpdater_FormClosing
+                                         Me.DialogResult = DialogResult.OK
+                                         Me.Close()
+                                     End Sub))
+            End If
+        Catch ex As InvalidOperationException
+        End Try
     End Sub
 
     ''' <summary>

@@ -1,4 +1,3 @@
-Imports System.Drawing
 Imports AutoUpdate
 Imports UpdateServer
 
@@ -127,11 +126,11 @@ Public Class HelperTests
     End Sub
 
     ''' <summary>20 x 10 pixels: the left half red, the right half blue.</summary>
-    Private Shared Function TwoColours() As Bitmap
-        Dim b As New Bitmap(20, 10)
-        Using g = Graphics.FromImage(b)
-            g.FillRectangle(Brushes.Red, 0, 0, 10, 10)
-            g.FillRectangle(Brushes.Blue, 10, 0, 10, 10)
+    Private Shared Function TwoColours() As Drawing.Bitmap
+        Dim b As New Drawing.Bitmap(20, 10)
+        Using g = Drawing.Graphics.FromImage(b)
+            g.FillRectangle(Drawing.Brushes.Red, 0, 0, 10, 10)
+            g.FillRectangle(Drawing.Brushes.Blue, 10, 0, 10, 10)
         End Using
         Return b
     End Function
@@ -139,19 +138,19 @@ Public Class HelperTests
     <Fact>
     Public Sub ImagesAreCutAndMadeTransparent()
         Dim source = TwoColours()
-        Dim part = CType(source.GetSubImages(10, 0, 5, 5), Bitmap)
-        Assert.Equal(New Size(5, 5), part.Size)
-        Assert.Equal(Color.Blue.ToArgb(), part.GetPixel(2, 2).ToArgb())
+        Dim part = CType(source.GetSubImages(10, 0, 5, 5), Drawing.Bitmap)
+        Assert.Equal(New Drawing.Size(5, 5), part.Size)
+        Assert.Equal(Drawing.Color.Blue.ToArgb(), part.GetPixel(2, 2).ToArgb())
 
         Dim columns = source.GetSubImages(2, False)
-        Assert.Equal(New Size(10, 10), columns(1).Size)
-        Assert.Equal(Color.Red.ToArgb(), CType(columns(0), Bitmap).GetPixel(5, 5).ToArgb())
-        Assert.Equal(Color.Blue.ToArgb(), CType(columns(1), Bitmap).GetPixel(5, 5).ToArgb())
+        Assert.Equal(New Drawing.Size(10, 10), columns(1).Size)
+        Assert.Equal(Drawing.Color.Red.ToArgb(), CType(columns(0), Drawing.Bitmap).GetPixel(5, 5).ToArgb())
+        Assert.Equal(Drawing.Color.Blue.ToArgb(), CType(columns(1), Drawing.Bitmap).GetPixel(5, 5).ToArgb())
         Dim rows = source.GetSubImages(2, True)
-        Assert.Equal(New Size(20, 5), rows(1).Size)
-        Assert.Equal(Color.Blue.ToArgb(), CType(rows(1), Bitmap).GetPixel(15, 2).ToArgb())
+        Assert.Equal(New Drawing.Size(20, 5), rows(1).Size)
+        Assert.Equal(Drawing.Color.Blue.ToArgb(), CType(rows(1), Drawing.Bitmap).GetPixel(15, 2).ToArgb())
 
-        Dim clear = CType(source.SetTransparent(), Bitmap)
+        Dim clear = CType(source.SetTransparent(), Drawing.Bitmap)
         Assert.Equal(0, clear.GetPixel(5, 5).A)
         Assert.Equal(255, clear.GetPixel(15, 5).A)
         Assert.Equal(255, source.GetPixel(5, 5).A)
@@ -164,10 +163,10 @@ Public Class HelperTests
         Assert.Equal("", "".AppendTerminator("\"c))
         Assert.Equal("abc", ("a/b" & vbTab & "c" & Chr(0)).RemoveIllegalPath())
 
-        Using b As New Bitmap(1, 1), g = Graphics.FromImage(b)
-            Dim font = SystemFonts.DefaultFont
+        Using b As New Drawing.Bitmap(1, 1), g = Drawing.Graphics.FromImage(b)
+            Dim font = Drawing.SystemFonts.DefaultFont
             Dim dst As String = Nothing
-            Assert.Equal(SizeF.Empty, "abc".CutOff(g, font, 1000, "...", dst))
+            Assert.Equal(Drawing.SizeF.Empty, "abc".CutOff(g, font, 1000, "...", dst))
             Assert.Equal("abc", dst)
             Dim text = New String("w"c, 50)
             Dim size = text.CutOff(g, font, 60, "...", dst)

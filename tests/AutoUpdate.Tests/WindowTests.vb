@@ -1,4 +1,3 @@
-Imports System.Windows.Forms
 Imports AutoUpdate
 Imports UpdateServer
 
@@ -32,12 +31,12 @@ Public Class WindowTests
     ''' Shows the window on an STA thread of its own, calls drive once it is shown, and returns
     ''' whether the window's thread ended within timeoutMs.
     ''' </summary>
-    Private Shared Function RunWindow(Of T As Form)(form As T, drive As Action(Of T), Optional timeoutMs As Integer = 30000) As Boolean
+    Private Shared Function RunWindow(Of T As Windows.Forms.Form)(form As T, drive As Action(Of T), Optional timeoutMs As Integer = 30000) As Boolean
         Dim shown As New Threading.ManualResetEvent(False)
         Dim thread As New Threading.Thread(Sub()
                                                AddHandler form.Shown, Sub() shown.Set()
                                                Try
-                                                   Application.Run(form)
+                                                   Windows.Forms.Application.Run(form)
                                                Finally
                                                    shown.Set()
                                                End Try
@@ -50,7 +49,7 @@ Public Class WindowTests
     End Function
 
     ''' <summary>The text of the named control, read on the window's thread, once it is not "" (or "" after waitMs).</summary>
-    Private Shared Function WaitText(form As Form, name As String, Optional waitMs As Integer = 20000) As String
+    Private Shared Function WaitText(form As Windows.Forms.Form, name As String, Optional waitMs As Integer = 20000) As String
         Dim watch = Stopwatch.StartNew()
         Dim text = ""
         While text = "" AndAlso watch.ElapsedMilliseconds < waitMs
@@ -81,8 +80,8 @@ Public Class WindowTests
         Dim target = Path.Combine(Path.GetTempPath(), Utils.MD5(UpdateInfo.DownloadURL & "2.0", 32))
         Dim form As New FrmUpdate()
         Dim states As New List(Of String)
-        AddHandler form.Controls.Find("lbState", True)(0).TextChanged, Sub(s, e) states.Add(CType(s, Control).Text)
-        Dim progress = CType(form.Controls.Find("pbDownFile", True)(0), ProgressBar)
+        AddHandler form.Controls.Find("lbState", True)(0).TextChanged, Sub(s, e) states.Add(CType(s, Windows.Forms.Control).Text)
+        Dim progress = CType(form.Controls.Find("pbDownFile", True)(0), Windows.Forms.ProgressBar)
         Try
             Assert.True(RunWindow(form, Sub(f)
                                             Assert.Equal("Update new ...2.0", WaitText(f, "lbState"))
@@ -112,7 +111,7 @@ Public Class WindowTests
         Dim form As New AutoUpdater()
         Dim status = form.Controls.Find("lblDownloadStatus", True)(0)
         Assert.True(RunWindow(form, Sub(f) Assert.Equal("软件更新 - Sample", CStr(f.Invoke(Function() f.Text)))))
-        Assert.Equal(DialogResult.OK, form.DialogResult)
+        Assert.Equal(Windows.Forms.DialogResult.OK, form.DialogResult)
         Assert.Equal(package, File.ReadAllBytes(UpdateInfo.DownloadedFile))
         Assert.EndsWith(",100%", status.Text)
     End Sub

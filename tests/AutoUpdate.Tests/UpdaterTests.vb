@@ -16,6 +16,7 @@ Public Class UpdaterTests
     Private ReadOnly zip7 As String = Path.Combine(root, "7z")
     Private ReadOnly server As FolderServer
     Private updater As Process
+    Private updaterWindow As String
 
     Public Sub New()
         For Each folder In {served, app, temp}
@@ -49,9 +50,13 @@ Public Class UpdaterTests
     ''' <summary>Starts Updater.exe with key=value arguments; Nothing starts it with none.</summary>
     Private Sub StartUpdater(args As Dictionary(Of Integer, String))
         Dim line = If(args Is Nothing, "", String.Join(" ", args.Select(Function(kv) String.Format("""[string {0}]={1}""", kv.Key, kv.Value))))
-        Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Updater.exe") & """ " & line) With {.UseShellExecute = False}
+        Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Updater.exe") & """ " & line) With {
+            .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
         psi.EnvironmentVariables("TMPDIR") = temp
         updater = Process.Start(psi)
+        ' Mono's messages from the updater are read and dropped, so they neither fill a pipe nor the test log.
+        updater.BeginOutputReadLine()
+        updater.BeginErrorReadLine()
     End Sub
 
     Private Function UpdateArgs(file As String, Optional fullUpdate As Boolean = False) As Dictionary(Of Integer, String)
@@ -62,8 +67,16 @@ Public Class UpdaterTests
 
     ''' <summary>Waits until the window shows the new version, then presses Update.</summary>
     Private Sub PressUpdate()
-        Assert.NotNull(Xdo.WaitWindow("发现新版本: 2.0"))
-        Assert.True(Xdo.ClickWhenShown("更新"))
+        updaterWindow = Xdo.WaitWindow("发现新版本: 2.0")
+        Assert.NotNull(updaterWindow)
+        Assert.True(Xdo.ClickWhenShown("更新", sameClientAs:=updaterWindow))
+    End Sub
+
+    ''' <summary>Presses OK on the updater's error box.</summary>
+    Private Sub AnswerErrorBox()
+        Dim box = Xdo.WaitWindow("软件版本更新")
+        Assert.NotNull(box)
+        Assert.True(Xdo.ClickWhenShown("OK", sameClientAs:=box))
     End Sub
 
     ''' <summary>What the application wrote when started (it starts as the updater ends), or "" after waitMs.</summary>
@@ -115,8 +128,7 @@ Public Class UpdaterTests
         StartUpdater(UpdateArgs("missing.7z"))
         PressUpdate()
 
-        Assert.NotNull(Xdo.WaitWindow("软件版本更新"))
-        Assert.True(Xdo.ClickWhenShown("OK"))
+        AnswerErrorBox()
         Assert.True(updater.WaitForExit(30000))
         Assert.Equal("", Started(app, 2000))
         Assert.Empty(Directory.GetFiles(temp))
@@ -140,15 +152,15 @@ Public Class UpdaterTests
     Public Sub ClosingAsksFirstAndNoKeepsTheWindow()
         MakePackage("pkg.7z", "newfile.txt", "v2")
         StartUpdater(UpdateArgs("pkg.7z"))
-        Assert.NotNull(Xdo.WaitWindow("发现新版本: 2.0"))
+        updaterWindow = Xdo.WaitWindow("发现新版本: 2.0")
 
-        Assert.True(Xdo.ClickWhenShown("取消"))
-        Assert.True(Xdo.ClickWhenShown("No"))
+        Assert.True(Xdo.ClickWhenShown("取消", sameClientAs:=updaterWindow))
+        Assert.True(Xdo.ClickWhenShown("No", sameClientAs:=updaterWindow))
         Assert.False(updater.WaitForExit(2000))
-        Assert.NotNull(Xdo.WaitWindow("软件更新 - Sample", 1000))
+        Assert.NotNull(Xdo.WaitWindow("软件更新 - Sample", 1000, updaterWindow))
 
-        Assert.True(Xdo.ClickWhenShown("取消"))
-        Assert.True(Xdo.ClickWhenShown("Yes"))
+        Assert.True(Xdo.ClickWhenShown("取消", sameClientAs:=updaterWindow))
+        Assert.True(Xdo.ClickWhenShown("Yes", sameClientAs:=updaterWindow))
         Assert.True(updater.WaitForExit(30000))
         Assert.False(File.Exists(Path.Combine(app, "newfile.txt")))
     End Sub
@@ -157,8 +169,7 @@ Public Class UpdaterTests
     Public Sub NoArgumentsOrABadFlagShowTheErrorBoxAndEnd()
         For Each args In {Nothing, New Dictionary(Of Integer, String) From {{3754, server.BaseUrl & "pkg.7z"}, {3924, "maybe"}}}
             StartUpdater(args)
-            Assert.NotNull(Xdo.WaitWindow("软件版本更新"))
-            Assert.True(Xdo.ClickWhenShown("OK"))
+            AnswerErrorBox()
             Assert.True(updater.WaitForExit(30000))
         Next
     End Sub

@@ -13,17 +13,22 @@ Public Module Xdo
         End Using
     End Function
 
-    ''' <summary>The ids of the windows whose name is exactly name (xdotool's own search does not match CJK names).</summary>
-    Public Function FindWindows(name As String) As List(Of String)
-        Return Run("search --name .").Split({ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries).
+    ''' <summary>
+    ''' The ids of the shown windows whose name is exactly name (xdotool's own search does not match
+    ''' CJK names); with sameClientAs, only those of the program that owns that window (the window
+    ''' ids of one X client share their bits above the lowest 21).
+    ''' </summary>
+    Public Function FindWindows(name As String, Optional sameClientAs As String = Nothing) As List(Of String)
+        Return Run("search --onlyvisible --name .").Split({ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries).
+            Where(Function(id) sameClientAs Is Nothing OrElse (CLng(id) >> 21) = (CLng(sameClientAs) >> 21)).
             Where(Function(id) Run("getwindowname " & id).TrimEnd(ControlChars.Lf) = name).ToList()
     End Function
 
     ''' <summary>Waits for a window named name and returns its id, or Nothing after timeoutMs.</summary>
-    Public Function WaitWindow(name As String, Optional timeoutMs As Integer = 30000) As String
+    Public Function WaitWindow(name As String, Optional timeoutMs As Integer = 30000, Optional sameClientAs As String = Nothing) As String
         Dim watch = Stopwatch.StartNew()
         Do
-            Dim found = FindWindows(name)
+            Dim found = FindWindows(name, sameClientAs)
             If found.Count > 0 Then Return found(0)
             Threading.Thread.Sleep(300)
         Loop While watch.ElapsedMilliseconds < timeoutMs
@@ -39,8 +44,8 @@ Public Module Xdo
     End Sub
 
     ''' <summary>Waits for a window captioned name (a button) and clicks it; False when none came.</summary>
-    Public Function ClickWhenShown(name As String, Optional timeoutMs As Integer = 30000) As Boolean
-        Dim id = WaitWindow(name, timeoutMs)
+    Public Function ClickWhenShown(name As String, Optional timeoutMs As Integer = 30000, Optional sameClientAs As String = Nothing) As Boolean
+        Dim id = WaitWindow(name, timeoutMs, sameClientAs)
         If id Is Nothing Then Return False
         Click(id)
         Return True

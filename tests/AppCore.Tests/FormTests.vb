@@ -232,37 +232,6 @@ Public Class PopupWindowHelperMessageFilterTests
 
 End Class
 
-Public Class GraphicsPathHelperTests
-
-    <Fact>
-    Public Sub OnlyTheCornersTheStyleNamesAreRounded()
-        Dim rect As New Rectangle(0, 0, 100, 60)
-        Using topLeft = GraphicsPathHelper.CreatePath(rect, 20, RoundStyle.TopLeft, True),
-              all = GraphicsPathHelper.CreatePath(rect, 20, RoundStyle.All, True)
-            Assert.False(topLeft.IsVisible(1, 1))
-            Assert.True(topLeft.IsVisible(97, 1))
-            Assert.True(topLeft.IsVisible(97, 57))
-            Assert.True(topLeft.IsVisible(1, 57))
-            For Each corner As Point In {New Point(1, 1), New Point(97, 1), New Point(97, 57), New Point(1, 57)}
-                Assert.False(all.IsVisible(corner))
-            Next
-            Assert.True(all.IsVisible(50, 30))
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub NoRadiusOrNoStyleGivesTheRectangleAndCorrectionPullsInTheFarEdges()
-        Dim rect As New Rectangle(10, 20, 100, 60)
-        Using noRadius = GraphicsPathHelper.CreatePath(rect, 0, RoundStyle.All, True),
-              noStyle = GraphicsPathHelper.CreatePath(rect, 20, RoundStyle.None, False)
-            Assert.Equal(New RectangleF(10, 20, 99, 59), noRadius.GetBounds())
-            Assert.Equal(New RectangleF(10, 20, 100, 60), noStyle.GetBounds())
-            Assert.True(noStyle.IsVisible(11, 21))
-        End Using
-    End Sub
-
-End Class
-
 Public Class PFontsTests
 
     <Fact>

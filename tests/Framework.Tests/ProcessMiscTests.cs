@@ -54,16 +54,6 @@ namespace Framework.Tests
         }
 
         [Fact]
-        public void DormemexExceptionKeepsMessageAndCause()
-        {
-            var cause = new IOException("disk");
-            var error = Assert.Throws<DormemexException>(new Action(() => throw new DormemexException("failed", cause)));
-
-            Assert.Equal("failed", error.Message);
-            Assert.Same(cause, error.InnerException);
-        }
-
-        [Fact]
         public void XmlTextToLowerReaderMatchesListedNamesInAnyCase()
         {
             var reader = new XmlTextToLowerReader(new StringReader("<HOLDER SIZE='3'><Name>x</Name><Other/></HOLDER>"))

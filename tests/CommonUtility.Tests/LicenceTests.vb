@@ -13,6 +13,8 @@ Imports UpdateServer
 Public Class LicenceTests
     Implements IDisposable
 
+    Private ReadOnly folders As New ConfigFolders()
+
     Public Sub New()
         AppInfo.Init(Companys.enumDomainsID.ixvitro, Products.AppNameEnum.VideoConverterUltimate, "en")
         AppInfo.LicenseSaveLocation = enumLicenseLocation.locationRegistry
@@ -21,6 +23,7 @@ Public Class LicenceTests
     Public Sub Dispose() Implements IDisposable.Dispose
         AppInfo.LicenseSaveLocation = enumLicenseLocation.locationFileForCurrentUser
         Registry.CurrentUser.DeleteSubKeyTree("Software\" & AppInfo.ProductName, False)
+        folders.Remove()
     End Sub
 
     <Fact>

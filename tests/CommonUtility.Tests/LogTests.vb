@@ -19,10 +19,15 @@ Public Class LogTests
         Assert.Contains(vbTab & "INFO" & vbTab & "[LogTests->LogsWriteTheirEntriesToTheirFiles] note ;", text)
         Assert.Contains(vbTab & "WARN" & vbTab & "[Cls->Fn] given ;", text)
 
-        Logger.i("hello")
-        Dim last As String = IO.File.ReadAllText(Config.CommUtilitiesLogFile).Split(";"c).Last(Function(entry) entry.Contains("I - "))
-        Dim encrypted As String = last.Substring(last.IndexOf("I - ") + 4).Trim()
-        Assert.Equal("[LogTests][LogsWriteTheirEntriesToTheirFiles] hello", Utils.DecryptString(encrypted, ""))
+        Dim folders As New ConfigFolders()
+        Try
+            Logger.i("hello")
+            Dim last As String = IO.File.ReadAllText(Config.CommUtilitiesLogFile).Split(";"c).Last(Function(entry) entry.Contains("I - "))
+            Dim encrypted As String = last.Substring(last.IndexOf("I - ") + 4).Trim()
+            Assert.Equal("[LogTests][LogsWriteTheirEntriesToTheirFiles] hello", Utils.DecryptString(encrypted, ""))
+        Finally
+            folders.Remove()
+        End Try
 
         Dim listeners As Integer = Trace.Listeners.Count
         Dim traceFile As String = Path.Combine(root, "trace.log")

@@ -10,8 +10,10 @@ Public Class SettingsTests
 
     Private ReadOnly appName As String = "CommonUtilityTests-" & Guid.NewGuid().ToString("N")
     Private ReadOnly created As New List(Of String) From {"Software\" & appName}
+    Private ReadOnly folders As New ConfigFolders()
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        folders.Remove()
         For Each key In created
             Registry.CurrentUser.DeleteSubKeyTree(key, False)
         Next

@@ -236,7 +236,7 @@ Partial Public Class Utils
     End Function
 
     ''' <summary>
-    ''' The top-left point that centres a box of the given size in the rectangle.
+    ''' 使给定大小的框在矩形中居中的左上角坐标
     ''' </summary>
     Public Shared Function GetCenterLocationInRectangle(ByVal size As Size, ByVal rect As Rectangle) As Point
         Return New Point(rect.X + (rect.Width - size.Width) \ 2, rect.Y + (rect.Height - size.Height) \ 2)

@@ -9,7 +9,7 @@ runner=~/.nuget/packages/xunit.runner.console/2.9.3/tools/net452/xunit.console.e
 dlls=$(ls tests/*/bin/Debug/net48/*.Tests.dll 2>/dev/null)
 [ -n "$dlls" ] || { echo "no test assembly built"; exit 1; }
 rm -rf tests/results; mkdir -p tests/results
-timeout -k 10 1200 xvfb-run -a -s "-screen 0 1280x1024x24" mono "$runner" $dlls -parallel none -noshadow -xml tests/results/all.xml
+timeout -k 10 1200 xvfb-run -a -s "-screen 0 1280x1024x24 -noreset" mono "$runner" $dlls -parallel none -noshadow -xml tests/results/all.xml
 python3 - <<'PY'
 import sys, xml.etree.ElementTree as ET
 try:

@@ -6,7 +6,7 @@
 # DISPLAY you press 更新 (Update) yourself; without one the script runs under xvfb-run and presses it.
 set -eu
 if [ -z "${DISPLAY:-}" ]; then
-  exec xvfb-run -a -s "-screen 0 1280x1024x24" bash "$0" "$@" --press
+  exec xvfb-run -a -s "-screen 0 1280x1024x24 -noreset" bash "$0" "$@" --press
 fi
 src=$(cd "$1" && pwd)
 port=18080; [ "${2:-}" != "" ] && [ "$2" != "--press" ] && port=$2
@@ -24,7 +24,7 @@ mono stubs/UpdateServer/bin/Debug/net48/UpdateServer.exe "$work/served" "$port" 
 server=$!
 trap 'kill $server 2> /dev/null' EXIT
 sleep 1
-mono 002_AutoUpdate/src/bin/Debug/net48/Updater.exe "[string 3754]=http://127.0.0.1:$port/package.7z" \
+mono 002_AutoUpdate/src/bin/Debug/net48/AutoUpdate.exe "[string 3754]=http://127.0.0.1:$port/package.7z" \
   "[string 3780]=2.0" "[string 3906]=1.0" "[string 3880]=Sample" "[string 3924]=False" \
   "[string 3814]=$work/app/SampleApp.exe" "[string 4006]=$work/7z" "[string 4046]=$(date +%F)" &
 updater=$!

@@ -320,6 +320,7 @@ Partial Public Class FrmUpdatePlus
 
                 Catch ex As Exception
                     Logger.Instance.[Error](ex)
+                    If mStream IsNot Nothing Then mStream.Close()
                     If ex.GetType().ToString() = "System.Net.WebException" AndAlso CType(ex, WebException).Status = WebExceptionStatus.ProtocolError Then
                         Try
 

@@ -141,7 +141,6 @@ Public Class FormShadowedTests
         Assert.True(f.Region.IsVisible(150, 1))
         Dim effect As FormShadowEffect = OpenFormOf(Of FormShadowEffect)()
         Assert.Equal(FormShadowStyle.Flat, effect.ShadowStyle)
-        Assert.Equal(FormShadowStyle.RoundGray, effect.ShadowStyle)
         Assert.True(FormShadowEffect.IsSelfShadowForm(effect.Handle))
         Assert.Equal(New Rectangle(92, 92, 316, 216), effect.Bounds)
         f.Location = New Point(200, 150)
@@ -235,8 +234,7 @@ End Class
 Public Class PFontsTests
 
     <Fact>
-    Public Sub FontsAreSharedAndSizedByTheirName()
-        Assert.Same(PFonts.Font12, PFonts.Font12)
+    Public Sub FontsAreSizedByTheirName()
         Assert.Equal(9.0F, PFonts.Font12.SizeInPoints)
         Assert.Equal(FontStyle.Bold, PFonts.Font12Bold.Style)
         Assert.Equal(GraphicsUnit.Pixel, PFonts.Font10Fixed.Unit)

@@ -2,7 +2,7 @@ Imports AutoUpdate
 Imports UpdateServer
 
 ''' <summary>
-''' The public helpers of Updater.exe: Lang, AutoUpdate, Utils, FileHelper, NetHelper, StringHelper,
+''' The public helpers of AutoUpdate.exe: Lang, AutoUpdate, Utils, FileHelper, NetHelper, StringHelper,
 ''' the image and string extensions and Logger; downloads come from a FolderServer on 127.0.0.1.
 ''' </summary>
 Public Class HelperTests

@@ -2,7 +2,7 @@ Imports AutoUpdate
 Imports UpdateServer
 
 ''' <summary>
-''' Runs Updater.exe as its own process, as a user does, against a FolderServer on 127.0.0.1, with
+''' Runs AutoUpdate.exe as its own process, as a user does, against a FolderServer on 127.0.0.1, with
 ''' a sample application and a copy of 7z in a folder of the test's own. TMPDIR points the
 ''' updater's temp folder there too.
 ''' </summary>
@@ -47,10 +47,10 @@ Public Class UpdaterTests
         Return File.ReadAllBytes(Path.Combine(served, name))
     End Function
 
-    ''' <summary>Starts Updater.exe with key=value arguments; Nothing starts it with none.</summary>
+    ''' <summary>Starts AutoUpdate.exe with key=value arguments; Nothing starts it with none.</summary>
     Private Sub StartUpdater(args As Dictionary(Of Integer, String))
         Dim line = If(args Is Nothing, "", String.Join(" ", args.Select(Function(kv) String.Format("""[string {0}]={1}""", kv.Key, kv.Value))))
-        Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Updater.exe") & """ " & line) With {
+        Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AutoUpdate.exe") & """ " & line) With {
             .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
         psi.EnvironmentVariables("TMPDIR") = temp
         updater = Process.Start(psi)
@@ -124,6 +124,54 @@ Public Class UpdaterTests
     End Sub
 
     <Fact>
+    Public Sub RetriesAfterTheFirstConnectionIsDropped()
+        Dim package = MakePackage("pkg.7z", "newfile.txt", "retried")
+        ' A server of the test's own: once dropNext is set it resets the next connection; it answers each other request.
+        Dim front As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        front.Start()
+        Dim dropNext = False, dropped = 0
+        Dim serve As New Threading.Thread(Sub()
+                                              Try
+                                                  Do
+                                                      Using client = front.AcceptTcpClient()
+                                                          Dim stream = client.GetStream()
+                                                          Dim reader As New StreamReader(stream)
+                                                          Dim isGet = reader.ReadLine().StartsWith("GET")
+                                                          While reader.ReadLine() <> ""
+                                                          End While
+                                                          If dropNext Then
+                                                              dropNext = False
+                                                              dropped += 1
+                                                              client.LingerState = New Net.Sockets.LingerOption(True, 0)
+                                                              Continue Do
+                                                          End If
+                                                          Dim head = Text.Encoding.ASCII.GetBytes("HTTP/1.1 200 OK" & vbCrLf & "Content-Length: " & package.Length & vbCrLf & "Connection: close" & vbCrLf & vbCrLf)
+                                                          stream.Write(head, 0, head.Length)
+                                                          If isGet Then stream.Write(package, 0, package.Length)
+                                                      End Using
+                                                  Loop
+                                              Catch
+                                              End Try
+                                          End Sub) With {.IsBackground = True}
+        serve.Start()
+        Try
+            Dim args = UpdateArgs("pkg.7z")
+            args(3754) = String.Format("http://127.0.0.1:{0}/pkg.7z", CType(front.LocalEndpoint, Net.IPEndPoint).Port)
+            StartUpdater(args)
+            ' The window has read the file's size by now: the next connection is the download's.
+            Assert.NotNull(Xdo.WaitWindow("发现新版本: 2.0"))
+            dropNext = True
+            PressUpdate()
+
+            Assert.True(updater.WaitForExit(30000))
+            Assert.Equal("retried", File.ReadAllText(Path.Combine(app, "newfile.txt")))
+            Assert.Equal(1, dropped)
+        Finally
+            front.Stop()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AMissingPackageEndsInTheErrorBox()
         StartUpdater(UpdateArgs("missing.7z"))
         PressUpdate()
@@ -178,7 +226,7 @@ Public Class UpdaterTests
     Public Sub ProcessCMDAppliesKeysAndSkipsTokensWithTwoEquals()
         Assert.False(Utils.ProcessCMD(New String() {}))
         UpdateInfo.ProductName = "before"
-        Assert.True(Utils.ProcessCMD({"Updater.exe", "[string 3754]=http://127.0.0.1/p.7z", " [string 3780] = 2.0 ", "[string 3924]=TRUE", "[string 3880]=a=b"}))
+        Assert.True(Utils.ProcessCMD({"AutoUpdate.exe", "[string 3754]=http://127.0.0.1/p.7z", " [string 3780] = 2.0 ", "[string 3924]=TRUE", "[string 3880]=a=b"}))
         Assert.Equal("http://127.0.0.1/p.7z", UpdateInfo.DownloadURL)
         Assert.Equal("2.0", UpdateInfo.DownloadVersion)
         Assert.True(UpdateInfo.FullUpdate)

@@ -82,6 +82,9 @@ Public Class WindowTests
         Dim states As New List(Of String)
         AddHandler form.Controls.Find("lbState", True)(0).TextChanged, Sub(s, e) states.Add(CType(s, Windows.Forms.Control).Text)
         Dim progress = CType(form.Controls.Find("pbDownFile", True)(0), Windows.Forms.ProgressBar)
+        ' The program's own file stands beside the caller, as it does beside a program that references it.
+        Dim beside = Path.Combine(Windows.Forms.Application.StartupPath, "AutoUpdate.exe")
+        File.Copy(GetType(FrmUpdate).Assembly.Location, beside, True)
         Try
             Assert.True(RunWindow(form, Sub(f)
                                             Assert.Equal("Update new ...2.0", WaitText(f, "lbState"))
@@ -92,6 +95,7 @@ Public Class WindowTests
             Assert.Equal(100, progress.Value)
         Finally
             File.Delete(target)
+            File.Delete(beside)
         End Try
     End Sub
 

@@ -4,7 +4,7 @@ Imports UpdateServer
 ''' <summary>
 ''' Runs AutoUpdate.CheckUpdateNew against the update XML served from 127.0.0.1. The check looks for
 ''' the updater beside the running program, here the test runner, so the found case copies
-''' Updater.exe there under the name the check starts, and removes it and kills the process after.
+''' AutoUpdate.exe there under the name the check starts, and removes it and kills the process after.
 ''' </summary>
 Public Class UpdateCheckTests
     Implements IDisposable
@@ -75,7 +75,7 @@ Public Class UpdateCheckTests
 
     <Fact>
     Public Sub CheckUpdateNewStartsTheUpdaterWhenTheServerHasANewerVersion()
-        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Updater.exe"), updaterPath, True)
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AutoUpdate.exe"), updaterPath, True)
         Serve("5.3.0")
 
         AutoUpdate.CheckUpdateNew()

@@ -44,6 +44,8 @@ Public Module Fonts
                                         SetFonts()
                                       End If
                                     End Sub
+    ' So does a change of language.
+    AddHandler LangHelper.LanguageChanged, AddressOf SetFonts
   End Sub
 
   Private _currentLocale As String

@@ -110,15 +110,17 @@ Public Class LanguageTests
     End Sub
 
     <Fact>
-    Public Sub FontsFollowTheLanguageName()
-        Dim before As String = LangHelper.lang
-        LangHelper.lang = "Arabic"
+    Public Sub FontsFollowALanguageChangeAfterTheirFirstUse()
         Try
+            ChangeTo("French")
+            Assert.Equal("Microsoft Sans Serif", Fonts.Font12.OriginalFontName)
+            ChangeTo("Arabic")
             Assert.Equal("Calibri", Fonts.Font12.OriginalFontName)
             Assert.Equal(9.0F, Fonts.Font12.SizeInPoints)
             Assert.Equal(GraphicsUnit.Pixel, Fonts.FixedFont12.Unit)
+            ChangeTo("English")
         Finally
-            LangHelper.lang = before
+            Reset()
         End Try
     End Sub
 

@@ -14,6 +14,12 @@ Public Class SystemTests
     End Sub
 
     <Fact>
+    Public Sub TheMACAddressAndBIOSSerialAreEmptyWhereWMIFails()
+        Assert.Equal("", LicenseMgr.OperatingRegister.GetMACAddress())
+        Assert.Equal("", LicenseMgr.OperatingRegister.GetBIOS())
+    End Sub
+
+    <Fact>
     Public Sub HotkeyStringsSplitIntoModifiersAndTheKeyAfterTheLastPlus()
         Assert.Equal(Keys.Control Or Keys.Alt, HotkeyHelper.GetHotkeyModifiersFromString("Control+Alt+F5"))
         Assert.Equal(Keys.LWin Or Keys.Shift, HotkeyHelper.GetHotkeyModifiersFromString("windows+SHIFT+A"))

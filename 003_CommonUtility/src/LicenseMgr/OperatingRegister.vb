@@ -24,10 +24,35 @@ Namespace LicenseMgr
             End Try
         End Function
 
+        ''' <summary>
+        ''' 获取网卡MAC地址
+        ''' </summary>
         Public Shared Function GetMACAddress() As String
+            Try
+                Dim searcher As New Management.ManagementObjectSearcher("SELECT * FROM Win32_NetworkAdapterConfiguration WHERE IPEnabled = TRUE")
+                For Each mo As Management.ManagementObject In searcher.Get()
+                    ' Only the first IP-enabled adapter is read.
+                    Return mo("MACAddress").ToString().Trim()
+                Next
+                Return ""
+            Catch
+                Return ""
+            End Try
         End Function
 
+        ''' <summary>
+        ''' 获取BIOS序列号
+        ''' </summary>
         Public Shared Function GetBIOS() As String
+            Try
+                Dim searcher As New Management.ManagementObjectSearcher("SELECT * FROM Win32_BIOS")
+                For Each mo As Management.ManagementObject In searcher.Get()
+                    Return mo("SerialNumber").ToString().Trim()
+                Next
+                Return ""
+            Catch
+                Return ""
+            End Try
         End Function
 
         ''' <summary>

@@ -251,6 +251,23 @@ namespace Framework.Tests
             }
         }
 
+        [Fact]
+        public void CueBannersAndBalloonTipsGoToUser32WithTheControlsHandle()
+        {
+            // SendMessage (and FindWindowEx for the combo box's edit child) are user32's, missing here
+            // (DllNotFound or EntryPointNotFound): each call reaches them once the handle is made.
+            using (var combo = new ComboBox())
+            using (var text = new TextBox())
+            {
+                Assert.ThrowsAny<TypeLoadException>(() => combo.SetCueBanner("cue"));
+                Assert.True(combo.IsHandleCreated);
+                Assert.ThrowsAny<TypeLoadException>(() => combo.ShowBalloonTip("text", "title", ToolTipIcon.Info));
+                Assert.ThrowsAny<TypeLoadException>(() => text.SetCueBanner("cue"));
+                Assert.ThrowsAny<TypeLoadException>(() => text.ShowBalloonTip("text", "title", ToolTipIcon.Warning));
+                Assert.True(text.IsHandleCreated);
+            }
+        }
+
         private class CountingContext : SynchronizationContext
         {
             public int Sends;

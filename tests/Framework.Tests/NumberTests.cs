@@ -38,6 +38,7 @@ namespace Framework.Tests
             Assert.Equal(new PointF(96f, 96f), GraphicsUnit.Inch.UnitToPixelFactors());
             Assert.Equal(new PointF(96f / 72f, 96f / 72f), GraphicsUnit.Point.UnitToPixelFactors());
             Assert.Equal(new PointF(96f / 300f, 96f / 300f), GraphicsUnit.Document.UnitToPixelFactors());
+            Assert.Equal(new PointF(96f / 25.4f, 96f / 25.4f), GraphicsUnit.Millimeter.UnitToPixelFactors());
             Assert.Equal(new PointF(1, 1), GraphicsUnit.Pixel.UnitToPixelFactors());
             Assert.Equal(PointF.Empty, GraphicsUnit.World.UnitToPixelFactors());
         }

@@ -80,6 +80,7 @@ namespace Framework.Tests
             Assert.Equal("P:item", reader.Name);
             Assert.Equal("item", reader.LocalName);
             Assert.Equal("2", reader["VALUE", string.Empty]);
+            Assert.Equal("2", reader["VALUE"]);
             Assert.True(reader.MoveToAttribute("Value", string.Empty));
             Assert.Equal("2", reader.Value);
             reader.MoveToElement();

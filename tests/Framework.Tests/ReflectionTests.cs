@@ -1,5 +1,7 @@
 using System;
 using System.Collections.Generic;
+using System.Diagnostics;
+using System.IO;
 using System.Reflection;
 using Framework.Extension;
 using Framework.FastReflection;
@@ -108,6 +110,28 @@ namespace Framework.Tests
             Assert.Single(sample.Items);
             Assert.Null(((Sample)null).DeepClone());
             Assert.Throws<ArgumentException>(() => new ReflectionTests().DeepClone());
+        }
+
+        [Fact]
+        public void FailuresAreTracedAsErrorsAndWarnings()
+        {
+            var log = new StringWriter();
+            var listener = new TextWriterTraceListener(log);
+            Trace.Listeners.Add(listener);
+            try
+            {
+                // object is serializable as a declared type; the test class it holds is not.
+                Assert.ThrowsAny<Exception>(() => ((object)new ReflectionTests()).DeepClone());
+                Assert.Null("Missing".InvokeMethod(new Sample()));
+                listener.Flush();
+            }
+            finally
+            {
+                Trace.Listeners.Remove(listener);
+            }
+
+            Assert.Contains("Error: 0 : Deep clone failed: Framework.Tests.ReflectionTests", log.ToString());
+            Assert.Contains("Warning: 0 : System.MissingMethodException", log.ToString());
         }
 
         [Fact]

@@ -1,4 +1,5 @@
 #nullable enable
+using System;
 using System.Collections.Concurrent;
 using System.Drawing;
 using System.Reflection;
@@ -36,6 +37,8 @@ namespace Framework.Extension {
 
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static void SetCueBanner(this ComboBox control, string? cue = null, bool showFocused = false) {
+            // CB_SETCUEBANNER takes no focus flag: its wParam must be zero.
+            NativeMethod.NativeMethods.SendMessage(new HandleRef(control, control.Handle), NativeMethod.NativeMethods.WindowMessages.CB_SETCUEBANNER, false, cue ?? string.Empty);
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
@@ -47,10 +50,20 @@ namespace Framework.Extension {
 
         [MethodImpl(MethodImplOptions.NoInlining)]
         private static void SendBalloonTip(this HandleRef handle, string? text = null, string? title = null, ToolTipIcon icon = ToolTipIcon.None) {
+            // ToolTipIcon's None, Info, Warning and Error are the TTI_ values 0 to 3.
+            var tip = new NativeMethod.NativeMethods.EDITBALLOONTIP {
+                cbStruct = Marshal.SizeOf(typeof(NativeMethod.NativeMethods.EDITBALLOONTIP)),
+                pszTitle = title ?? string.Empty,
+                pszText = text ?? string.Empty,
+                ttiIcon = (int)icon
+            };
+            NativeMethod.NativeMethods.SendMessage(handle, NativeMethod.NativeMethods.WindowMessages.EM_SHOWBALLOONTIP, IntPtr.Zero, ref tip);
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static void ShowBalloonTip(this ComboBox control, string? text = null, string? title = null, ToolTipIcon icon = ToolTipIcon.None) {
+            // The tip goes to the combo box's edit child window.
+            SendBalloonTip(new HandleRef(control, NativeMethod.NativeMethods.FindWindowEx(control.Handle, IntPtr.Zero, "Edit", null)), text, title, icon);
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]

@@ -89,7 +89,7 @@ namespace Framework.Extension
                 case GraphicsUnit.Inch:
                     return new PointF(96f, 96f);
                 case GraphicsUnit.Millimeter:
-                    return new PointF(0, 1);
+                    return new PointF(96f / 25.4f, 96f / 25.4f);
                 case GraphicsUnit.Pixel:
                     return new PointF(1, 1);
                 case GraphicsUnit.Point:

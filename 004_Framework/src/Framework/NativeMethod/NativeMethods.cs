@@ -28,7 +28,9 @@ namespace Framework.NativeMethod
         public enum WindowMessages : uint
         {
             WM_SETREDRAW = 0x000B,
-            EM_SETCUEBANNER = 0x1501
+            EM_SETCUEBANNER = 0x1501,
+            EM_SHOWBALLOONTIP = 0x1503,
+            CB_SETCUEBANNER = 0x1703
         }
 
         [Flags]
@@ -106,6 +108,15 @@ namespace Framework.NativeMethod
             }
         }
 
+        [StructLayout(LayoutKind.Sequential, CharSet = CharSet.Unicode)]
+        public struct EDITBALLOONTIP
+        {
+            public int cbStruct;
+            public string pszTitle;
+            public string pszText;
+            public int ttiIcon;
+        }
+
         [StructLayout(LayoutKind.Sequential, Pack = 1)]
         public struct BlendFunction
         {
@@ -145,6 +156,12 @@ namespace Framework.NativeMethod
 
         [DllImport("user32.dll", CharSet = CharSet.Unicode)]
         public static extern IntPtr SendMessage(HandleRef hWnd, WindowMessages msg, bool wParam, string lParam);
+
+        [DllImport("user32.dll", CharSet = CharSet.Unicode)]
+        public static extern IntPtr SendMessage(HandleRef hWnd, WindowMessages msg, IntPtr wParam, ref EDITBALLOONTIP lParam);
+
+        [DllImport("user32.dll", CharSet = CharSet.Unicode)]
+        public static extern IntPtr FindWindowEx(IntPtr hwndParent, IntPtr hwndChildAfter, string lpszClass, string lpszWindow);
 
         [DllImport("user32.dll")]
         public static extern bool RedrawWindow(HandleRef hWnd, IntPtr lprcUpdate, HandleRef hrgnUpdate, RedrawWindows flags);

@@ -46,7 +46,7 @@ namespace Framework.SystemEx
             {
                 // Goes through the two-argument indexer so the same name mapping applies, with no
                 // namespace.
-                return base[name, String.Empty];
+                return this[name, String.Empty];
             }
         }
 

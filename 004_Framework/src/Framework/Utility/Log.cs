@@ -1,3 +1,5 @@
+using System.Diagnostics;
+
 namespace Framework.Utility
 {
     public sealed class Log
@@ -7,10 +9,12 @@ namespace Framework.Utility
         /// </summary>
         public static void E(params object[] objects)
         {
+            Trace.TraceError(string.Join(" ", objects));
         }
 
         public static void W(params object[] objects)
         {
+            Trace.TraceWarning(string.Join(" ", objects));
         }
 
         public Log()

@@ -110,6 +110,12 @@ namespace Framework.Tests
             var moved = Path.Combine(dir, "moved");
 
             DirectoryExt.Copy(source, copy);
+            // The target a.txt held open without sharing fails its copy, so the source stays.
+            using (new FileStream(Path.Combine(copy, "a.txt"), FileMode.Open, FileAccess.Read, FileShare.None))
+            {
+                DirectoryExt.Move(source, copy);
+            }
+            Assert.Equal("a", File.ReadAllText(Path.Combine(source, "a.txt")));
             DirectoryExt.Move(source, moved);
             DirectoryExt.Move(Path.Combine(dir, "missing"), moved);
 

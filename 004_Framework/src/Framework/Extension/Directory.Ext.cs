@@ -14,10 +14,10 @@ namespace Framework.Extension {
         /// </summary>
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static void Move(string strSrcDir, string strDestDir) {
-            // Copy logs rather than throws, so the source tree is deleted once the copy returns,
-            // whatever the copy's outcome. A missing source does nothing.
-            if (Directory.Exists(strSrcDir)) {
-                Copy(strSrcDir, strDestDir);
+            // Copy logs rather than throws, so its result tells whether every file was copied; the
+            // source tree is deleted only then, and kept after a failed copy. A missing source does
+            // nothing.
+            if (Directory.Exists(strSrcDir) && Copy(strSrcDir, strDestDir)) {
                 try {
                     Directory.Delete(strSrcDir, true);
                 }
@@ -31,22 +31,24 @@ namespace Framework.Extension {
         /// <para>quickly copies the source directory to the target directory. Exceptions are ignored.</para>
         /// </summary>
         [MethodImpl(MethodImplOptions.NoInlining)]
-        public static void Copy(string strSrcDir, string strDestDir) {
+        public static bool Copy(string strSrcDir, string strDestDir) {
             // Catches what the recursive overload lets escape, such as an error while listing
-            // subdirectories.
+            // subdirectories. Returns whether the whole tree was copied.
             try {
-                Copy(new DirectoryInfo(strSrcDir), new DirectoryInfo(strDestDir));
+                return Copy(new DirectoryInfo(strSrcDir), new DirectoryInfo(strDestDir));
             }
             catch (Exception ex) {
                 Log.W(ex);
+                return false;
             }
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
-        public static void Copy(this DirectoryInfo diSrcDir, DirectoryInfo diDestDir) {
+        public static bool Copy(this DirectoryInfo diSrcDir, DirectoryInfo diDestDir) {
+            var copied = true;
             try {
                 // A missing source returns here, before the subdirectory step runs.
-                if (!diSrcDir.Exists) return;
+                if (!diSrcDir.Exists) return false;
                 if (!diDestDir.Exists) diDestDir.Create();
                 // Files already in the destination are overwritten.
                 diSrcDir.GetFiles().ForEach(info
@@ -54,12 +56,15 @@ namespace Framework.Extension {
             }
             catch (Exception ex) {
                 Log.W(ex);
+                copied = false;
             }
 
             // This step sits outside the try, so subdirectories are still copied after a logged
-            // failure in the file step. Each nested call has its own try.
+            // failure in the file step. Each nested call has its own try; a failure in any of them
+            // makes the result false.
             diSrcDir.GetDirectories().ForEach(info
-                => Copy(info, new DirectoryInfo(Path.Combine(diDestDir.FullName, info.Name))));
+                => copied &= Copy(info, new DirectoryInfo(Path.Combine(diDestDir.FullName, info.Name))));
+            return copied;
         }
     }
 }

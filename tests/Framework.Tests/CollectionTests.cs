@@ -99,6 +99,8 @@ namespace Framework.Tests
             Assert.Equal(5, "5".CastTo(0));
             Assert.Equal((int?)5, "5".ConvertTo<int?>());
             Assert.Null(((IConvertible)null).ConvertTo<int?>());
+            Assert.Equal(DayOfWeek.Monday, 1.CastTo(DayOfWeek.Sunday));
+            Assert.Equal((DayOfWeek?)DayOfWeek.Friday, "Friday".ConvertTo<DayOfWeek?>());
             Assert.Throws<InvalidCastException>(() => "5".ConvertTo<List<int>>());
             Assert.Throws<InvalidCastException>(() => new object().CastTo(""));
             Assert.Equal(new[] { "x" }, new object[] { "x" }.CastEachTo(""));

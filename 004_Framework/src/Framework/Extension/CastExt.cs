@@ -92,20 +92,30 @@ namespace Framework.Extension
             
             if (!typeof(T).IsGenericType)
             {
-                return (T)Convert.ChangeType(convertibleValue, typeof(T));
+                return (T)ChangeType(convertibleValue, typeof(T));
             } else
             {
                 // ChangeType cannot target Nullable<>, so convert to its underlying type. For
                 // example, "5" becomes a boxed int 5, which unboxes into int? as 5.
                 if (typeof(T).GetGenericTypeDefinition() == typeof(Nullable<>))
                 {
-                    return (T)Convert.ChangeType(convertibleValue, Nullable.GetUnderlyingType(typeof(T)));
+                    return (T)ChangeType(convertibleValue, Nullable.GetUnderlyingType(typeof(T)));
                 } else
                 {
                     // Any other generic type, such as List<int>, is rejected.
                     throw new InvalidCastException(String.Format("Could not convert from {0} to {1}.", convertibleValue.GetType().FullName, typeof(T).FullName));
                 }
             }
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private static object ChangeType(IConvertible convertibleValue, Type type)
+        {
+            // Convert.ChangeType cannot make an enum, so a string is parsed as a name or a number
+            // and an integral value is taken as the enum's value.
+            if (!type.IsEnum)
+                return Convert.ChangeType(convertibleValue, type);
+            return convertibleValue is String ? Enum.Parse(type, (String)convertibleValue) : Enum.ToObject(type, convertibleValue);
         }
     }
 }

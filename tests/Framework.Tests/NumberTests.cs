@@ -84,6 +84,9 @@ namespace Framework.Tests
             Assert.Equal(-1, ((IntPtr)(-65536)).SignedHiWord());
             Assert.Equal(2, ((IntPtr)0x00020001).HiWord());
             Assert.Equal(1, ((IntPtr)0x00020001).LoWord());
+            // A packed value of 0x80000000 or more, as a 64-bit process holds it.
+            var packed = (IntPtr)0xFFFE8001L;
+            Assert.Equal(new[] { 0xFFFE, -2, 0x8001, -32767 }, new[] { packed.HiWord(), packed.SignedHiWord(), packed.LoWord(), packed.SignedLoWord() });
             Assert.Equal(int.MinValue, 0x180000000L.LoDWord());
             Assert.Equal(-1, ((IntPtr)0xFFFFFFFFL).LoDWord());
             Assert.Equal(1, MathExt.IntLength(0));

@@ -223,10 +223,10 @@ namespace Framework.Extension
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static int HiWord(this IntPtr n)
         {
-            checked
+            unchecked
             {
-                // The checked cast throws OverflowException when the pointer value lies outside
-                // the Int32 range, which can only happen in a 64-bit process.
+                // The unchecked cast keeps the low 32 bits, so in a 64-bit process a value of
+                // 0x80000000 or more gives its words as in a 32-bit one.
                 return HiWord((int)(long)n);
             }
         }
@@ -239,10 +239,9 @@ namespace Framework.Extension
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static int LoWord(this IntPtr n)
         {
-            checked
+            unchecked
             {
-                // Same Int32 range rule as HiWord: a larger pointer value throws
-                // OverflowException.
+                // Same low 32 bits as HiWord.
                 return LoWord((int)(long)n);
             }
         }
@@ -281,9 +280,9 @@ namespace Framework.Extension
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static int SignedHiWord(this IntPtr n)
         {
-            checked
+            unchecked
             {
-                // Same Int32 range rule as HiWord.
+                // Same low 32 bits as HiWord.
                 return SignedHiWord((int)(long)n);
             }
         }
@@ -297,9 +296,9 @@ namespace Framework.Extension
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static int SignedLoWord(this IntPtr n)
         {
-            checked
+            unchecked
             {
-                // Same Int32 range rule as HiWord.
+                // Same low 32 bits as HiWord.
                 return SignedLoWord((int)(long)n);
             }
         }

@@ -119,6 +119,7 @@ namespace Framework.Tests
         {
             // The part separators are hidden strings; 'g' is one of the placeholder's characters.
             Assert.Equal("[string 6776]/[string 6776]/B/C/D", "AgBgCgD".RelativeTo("agxgy", "/"));
+            Assert.Equal("[string 6776]/[string 6776]/B/C", "AgBgC".RelativeTo("agxgc", "/"));
             Assert.Equal("CgD", "CgD".RelativeTo(""));
         }
 

@@ -213,11 +213,14 @@ namespace Framework.Extension
             }
             var srcParts = strSrc.Split(GetResourceString(6768).ToCharArray(), StringSplitOptions.RemoveEmptyEntries);
             var destParts = strDest.Split(GetResourceString(6768).ToCharArray(), StringSplitOptions.RemoveEmptyEntries);
-            // Parts are compared by position, ignoring case, and every matching pair is removed.
+            // Parts are compared by position, ignoring case, and the matching pairs are removed up
+            // to the first part that differs.
             for (int index = 0; index < Math.Min(srcParts.Length, destParts.Length); index++) {
                 if (string.Equals(srcParts[index], destParts[index], StringComparison.OrdinalIgnoreCase)) {
                     srcParts[index] = null;
                     destParts[index] = null;
+                } else {
+                    break;
                 }
             }
             string partSeparator = GetResourceString(6724);

@@ -37,12 +37,12 @@ namespace Framework.Tests
         }
 
         [Fact]
-        public void ToMemoryStreamCopiesFromThePositionAndRestoresIt()
+        public void ToMemoryStreamCopiesTheWholeStreamAndRestoresThePosition()
         {
             var stream = new MemoryStream(new byte[] { 1, 2, 3, 4 }) { Position = 1 };
             var copy = stream.ToMemoryStream();
 
-            Assert.Equal(new byte[] { 2, 3, 4 }, copy.ToArray());
+            Assert.Equal(new byte[] { 1, 2, 3, 4 }, copy.ToArray());
             Assert.Equal(0, copy.Position);
             Assert.Equal(1, stream.Position);
             stream.Dispose();

@@ -26,7 +26,7 @@ namespace Framework.Extension
             if (stream.CanSeek)
             {
                 oldPos = stream.Position;
-                stream.Seek(0, System.IO.SeekOrigin.Current);
+                stream.Seek(0, System.IO.SeekOrigin.Begin);
             }
 
             const int BufferSize = 16384; //1024 * 16
@@ -36,7 +36,7 @@ namespace Framework.Extension
             MemoryStream ms = new MemoryStream();
 
             int count;
-            // Copying starts at the current position, so bytes before it are not included.
+            // A seekable stream is copied from its start; a non-seekable one from where it is.
             do
             {
                 count = stream.Read(buffer, 0, buffer.Length);

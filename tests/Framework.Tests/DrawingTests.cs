@@ -63,6 +63,18 @@ namespace Framework.Tests
             {
                 Assert.Equal(0, bitmap.GetPixel(2, 20).A);
             }
+            // The shading is the same wherever the rectangle sits.
+            arg.ShadowColorInner = Color.Red;
+            arg.Rectangle = new RectangleF(0, 0, 40, 40);
+            using (var atOrigin = Draw(g => g.DrawRoundRectangle(arg), 80, 80))
+            {
+                arg.Rectangle = new RectangleF(40, 40, 40, 40);
+                using (var moved = Draw(g => g.DrawRoundRectangle(arg), 80, 80))
+                {
+                    Assert.Equal(atOrigin.GetPixel(2, 20), moved.GetPixel(42, 60));
+                    Assert.Equal(atOrigin.GetPixel(20, 37), moved.GetPixel(60, 77));
+                }
+            }
         }
 
         [Fact]

@@ -106,8 +106,8 @@ namespace Framework.Extension
                     var backgroundPathGradientBrush = new PathGradientBrush(shadowGraphicsPath)
                                                           {
                                                               CenterPoint = new PointF(
-                                                                  renderRect.Width / 2f,
-                                                                  renderRect.Height / 2f),
+                                                                  renderRect.X + renderRect.Width / 2f,
+                                                                  renderRect.Y + renderRect.Height / 2f),
                                                               FocusScales = new PointF(
                                                                   1f - 2f * arg.ShadowWidth / renderRect.Width,
                                                                   1f - 2f * arg.ShadowWidth / renderRect.Height)

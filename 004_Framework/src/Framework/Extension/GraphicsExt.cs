@@ -557,16 +557,16 @@ namespace Framework.Extension
                 throw new ArgumentNullException("image");
             }
 
-            // Draws at the image's own size, centred, with no scaling. A 40×20 image in (0, 0,
-            // 100, 100) lands at (30, 40). An image larger than the rectangle spills past it on
-            // both sides.
+            // Draws at the image's own size in pixels, whatever resolution it stores, centred,
+            // with no scaling. A 40×20 image in (0, 0, 100, 100) lands at (30, 40). An image larger
+            // than the rectangle spills past it on both sides.
             var srcSize = image.Size;
             var renderRect = new RectangleF(
                 new PointF(
                     destRect.Left + (destRect.Width - srcSize.Width) / 2,
                     destRect.Top + (destRect.Height - srcSize.Height) / 2),
                 srcSize);
-            graphics.DrawImageUnscaled(image, Rectangle.Round(renderRect));
+            graphics.DrawImage(image, Rectangle.Round(renderRect));
         }
 
         /// <summary>

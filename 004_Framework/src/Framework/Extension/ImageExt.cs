@@ -242,7 +242,9 @@ namespace Framework.Extension
 
             using (Graphics g = Graphics.FromImage(img))
             {
-                g.DrawImageUnscaled(imageUp, 0, 0);
+                // Drawn into a rectangle of its pixel size, since DrawImageUnscaled would scale it
+                // by its stored resolution.
+                g.DrawImage(imageUp, new Rectangle(0, 0, imageUp.Width, imageUp.Height));
 
                 g.DrawImage(imageDown, new Rectangle(0, imageUp.Height, img.Width, imageDown.Height), new Rectangle(0, 0, img.Width, imageDown.Height), GraphicsUnit.Pixel);
             }

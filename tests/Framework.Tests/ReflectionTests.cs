@@ -70,6 +70,14 @@ namespace Framework.Tests
         public string Name;
     }
 
+    public class Faulty
+    {
+        public Faulty()
+        {
+            throw new InvalidOperationException("not now");
+        }
+    }
+
     public class ReflectionTests
     {
         [Fact]
@@ -185,6 +193,9 @@ namespace Framework.Tests
             Assert.False(Singleton<Sample>.HasInstance);
             Assert.Equal("empty", Singleton<Sample>.Instance.Name);
             Singleton<Sample>.Release();
+            // The constructor's error reaches the caller instead of a null instance.
+            Assert.Equal("not now", Assert.Throws<InvalidOperationException>(() => Singleton<Faulty>.Instance).Message);
+            Assert.False(Singleton<Faulty>.HasInstance);
         }
 
         [Fact]

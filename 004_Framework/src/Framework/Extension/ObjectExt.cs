@@ -60,7 +60,7 @@ namespace Framework.Extension
 
 		/// <summary>
 		/// Returns null rather than throwing: for a null type, when no constructor exists, or when
-		/// any lookup or invocation fails.
+		/// the constructor lookup is ambiguous. An error of the constructor itself reaches the caller.
 		/// </summary>
 		[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public static object CreateInstance(this Type type, params object[] parameters)
@@ -103,7 +103,7 @@ namespace Framework.Extension
           }
         }
       }
-      catch
+      catch (AmbiguousMatchException)
       {
         result = null;
       }

@@ -105,13 +105,12 @@ namespace Framework.SystemEx
                     Singleton<T>.instance = ObjectExt.CreateInstance(typeof(T), parameters) as T;
                 }
             }
-            catch { }
             finally
             {
                 Singleton<T>.instanceLock.ExitWriteLock();
             }
-            // If creation throws or yields a non-T, the field stays null, null is returned and the
-            // next call retries.
+            // If creation throws, the error reaches the caller; if it yields a non-T, null is
+            // returned. Either way the field stays null and the next call retries.
             T result = InstanceOf();
             return result;
         }

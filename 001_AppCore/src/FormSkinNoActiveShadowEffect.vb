@@ -75,7 +75,7 @@ Public Class FormSkinNoActiveShadowEffect
     End Sub
     Private Sub UpdateLocation()
         If _owner IsNot Nothing Then
-            Me.Location = New Point(_owner.Left - _shadowSize.Left, _owner.Top - _shadowSize.Top - _extraMargin.Top)
+            Me.Location = New Point(_owner.Left - _shadowSize.Left - _extraMargin.Left, _owner.Top - _shadowSize.Top - _extraMargin.Top)
         End If
     End Sub
     Private Sub UpdateContent()
@@ -124,6 +124,7 @@ Public Class FormSkinNoActiveShadowEffect
         End If
         _extraMargin = newMargin
         UpdateSize()
+        UpdateLocation()
         UpdateContent()
     End Sub
 

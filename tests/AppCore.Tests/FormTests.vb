@@ -200,6 +200,9 @@ Public Class FormSkinNoActiveShadowTests
             Assert.Equal(New Size(310, 217), shadow.Size)
             popup.Location = New Point(70, 80)
             Assert.Equal(New Point(65, 68), shadow.Location)
+            ' A left margin beyond the shadow moves the window left by as much as it widens it.
+            shadow.RequireMargin(12, 12, 3, 3)
+            Assert.Equal(New Rectangle(58, 68, 317, 217), shadow.Bounds)
         End Using
     End Sub
 

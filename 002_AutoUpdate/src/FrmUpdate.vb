@@ -51,11 +51,11 @@ Partial Public Class FrmUpdate
 		Dim noupdate As String
 		noupdate = Application.StartupPath & "\Updater.exe"
 		If File.Exists(updater) Then
-			Me.imgUpdate.Image = Image.FromFile(updater)
+			Me.imgUpdate.Image = Icon.ExtractAssociatedIcon(updater).ToBitmap()
 		ElseIf File.Exists(update) Then
-			Me.imgUpdate.Image = Image.FromFile(update)
+			Me.imgUpdate.Image = Icon.ExtractAssociatedIcon(update).ToBitmap()
 		ElseIf File.Exists(noupdate) Then
-			Me.imgUpdate.Image = Image.FromFile(noupdate)
+			Me.imgUpdate.Image = Icon.ExtractAssociatedIcon(noupdate).ToBitmap()
 		End If
 
 		If Not String.IsNullOrEmpty(UpdateInfo.DownloadURL) Then
@@ -150,21 +150,23 @@ Partial Public Class FrmUpdate
     Private Sub webClient_DownloadFileCompleted(ByVal e As Object, ByVal g As ComponentModel.AsyncCompletedEventArgs)
         RemoveHandler webClient.DownloadFileCompleted, AddressOf webClient_DownloadFileCompleted
 
+        Dim lock_ As Threading.EventWaitHandle
         Try
-            Dim lock_ As Threading.EventWaitHandle
             If IsNothing(g.Error) AndAlso Not g.Cancelled Then
                 Me.OnDownloadFinished(True)
                 UpdaterLauncher.UpdaterStartup.WaitSeconds(1)
-                Me.Close()
+                ' Su kien nay chay tren thread khac: dong Form tren thread giao dien
+                Me.Invoke(New MethodInvoker(AddressOf Me.Close))
             ElseIf Not IsNothing(g.Error) Then
                 MessageBox.Show(g.Error.Message)
             Else
                 MessageBox.Show("System is too late ???")
             End If
-            lock_ = CType(g.UserState, Threading.EventWaitHandle)
-            lock_.Set()
         Catch ex As Exception
             MessageBox.Show(ex.Message)
+        Finally
+            lock_ = CType(g.UserState, Threading.EventWaitHandle)
+            lock_.Set()
         End Try
     End Sub
 

@@ -82,9 +82,12 @@ Public Class WindowTests
         Dim states As New List(Of String)
         AddHandler form.Controls.Find("lbState", True)(0).TextChanged, Sub(s, e) states.Add(CType(s, Windows.Forms.Control).Text)
         Dim progress = CType(form.Controls.Find("pbDownFile", True)(0), Windows.Forms.ProgressBar)
-        ' The program's own file stands beside the caller, as it does beside a program that references it.
+        ' The program's own file stands beside the caller, as it does beside a program that
+        ' references it, and so does a program of the caller's named Updater.exe.
         Dim beside = Path.Combine(Windows.Forms.Application.StartupPath, "AutoUpdate.exe")
+        Dim callers = Path.Combine(Windows.Forms.Application.StartupPath, "Updater.exe")
         File.Copy(GetType(FrmUpdate).Assembly.Location, beside, True)
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SampleApp.exe"), callers, True)
         Try
             Assert.True(RunWindow(form, Sub(f)
                                             Assert.Equal("Update new ...2.0", WaitText(f, "lbState"))
@@ -96,6 +99,7 @@ Public Class WindowTests
         Finally
             File.Delete(target)
             File.Delete(beside)
+            File.Delete(callers)
         End Try
     End Sub
 

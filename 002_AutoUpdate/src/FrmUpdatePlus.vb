@@ -81,7 +81,7 @@ Partial Public Class FrmUpdatePlus
             Else
                 Dim bShowPicInfo As Boolean = IO.File.Exists(picInfo)
                 If bShowPicInfo Then
-                    imgUpdate.Image = Image.FromFile(picInfo)
+                    webBrowser1.Navigate(picInfo)
                 End If
             End If
         End If
@@ -220,6 +220,12 @@ Partial Public Class FrmUpdatePlus
                 Try
 
                     resp = dReq.GetResponse()
+
+                    '服务器不支持断点续传时返回整个文件,从头写入
+                    If resp.StatusCode <> HttpStatusCode.PartialContent Then
+                        fileSize = 0
+                        mStream.SetLength(0)
+                    End If
 
                     If resp.ContentLength <> fileSize Then
 

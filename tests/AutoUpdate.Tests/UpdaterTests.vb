@@ -30,6 +30,7 @@ Public Class UpdaterTests
     Public Sub Dispose() Implements IDisposable.Dispose
         If updater IsNot Nothing AndAlso Not updater.HasExited Then updater.Kill()
         server.Dispose()
+        File.Delete(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "DownloadInfo.html"))
         Directory.Delete(root, True)
     End Sub
 
@@ -93,6 +94,8 @@ Public Class UpdaterTests
     <Fact>
     Public Sub UpdatesTheApplicationAndStartsItAgain()
         MakePackage("pkg.7z", "newfile.txt", "v2")
+        ' A download info page stands beside the updater, with no picture there (Dispose removes it).
+        File.WriteAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "DownloadInfo.html"), "<html><body>2.0</body></html>")
         StartUpdater(UpdateArgs("pkg.7z"))
         Assert.NotNull(Xdo.WaitWindow("软件更新 - Sample"))
         PressUpdate()
@@ -124,7 +127,7 @@ Public Class UpdaterTests
     End Sub
 
     <Fact>
-    Public Sub RetriesAfterTheFirstConnectionIsDropped()
+    Public Sub RetriesAfterTheFirstConnectionIsDroppedAndStartsOverWhenRangeIsIgnored()
         Dim package = MakePackage("pkg.7z", "newfile.txt", "retried")
         ' A server of the test's own: once dropNext is set it resets the next connection; it answers each other request.
         Dim front As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
@@ -157,6 +160,8 @@ Public Class UpdaterTests
         Try
             Dim args = UpdateArgs("pkg.7z")
             args(3754) = String.Format("http://127.0.0.1:{0}/pkg.7z", CType(front.LocalEndpoint, Net.IPEndPoint).Port)
+            ' An earlier try left the first half in the .tmp; the server sends the whole file all the same.
+            File.WriteAllBytes(Path.Combine(temp, Utils.MD5(args(3754) & "2.0", 32) & ".7z.tmp"), package.Take(package.Length \ 2).ToArray())
             StartUpdater(args)
             ' The window has read the file's size by now: the next connection is the download's.
             Assert.NotNull(Xdo.WaitWindow("发现新版本: 2.0"))

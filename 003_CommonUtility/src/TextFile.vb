@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Security.Cryptography
 
 Public Module TextFile
 
@@ -18,9 +19,15 @@ Public Module TextFile
             text = obj1
             Return obj1
         Else
-            strReader = New StreamReader(New FileStream(file.ToString, FileMode.Open))
-            text = strReader.ReadToEnd
-            strReader.Close()
+            Try
+                ' WriteTemp keeps the password encrypted for the current Windows user.
+                text = System.Text.Encoding.Unicode.GetString(ProtectedData.Unprotect(IO.File.ReadAllBytes(file.ToString), Nothing, DataProtectionScope.CurrentUser))
+            Catch ex As CryptographicException
+                ' A file written before that holds the password as plain text.
+                strReader = New StreamReader(New FileStream(file.ToString, FileMode.Open))
+                text = strReader.ReadToEnd
+                strReader.Close()
+            End Try
             Return text
         End If
     End Function
@@ -54,17 +61,18 @@ Public Module TextFile
         path = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData)
         binaryfolder = path + "\" + "Simulator\USER\" + user + ".binary"
         Dim fs As FileStream
-        Dim sw As StreamWriter
+        Dim data As Byte()
         Dim fileExist As Boolean
         fileExist = Not File.Exists(binaryfolder)
         If fileExist = True Then
             File.Create(binaryfolder).Close()
         End If
+        ' The folder is shared by all users, so the password is stored encrypted for the current
+        ' Windows user (DPAPI) and no other account can read it.
+        data = ProtectedData.Protect(System.Text.Encoding.Unicode.GetBytes(password), Nothing, DataProtectionScope.CurrentUser)
         fs = New FileStream(binaryfolder.ToString, FileMode.Truncate)
-        sw = New StreamWriter(fs, System.Text.Encoding.Unicode)
-        sw.Write(password)
-        sw.Flush()
-        sw.Close()
+        fs.Write(data, 0, data.Length)
+        fs.Close()
     End Sub
 
 End Module

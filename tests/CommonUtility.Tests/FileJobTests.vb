@@ -107,4 +107,23 @@ Public Class FileJobTests
         Assert.Null(TextFile.ReadTemp("nobody-" & Guid.NewGuid().ToString("N")))
     End Sub
 
+    <Fact>
+    Public Sub TempPasswordIsStoredEncryptedAndReadBack()
+        Dim simulator As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Simulator")
+        Dim made As Boolean = Not Directory.Exists(simulator)
+        Dim file As String = Path.Combine(simulator, "USER", "user-" & Guid.NewGuid().ToString("N") & ".binary")
+        Directory.CreateDirectory(Path.GetDirectoryName(file))
+        Try
+            TextFile.WriteTemp(Path.GetFileNameWithoutExtension(file), "pass word 1")
+            Assert.DoesNotContain("pass word 1", Text.Encoding.Unicode.GetString(IO.File.ReadAllBytes(file)))
+            Assert.Equal("pass word 1", TextFile.ReadTemp(Path.GetFileNameWithoutExtension(file)))
+            ' A file written in plain text before still reads.
+            IO.File.WriteAllText(file, "old pass", Text.Encoding.Unicode)
+            Assert.Equal("old pass", TextFile.ReadTemp(Path.GetFileNameWithoutExtension(file)))
+        Finally
+            IO.File.Delete(file)
+            If made Then Directory.Delete(simulator, True)
+        End Try
+    End Sub
+
 End Class

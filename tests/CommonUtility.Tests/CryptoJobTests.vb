@@ -45,6 +45,7 @@ Public Class CryptoJobTests
         Dim encrypted As String = CryptoString.Enctrypt("serial-42")
         Assert.NotEqual("serial-42", encrypted)
         Assert.Equal("serial-42", CryptoString.Decrypt(encrypted))
+        Assert.Equal("Grüße, 你好 serial-42", CryptoString.Decrypt(CryptoString.Enctrypt("Grüße, 你好 serial-42")))
         Assert.Equal("", CryptoString.Decrypt(Nothing))
         ' A bad input goes through the Catch block, which logs and hands the input back.
         Assert.Equal("not base64!", CryptoString.Decrypt("not base64!"))

@@ -25,7 +25,7 @@ Public Module CryptoString
                         Using decryptStream As CryptoStream = New CryptoStream(ms, decryptor, CryptoStreamMode.[Read])
                             Dim result(toEncryptArray.Length - 1) As Byte
                             decryptStream.Read(result, 0, result.Length)
-                            decryptText = Encoding.ASCII.GetString(result)
+                            decryptText = Encoding.UTF8.GetString(result)
                             Dim pos As Integer
                             Dim iscontine As Boolean
                             pos = decryptText.IndexOf(Chr(0))
@@ -47,7 +47,7 @@ Public Module CryptoString
     Public Function Enctrypt(ByVal str As String) As String
         Try
 
-            Dim toEncryptArray As Byte() = Encoding.ASCII.GetBytes(str)
+            Dim toEncryptArray As Byte() = Encoding.UTF8.GetBytes(str)
             Dim returnvalue As String
             Dim mStream As New MemoryStream(toEncryptArray.Length)
             Using (mStream)

@@ -23,7 +23,7 @@ Partial Public Class Utils
                     Dim item = etr.Current
                     ' VB's late-bound = compares values across numeric types; Equals is checked
                     ' only when = gives False.
-                    If item = obj OrElse item.Equals(obj) Then
+                    If item = obj OrElse Object.Equals(item, obj) Then
                         rv = True
                         Exit While
                     End If

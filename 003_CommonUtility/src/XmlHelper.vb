@@ -2,10 +2,11 @@ Imports System.Xml
 
 Public Class XmlHelper
 
-    Public Shared Sub Update(ByVal path As String, _
-                             ByVal node As String, _
-                             ByVal attribute As String, _
-                             ByVal value As String)
+    ''' <returns>True when the file was saved; False when it, the node or the save failed.</returns>
+    Public Shared Function Update(ByVal path As String, _
+                                  ByVal node As String, _
+                                  ByVal attribute As String, _
+                                  ByVal value As String) As Boolean
 
         Dim element As XmlElement
         Dim b As Boolean
@@ -20,13 +21,16 @@ Public Class XmlHelper
                 element.InnerText = value
             End If
             xmlDoc.Save(path)
+            Return True
         Catch ex As Exception
+            Return False
         End Try
-    End Sub
+    End Function
 
-    Public Shared Sub Delete(ByVal path As String, _
-                             ByVal node As String, _
-                             ByVal attribute As String)
+    ''' <returns>True when the file was saved; False when it, the node or the save failed.</returns>
+    Public Shared Function Delete(ByVal path As String, _
+                                  ByVal node As String, _
+                                  ByVal attribute As String) As Boolean
 
         Dim currentNode As XmlNode
         Dim currentXe As XmlElement
@@ -43,15 +47,18 @@ Public Class XmlHelper
                 currentNode.ParentNode.RemoveChild(currentNode)
             End If
             xmlDoc.Save(path)
+            Return True
         Catch ex As Exception
+            Return False
         End Try
-    End Sub
+    End Function
 
-    Public Shared Sub Insert(ByVal path As String, _
-                             ByVal node As String, _
-                             ByVal element As String, _
-                             ByVal attribute As String, _
-                             ByVal value As String)
+    ''' <returns>True when the file was saved; False when it, the node or the save failed.</returns>
+    Public Shared Function Insert(ByVal path As String, _
+                                  ByVal node As String, _
+                                  ByVal element As String, _
+                                  ByVal attribute As String, _
+                                  ByVal value As String) As Boolean
 
         Dim currentNode As XmlNode
         Dim b1 As Boolean
@@ -79,9 +86,11 @@ Public Class XmlHelper
                 End If
             End If
             xmlDoc.Save(path)
+            Return True
         Catch ex As Exception
+            Return False
         End Try
-    End Sub
+    End Function
 
     Public Shared Function Read(ByVal path As String, _
                                 ByVal node As String, _

@@ -59,14 +59,20 @@ Public Class TextJobTests
     End Sub
 
     <Fact>
+    Public Sub InArrayPassesOverANothingElement()
+        Assert.True(Utils.InArray("b", New String() {"a", Nothing, "b"}))
+        Assert.False(Utils.InArray("c", New String() {"a", Nothing, "b"}))
+    End Sub
+
+    <Fact>
     Public Sub XmlHelperReadsUpdatesInsertsAndDeletes()
         Dim file As String = Path.Combine(Path.GetTempPath(), "cu-xml-" & Guid.NewGuid().ToString("N") & ".xml")
         Try
             IO.File.WriteAllText(file, "<root><item id=""1"">old</item></root>")
-            XmlHelper.Update(file, "/root/item", "", "new")
-            XmlHelper.Update(file, "/root/item", "id", "2")
-            XmlHelper.Insert(file, "/root", "child", "", "text")
-            XmlHelper.Insert(file, "/root", "", "ver", "3")
+            Assert.True(XmlHelper.Update(file, "/root/item", "", "new"))
+            Assert.True(XmlHelper.Update(file, "/root/item", "id", "2"))
+            Assert.True(XmlHelper.Insert(file, "/root", "child", "", "text"))
+            Assert.True(XmlHelper.Insert(file, "/root", "", "ver", "3"))
             Assert.Equal("new", XmlHelper.Read(file, "/root/item", ""))
             Assert.Equal("2", XmlHelper.Read(file, "/root/item", "id"))
             Assert.Equal("text", XmlHelper.Read(file, "/root/child", ""))
@@ -75,8 +81,12 @@ Public Class TextJobTests
             Assert.Equal("", XmlHelper.Read(file, "/root/item", "id"))
             XmlHelper.Delete(file, "/root/child", "")
             Assert.Equal("", XmlHelper.Read(file, "/root/child", ""))
-            ' A missing node or file leaves the file as it is and reads as empty.
-            XmlHelper.Update(file, "/root/none", "", "x")
+            ' A missing node or file leaves the file as it is, reports the failure and reads as empty.
+            Assert.False(XmlHelper.Update(file, "/root/none", "", "x"))
+            Assert.False(XmlHelper.Update(file & ".missing", "/root", "", "x"))
+            Assert.False(XmlHelper.Insert(file, "/root/none", "child", "", "x"))
+            Assert.False(XmlHelper.Insert(file, "/root", "bad name", "", "x"))
+            Assert.False(XmlHelper.Delete(file, "/root/none", ""))
             Assert.Equal("<root ver=""3""><item>new</item></root>", Text.RegularExpressions.Regex.Replace(IO.File.ReadAllText(file), ">\s+<", "><"))
             Assert.Equal("", XmlHelper.Read(file & ".missing", "/root", ""))
         Finally

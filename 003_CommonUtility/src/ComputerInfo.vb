@@ -115,7 +115,7 @@ Public Class ComputerInfo
             Dim managerObj As System.Management.ManagementObjectCollection = managerClass.GetInstances()
             Dim cpuText As String
             For Each mo As System.Management.ManagementObject In managerObj
-                cpuText = (mo.Properties.ToString())
+                cpuText = (mo.Properties("ProcessorId").Value.ToString())
                 cpuInfo = (CType(cpuText, String))
             Next
 
@@ -162,7 +162,7 @@ Public Class ComputerInfo
             Dim MoCol As System.Management.ManagementObjectCollection = Searcher.GetInstances()
             Dim HardDiskID As String
             For Each mo As System.Management.ManagementObject In MoCol
-                HardDiskID = Convert.ToString(mo.Properties)
+                HardDiskID = Convert.ToString(mo.Properties("SerialNumber").Value)
                 strHDID = HardDiskID
             Next
             Return strHDID
@@ -282,7 +282,7 @@ Public Class ComputerInfo
             Dim informations As System.Management.ManagementObjectCollection = searcher.GetInstances()
             Dim minfo As System.Management.ManagementObject
             For Each minfo In informations
-                os = minfo.ToString()
+                os = minfo("Version").ToString()
             Next
             Return os
         Catch
@@ -329,12 +329,12 @@ Public Class ComputerInfo
     Public Shared Function GetTotalMemorySize() As String
         Dim MemSize As String
         Try
-            Dim managerClass As New System.Management.ManagementClass("Win32_LogicalMemoryConfiguration")
+            Dim managerClass As New System.Management.ManagementClass("Win32_ComputerSystem")
             Dim searcher As System.Management.ManagementObjectCollection = managerClass.GetInstances()
             For Each m As System.Management.ManagementObject In searcher
-                ' The TotalPageFileSpace value of the first instance is returned with "MB"
-                ' appended and no space, unlike the " MB" used by the disk helpers.
-                MemSize = m(CType("TotalPageFileSpace", String)).ToString + "MB"
+                ' The TotalPhysicalMemory bytes of the first instance are returned as whole megabytes
+                ' with "MB" appended and no space, unlike the " MB" used by the disk helpers.
+                MemSize = (CULng(m(CType("TotalPhysicalMemory", String))) \ 1024 \ 1024).ToString + "MB"
                 Return MemSize
             Next
             ' If there are no instances or the query fails, "CPU Name" is returned, so callers
@@ -352,12 +352,12 @@ Public Class ComputerInfo
     Private Function GetTotalPhysicalMemory() As String
         Try
             Dim physical As String = ""
-            Dim searcher As New System.Management.ManagementClass("Win32_OperatingSystem")
+            Dim searcher As New System.Management.ManagementClass("Win32_ComputerSystem")
 
             Dim informations As System.Management.ManagementObjectCollection = searcher.GetInstances()
             Dim minfo As System.Management.ManagementObject
             For Each minfo In informations
-                physical = minfo.ToString()
+                physical = (CULng(minfo("TotalPhysicalMemory")) \ 1024 \ 1024).ToString()
             Next
             Return physical
         Catch
@@ -374,12 +374,12 @@ Public Class ComputerInfo
         Try
             Dim nameInfo As String = ""
 
-            Dim searcher As New System.Management.ManagementClass("Win32_OperatingSystem")
+            Dim searcher As New System.Management.ManagementClass("Win32_ComputerSystem")
 
             Dim informations As System.Management.ManagementObjectCollection = searcher.GetInstances()
             Dim minfo As System.Management.ManagementObject
             For Each minfo In informations
-                nameInfo = minfo.ToString()
+                nameInfo = minfo("UserName").ToString()
             Next
 
             Return nameInfo

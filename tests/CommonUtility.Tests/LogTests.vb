@@ -53,6 +53,30 @@ Public Class LogTests
     End Sub
 
     <Fact>
+    Public Sub TheTraceLogStartsAnewAfterClearLogAndWhenItsFileIsSetAgain()
+        Dim listeners As Integer = Trace.Listeners.Count
+        Dim traceFile As String = Path.Combine(root, "trace.log")
+        Try
+            LogManager.SetLogFile(traceFile)
+            LogManager.WriteLine("first")
+            Assert.True(LogManager.ClearLog())
+            LogManager.WriteLine("after clear")
+            Assert.Equal({"[INFO] after clear"}, IO.File.ReadAllLines(traceFile))
+
+            ' The file set again has one listener, not two writing over each other.
+            LogManager.SetLogFile(traceFile)
+            LogManager.WriteLine("set again")
+            Assert.Equal({"[INFO] set again"}, IO.File.ReadAllLines(traceFile))
+            Assert.Equal(listeners + 1, Trace.Listeners.Count)
+        Finally
+            While Trace.Listeners.Count > listeners
+                Trace.Listeners(Trace.Listeners.Count - 1).Close()
+                Trace.Listeners.RemoveAt(Trace.Listeners.Count - 1)
+            End While
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub LogFileOverFourMegabytesIsDroppedAtStart()
         Dim big As String = Path.Combine(root, "big.log")
         IO.File.WriteAllBytes(big, New Byte(4 * 1024 * 1024) {})

@@ -22,6 +22,11 @@ Namespace MessagePro
         Private Shared _isLogExists As Boolean
 
         ''' <summary>
+        ''' The listener that SetLogFile made last. It holds its file open.
+        ''' </summary>
+        Private Shared _listener As TextWriterTraceListener
+
+        ''' <summary>
         ''' clears the log
         ''' </summary>
         ''' <returns>True if succeeded else False</returns>
@@ -32,6 +37,9 @@ Namespace MessagePro
                 Return False
             End If
 
+            ' Closed, the listener lets go of its file, so the file can be deleted, and opens it anew at
+            ' its next line.
+            If LogManager._listener IsNot Nothing Then LogManager._listener.Close()
             Dim exists As Boolean = File.Exists(LogManager._logFileName)
             If (exists) Then
                 File.Delete(LogManager._logFileName)
@@ -45,6 +53,8 @@ Namespace MessagePro
         ''' </summary>
         ''' <param name="fileName">the file name to use as log file</param>
         Public Shared Sub SetLogFile(ByVal fileName As String)
+            ' The same file again gets a new listener in place of the last one, not a second one.
+            If LogManager._listener IsNot Nothing AndAlso fileName = LogManager._logFileName Then Trace.Listeners.Remove(LogManager._listener)
             LogManager._logFileName = fileName
 
             ' The old file is deleted before the listener is created, so the new log starts empty.
@@ -52,9 +62,10 @@ Namespace MessagePro
 
             Dim objListener As TextWriterTraceListener = New TextWriterTraceListener(fileName)
 
-            ' Listeners added by earlier calls stay registered, so every file set so far keeps
-            ' receiving lines.
+            ' Listeners added by earlier calls for other files stay registered, so every file set so
+            ' far keeps receiving lines.
             Trace.Listeners.Add(objListener)
+            LogManager._listener = objListener
 
             ' With AutoFlush on, each line reaches the file without an explicit Flush or Close.
             Debug.AutoFlush = True

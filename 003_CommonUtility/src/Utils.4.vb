@@ -165,8 +165,10 @@ Partial Public Class Utils
 
 			proc.Start()
 
+			' stderr is read alongside stdout, so neither pipe fills and blocks the child.
+			Dim standardErrorTask = proc.StandardError.ReadToEndAsync()
 			Dim standardOutput As String = proc.StandardOutput.ReadToEnd()
-			Dim standardError As String = proc.StandardError.ReadToEnd()
+			Dim standardError As String = standardErrorTask.Result
 
 			proc.WaitForExit()
 

@@ -40,6 +40,13 @@ Public Class ProcessTests
     End Sub
 
     <Fact>
+    Public Sub ProcessOutputIsReadWhenTheProgramWritesMuchToStandardErrorFirst()
+        Dim run = Tasks.Task.Run(Function() Utils.GetProcessOutput("/bin/sh", "-c ""head -c 200000 /dev/zero | tr '\0' e 1>&2; echo out"""))
+        Assert.True(run.Wait(20000), "no deadlock")
+        Assert.Equal("out" & vbLf & New String("e"c, 200000), run.Result)
+    End Sub
+
+    <Fact>
     Public Sub ProcessHelpersGiveNothingForAMissingProgram()
         Dim ex As Exception = Nothing
         Assert.Equal("", Utils.GetProcessOutput("/no/such/program", "", ex))

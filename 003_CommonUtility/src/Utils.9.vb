@@ -251,13 +251,15 @@ Partial Public Class Utils
                         ps.Arguments = argument
                         p.Start()
                         p.WaitForExit()
+                        ' A nonzero exit code means the archiver failed on this file.
+                        If p.ExitCode <> 0 Then Return String.Empty
                     End If
                 Next
                 Return DestFile
             End If
         Catch ex As Exception
         End Try
-        ' An empty string means the archiver was not found or an exception occurred.
+        ' An empty string means the archiver was not found, failed or an exception occurred.
         Return String.Empty
     End Function
 

@@ -39,6 +39,14 @@ Public Class ArchiveTests
     End Sub
 
     <Fact>
+    Public Sub ZipFilesReportsAnArchiverFailure()
+        ' The destination is a text file, which the archiver cannot add to.
+        Dim notes As String = Path.Combine(root, "notes.zip")
+        File.WriteAllText(notes, "not an archive")
+        Assert.Equal("", Utils.ZipFiles(Files(), Utils.enumZipType.Zip, notes))
+    End Sub
+
+    <Fact>
     Public Sub UnzipReportsTheArchiverErrorForABadArchive()
         Dim bad As String = Path.Combine(root, "a.txt")
         Dim errorMsg As String = ""

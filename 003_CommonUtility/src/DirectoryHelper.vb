@@ -155,6 +155,8 @@ Public Class DirectoryHelper
             End If
         Catch ex As Exception
             Trace.WriteLine("操作文件失败：" + ex.Message)
+            ' The caller learns that the copy stopped partway.
+            Throw
         End Try
 
     End Sub

@@ -200,9 +200,9 @@ Public Module FileDirectoryHelper
                     Dim isUsable As Boolean = drive IsNot Nothing AndAlso drive.IsReady AndAlso (drive.DriveType = DriveType.Fixed OrElse drive.DriveType = DriveType.Removable)
                     If isUsable Then
                         Dim driveName As String = drive.RootDirectory.FullName
-                        ' Only the first character is compared, so this works only for paths
-                        ' starting with a drive letter.
-                        If Not String.IsNullOrEmpty(driveName) AndAlso driveName(0) = path(0) Then
+                        ' Only the first character is compared, without case, so this works only
+                        ' for paths starting with a drive letter.
+                        If Not String.IsNullOrEmpty(driveName) AndAlso Char.ToUpperInvariant(driveName(0)) = Char.ToUpperInvariant(path(0)) Then
                             exists = True
                             Return exists
                         End If

@@ -165,10 +165,10 @@ Public Module FileDirectoryProcessor2
     Public Sub OpenDirectory(ByVal dirPath As String, Optional ByVal targetFile As String = "")
         Try
             Dim b As Boolean
-            ' An existing target file is opened with its associated program instead of the folder.
+            ' An existing target file is shown selected in its folder instead of dirPath.
             ' All failures are swallowed.
             If Not String.IsNullOrEmpty(targetFile) AndAlso File.Exists(targetFile) Then
-                Process.Start(New ProcessStartInfo(targetFile) With {.UseShellExecute = True})
+                Process.Start("explorer.exe", String.Format("/select,""{0}""", targetFile))
             Else
                 b = Directory.Exists(dirPath)
                 If b Then

@@ -281,7 +281,7 @@ Public Class Config
 
             Dim random As Random = New Random()
 
-            Dim index As Integer = random.Next(0, apikeys.Length - 1)
+            Dim index As Integer = random.Next(0, apikeys.Length)
 
             Return apikeys(index)
 

@@ -23,7 +23,7 @@ Public Class HandleInfo
     End Sub
 
     Public Overrides Function ToString() As String
-        Return String.Format("0x{0:X}#{1}", Handle, ClassName)
+        Return String.Format("0x{0:X}#{1}", Handle.ToInt64(), ClassName)
     End Function
 
 End Class

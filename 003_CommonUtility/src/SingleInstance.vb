@@ -11,9 +11,9 @@ Public Module SingleInstance
     Private _mutex As Mutex
 
     Private Sub CreateMutexFromGuid(ByRef createdNew As Boolean)
-        ' Throws when the assembly has no GuidAttribute, which makes CreateMutex use the assembly
-        ' name instead.
-        Dim mutexName As String = CType(Attribute.GetCustomAttribute(Assembly.GetExecutingAssembly, GetType(GuidAttribute)), GuidAttribute).Value
+        ' The program's own GUID, so each program that uses this library has its own mutex. Throws
+        ' when the program has no GuidAttribute, which makes CreateMutex use its assembly name instead.
+        Dim mutexName As String = CType(Attribute.GetCustomAttribute(Assembly.GetEntryAssembly, GetType(GuidAttribute)), GuidAttribute).Value
         ' createdNew is False when another process already has a mutex with this name.
         _mutex = New Mutex(True, mutexName, createdNew)
     End Sub

@@ -19,11 +19,11 @@ Friend Class NativeMethods
     End Function
 
     <DllImport("user32.dll", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)> _
-    Public Shared Function FindWindowA(ByRef lpClassName As String, ByRef lpWindowName As String) As IntPtr
+    Public Shared Function FindWindowA(ByVal lpClassName As String, ByVal lpWindowName As String) As IntPtr
     End Function
 
     <DllImport("user32.dll", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)> _
-    Public Shared Function FindWindowExA(ByVal hWndParent As IntPtr, ByVal hWndChildAfter As Integer, ByRef lpszClassName As String, ByRef lpszWindowName As String) As IntPtr
+    Public Shared Function FindWindowExA(ByVal hWndParent As IntPtr, ByVal hWndChildAfter As IntPtr, ByVal lpszClassName As String, ByVal lpszWindowName As String) As IntPtr
     End Function
 
     <DllImport("user32.dll", CharSet:=CharSet.Auto, SetLastError:=True)> _

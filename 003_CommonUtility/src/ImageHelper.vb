@@ -168,8 +168,9 @@ Public Class ImageHelper
                     g3.DrawImage(iSource, toRect, fromRect, GraphicsUnit.Pixel)
                     dWidth = dHeight
                 End If
-                ' The square copy replaces iSource so that saveImage and g3 can be disposed
-                ' now. The clone is the image disposed at the end.
+                ' The decoded upload is disposed and the square copy replaces iSource, so that
+                ' saveImage and g3 can be disposed now. The clone is the image disposed at the end.
+                iSource.Dispose()
                 iSource = DirectCast(saveImage.Clone(), Image)
                 g3.Dispose()
                 saveImage.Dispose()
@@ -255,6 +256,7 @@ Public Class ImageHelper
                     g3.DrawImage(iSource, toRect, fromRect, GraphicsUnit.Pixel)
                     dWidth = dHeight
                 End If
+                iSource.Dispose()
                 iSource = DirectCast(saveImage.Clone(), Image)
                 g3.Dispose()
                 saveImage.Dispose()
@@ -313,8 +315,9 @@ Public Class ImageHelper
             iHeight = fullHeight - StartY
         End If
 
-        ' The tile keeps the source pixel format.
-        Dim FinishedBitmap As New Bitmap(iWidth, iHeight, AllBitmap.PixelFormat)
+        ' The tile is 32-bit ARGB, whatever the source format, so an indexed (palette) image can
+        ' be drawn onto it too.
+        Dim FinishedBitmap As New Bitmap(iWidth, iHeight)
         Dim g As Graphics = Graphics.FromImage(FinishedBitmap)
         g.DrawImage(AllBitmap, New Rectangle(0, 0, iWidth, iHeight), New Rectangle(StartX, StartY, iWidth, iHeight), GraphicsUnit.Pixel)
         g.Dispose()
@@ -414,13 +417,19 @@ Public Class ImageHelper
 
         Dim initImage As Image = Image.FromStream(postedFile.InputStream, True)
 
-        ' Within both limits, the watermarks go onto the original image, which is saved at its
-        ' own size.
+        ' Within both limits, the watermarks go onto the original image (or its 32-bit copy),
+        ' which is saved at its own size.
         If initImage.Width <= targetWidth AndAlso initImage.Height <= targetHeight Then
+            ' Graphics.FromImage throws for indexed pixel formats, so a palette image such as
+            ' a GIF is first copied to a 32-bit bitmap that the watermarks can be drawn on.
+            If (initImage.PixelFormat And PixelFormat.Indexed) <> 0 Then
+                Dim paletteImage As Image = initImage
+                initImage = New Bitmap(paletteImage)
+                paletteImage.Dispose()
+            End If
+
             ' 文字水印
             If watermarkText <> "" Then
-                ' Graphics.FromImage throws for indexed pixel formats, so an unscaled palette
-                ' image cannot take a watermark here.
                 Using gText As Graphics = Graphics.FromImage(initImage)
                     Dim fontText As Font = New Font(EL.GetString(13854), 10)
                     Dim brushText As Brush = New SolidBrush(Color.White)
@@ -471,18 +480,17 @@ Public Class ImageHelper
             Dim [getWidth] As Double = initImage.Width
             Dim [getHeight] As Double = initImage.Height
 
-            ' Only the longer side is checked against its own limit. Taller images check
-            ' height only; wider or square ones check width only. For example, 150x300 with
-            ' limits 100x400 stays 150x300, because the height fits and the width is never
-            ' tested.
-            If initImage.Width <= initImage.Height AndAlso initImage.Width <> initImage.Height Then
-                ' 高大于宽
+            ' The side that is larger against its own limit is scaled to that limit, so the
+            ' other side fits too. For example, 150x300 with limits 100x400 is 1.5 times the
+            ' width limit and 0.75 times the height limit, so it becomes 100x200.
+            If initImage.Height / targetHeight > initImage.Width / targetWidth Then
+                ' 高先到尺寸
                 If initImage.Height > targetHeight Then
                     [getHeight] = targetHeight
                     [getWidth] = initImage.Width * (targetHeight / initImage.Height)
                 End If
             Else
-                ' 宽大于或等于高
+                ' 宽先到尺寸（或同时到）
                 If initImage.Width > targetWidth Then
                     [getWidth] = targetWidth
                     [getHeight] = initImage.Height * (targetWidth / initImage.Width)

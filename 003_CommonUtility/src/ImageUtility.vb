@@ -309,7 +309,9 @@ Partial Public Class ImageUtility
         originalImage = Image.FromStream(inputStream)
         ' 是否长宽比例一致
         If originalImage.Width = width AndAlso originalImage.Height = height Then
-            Call CompressAsJPG(inputStream, saveFilePath, 80)
+            Call CompressAsJPG(New Bitmap(originalImage), saveFilePath, 80)
+            originalImage.Dispose()
+            Exit Sub
         End If
 
         ' scale is the target's height-to-width ratio. It decides whether the picture is
@@ -375,9 +377,16 @@ Partial Public Class ImageUtility
         ' and re-encoded.
         If img.Width <= targetWidth AndAlso img.Height <= targetHeight Then
 
+            ' Graphics.FromImage throws for images with an indexed pixel format. This path
+            ' draws on the decoded upload directly, so a palette image such as an 8-bit PNG is
+            ' first copied to a 32-bit bitmap.
+            If (img.PixelFormat And PixelFormat.Indexed) <> 0 Then
+                Dim paletteImage As Image = img
+                img = New Bitmap(paletteImage)
+                paletteImage.Dispose()
+            End If
+
             If watermarkText <> "" Then
-                ' Graphics.FromImage throws for images with an indexed pixel format. This path
-                ' draws on the decoded upload directly, so it needs a non-indexed image.
                 Using textGraphics As Graphics = Graphics.FromImage(img)
                     Dim textFont As New Font("", 10)
                     Dim textBrush As Brush = New SolidBrush(Color.White)
@@ -427,7 +436,9 @@ Partial Public Class ImageUtility
             drawHeight = img.Height
 
             ''进行等比缩放
-            If img.Width > img.Height OrElse img.Width = img.Height Then
+            ' The side that is larger against its own limit is scaled to that limit, so the
+            ' other side fits too.
+            If img.Width / targetWidth >= img.Height / targetHeight Then
                 If img.Width > targetWidth Then
                     drawWidth = targetWidth
                     drawHeight = img.Height * (targetWidth / img.Width)
@@ -643,8 +654,9 @@ Partial Public Class ImageUtility
                     initWidth = initHeight
                 End If
 
-                ' img now refers to the square copy, so the scaling step below reads the
-                ' cropped picture.
+                ' The decoded upload is disposed and img now refers to the square copy, so the
+                ' scaling step below reads the cropped picture.
+                img.Dispose()
                 img = CType(pickedImage.Clone(), Image)
                 pickedGraphics.Dispose()
                 pickedImage.Dispose()
@@ -724,6 +736,7 @@ Partial Public Class ImageUtility
                     initWidth = initHeight
                 End If
 
+                img.Dispose()
                 img = CType(pickedImage.Clone(), Image)
                 pickedGraphics.Dispose()
                 pickedImage.Dispose()

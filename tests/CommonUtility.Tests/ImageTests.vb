@@ -15,6 +15,36 @@ Public Class ImageTests
         Return ms
     End Function
 
+    ''' <summary>The picture as a palette (8 bits a pixel) GIF.</summary>
+    Private Shared Function Gif(width As Integer, height As Integer, color As Color) As MemoryStream
+        Dim ms As New MemoryStream()
+        Using bmp As New Bitmap(Png(width, height, color))
+            bmp.Save(ms, ImageFormat.Gif)
+        End Using
+        ms.Position = 0
+        Return ms
+    End Function
+
+    ''' <summary>The picture as an upload that the web server hands to the page, made through the internal
+    ''' constructor of Mono's HttpPostedFile.</summary>
+    Private Shared Function Upload(picture As MemoryStream) As Web.HttpPostedFile
+        Return CType(Activator.CreateInstance(GetType(Web.HttpPostedFile), Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance,
+                                              Nothing, New Object() {"upload", "image/png", picture, 0L, picture.Length}, Nothing), Web.HttpPostedFile)
+    End Function
+
+    ''' <summary>The size of the saved picture and whether any pixel in area is near white.</summary>
+    Private Shared Function Saved(file As String, area As Rectangle) As Tuple(Of Size, Boolean)
+        Using img As New Bitmap(file)
+            Dim white As Boolean = False
+            For x As Integer = area.Left To area.Right - 1
+                For y As Integer = area.Top To area.Bottom - 1
+                    If img.GetPixel(x, y).R > 200 Then white = True
+                Next
+            Next
+            Return Tuple.Create(img.Size, white)
+        End Using
+    End Function
+
     <Fact>
     Public Sub SquareCutResizeTileAndShapesDrawTheirPictures()
         Dim saved As String = Path.Combine(root, "sq", "small.jpg")
@@ -62,6 +92,33 @@ Public Class ImageTests
 
         Assert.True(ImageUtility.IsWebImage("image/x-png"))
         Assert.False(ImageUtility.IsWebImage("image/gif"))
+    End Sub
+
+    <Fact>
+    Public Sub ZoomAutoFitsBothSidesIntoTheTarget()
+        Dim target As String = Path.Combine(root, "zoom", "out.jpg")
+        ' 150 is 1.5 times the width limit, 300 only 0.75 times the height limit.
+        ImageHelper.ZoomAuto(Upload(Png(150, 300, Color.Blue)), target, 100, 400, "", "")
+        Assert.Equal(New Size(100, 200), Saved(target, Rectangle.Empty).Item1)
+        ImageUtility.ZoomAuto(Upload(Png(300, 150, Color.Blue)), target, 400, 100, "", "")
+        Assert.Equal(New Size(200, 100), Saved(target, Rectangle.Empty).Item1)
+    End Sub
+
+    <Fact>
+    Public Sub PaletteImagesAreCutIntoTilesAndTakeAWatermark()
+        Using sheet As New Bitmap(Gif(100, 50, Color.Blue))
+            Assert.Equal(PixelFormat.Format8bppIndexed, sheet.PixelFormat)
+            Using tile As Bitmap = ImageHelper.getImageFromImageFile(sheet, 90, 10, 20, 20)
+                Assert.Equal(New Size(10, 20), tile.Size)
+            End Using
+        End Using
+
+        ' White watermark text starts ten pixels in from the top-left corner.
+        Dim target As String = Path.Combine(root, "mark", "out.jpg")
+        ImageHelper.ZoomAuto(Upload(Gif(60, 40, Color.Blue)), target, 100, 100, "mark", "")
+        Assert.Equal(Tuple.Create(New Size(60, 40), True), Saved(target, New Rectangle(10, 10, 30, 15)))
+        ImageUtility.ZoomAuto(Upload(Gif(60, 40, Color.Blue)), target, 100, 100, "mark", "")
+        Assert.Equal(Tuple.Create(New Size(60, 40), True), Saved(target, New Rectangle(10, 10, 30, 15)))
     End Sub
 
     <Fact>

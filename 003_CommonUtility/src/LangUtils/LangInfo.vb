@@ -63,9 +63,9 @@ Public Class LangInfo
         Dim res As Integer = 1
 
         If x.DisplayName < y.DisplayName Then 
-            res = 1
-        ElseIf x.DisplayName > y.DisplayName Then
             res = -1
+        ElseIf x.DisplayName > y.DisplayName Then
+            res = 1
         Else 
             res = 0 
         End If 

@@ -71,9 +71,9 @@ Public Class LangUtils
         If notExists Then
             result = Nothing
         Else
-            Using streami As FileStream = File.OpenRead(imageFile)
-                result = Image.FromStream(streami)
-            End Using
+            ' GDI+ reads from the source stream for as long as the image lives, so the image
+            ' gets a memory copy of the file that stays open with it.
+            result = Image.FromStream(New MemoryStream(File.ReadAllBytes(imageFile)))
         End If
         Return result
     End Function

@@ -81,7 +81,7 @@ Public Module Languages
             Case "es-mx"
                 retStr = "🇲🇽 Español"
             Case "ar"
-                retStr = "🇲🇽  Español"
+                retStr = "简体中文 + العربية"
             Case "de" 'Germany
                 retStr = "Deutsch"
             Case "es", "es,es-mx"
@@ -164,6 +164,10 @@ Public Module Languages
                 str = "ko"
             Case "简体中文 + Italian"
                 str = "it"
+            Case "简体中文 + Nederlands"
+                str = "nl"
+            Case "简体中文 + العربية"
+                str = "ar"
             Case Else
                 str = "none"
         End Select

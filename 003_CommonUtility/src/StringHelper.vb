@@ -54,9 +54,10 @@ Public Module StringHelper
         If CInt(srcSize.Width) > width Then
             While True
                 ' The suffix is measured with the text, so the final string, suffix included, is
-                ' no wider than width. Each pass drops one character from the end.
+                ' no wider than width. Each pass drops one character from the end. If the suffix
+                ' alone is wider than width, dst becomes just the suffix.
                 result = g.MeasureString(dst & suffix, font)
-                If result.Width <= width Then
+                If result.Width <= width OrElse dst = "" Then
                     dst &= suffix
                     Exit While
                 End If

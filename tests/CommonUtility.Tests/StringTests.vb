@@ -39,8 +39,11 @@ Public Class StringTests
         Dim dst As String = "x"
         Using bmp As New Bitmap(1, 1), g As Graphics = Graphics.FromImage(bmp)
             Assert.Equal(SizeF.Empty, StringHelper.CutOff("", g, SystemFonts.DefaultFont, 10, "…", dst))
+            Assert.Equal("", dst)
+            ' A column narrower than the suffix alone keeps only the suffix.
+            Assert.NotEqual(SizeF.Empty, StringHelper.CutOff("abc", g, SystemFonts.DefaultFont, 1, "…", dst))
         End Using
-        Assert.Equal("", dst)
+        Assert.Equal("…", dst)
     End Sub
 
 End Class

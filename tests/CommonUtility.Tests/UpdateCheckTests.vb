@@ -30,10 +30,10 @@ Public Class UpdateCheckTests
         Directory.Delete(served, True)
     End Sub
 
-    Private Sub Serve(version As String)
+    Private Sub Serve(version As String, Optional fullUpdate As String = "<fullupdate>True</fullupdate>")
         File.WriteAllText(Path.Combine(served, "vcu.xml"), String.Format(
             "<Ixvitro.example><version>{0}</version><diskurl>{1}package.7z</diskurl><date>2026-12-01</date>" &
-            "<fullupdate>True</fullupdate><installtype>patch</installtype></Ixvitro.example>", version, server.BaseUrl))
+            "{2}<installtype>patch</installtype></Ixvitro.example>", version, server.BaseUrl, fullUpdate))
     End Sub
 
     ''' <summary>The running process whose command line holds text, read from /proc.</summary>
@@ -100,6 +100,16 @@ Public Class UpdateCheckTests
         AutoUpdate.isAutoUpdate = False
 
         Assert.Contains("暂无更新", CheckAndCollect())
+    End Sub
+
+    <Fact>
+    Public Sub ANewerVersionWithFewerDigitsAndNoFullUpdateNodeIsFoundWhole()
+        ' 6.0 is newer than the local 5.2.3, though "60" is less than "523".
+        Serve("6.0", "")
+
+        Assert.Contains("未找到更新程序", CheckAndCollect())
+        Assert.Equal("patch", AutoUpdate.UpInfo.InstallType)
+        Assert.False(AutoUpdate.UpInfo.FullUpdate)
     End Sub
 
     <Fact>

@@ -66,9 +66,9 @@ Public Class AutoUpdate
 
 				versionNode = xmlDoc.SelectSingleNode("//" & StringHelper.StringToUpperOne(Companys.GetDomain) & "/version")
 				If Not versionNode Is Nothing AndAlso Not AppInfo.Version Is Nothing Then
-					Dim ver2 As String = versionNode.InnerText.Replace(".", "").ToString().Trim()
-					Dim ver1 As String = AppInfo.Version.Replace(".", "").ToString().Trim()
-					If CInt(ver1) < CInt(ver2) Then
+					Dim ver2 As String = versionNode.InnerText.Trim()
+					Dim ver1 As String = AppInfo.Version.Trim()
+					If New Version(ver1) < New Version(ver2) Then
 						LoadUpdateConfig = True
 					End If
 
@@ -86,7 +86,7 @@ Public Class AutoUpdate
 						UpInfo.IsSelectUpdate = xmlNode Is Nothing OrElse Convert.ToBoolean(xmlNode.InnerText.Trim())
 
 						xmlNode = xmlDoc.SelectSingleNode("//" & StringHelper.StringToUpperOne(Companys.GetDomain) & "/fullupdate")
-						UpInfo.FullUpdate = CBool(If(xmlNode IsNot Nothing, xmlNode.InnerText.Trim(), ""))
+						UpInfo.FullUpdate = xmlNode IsNot Nothing AndAlso CBool(xmlNode.InnerText.Trim())
 
 						xmlNode = xmlDoc.SelectSingleNode("//" & StringHelper.StringToUpperOne(Companys.GetDomain) & "/installtype")
 						UpInfo.InstallType = If(xmlNode IsNot Nothing, xmlNode.InnerText.Trim(), "")

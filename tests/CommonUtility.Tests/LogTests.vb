@@ -43,13 +43,18 @@ Public Class LogTests
             Assert.Equal({"[INFO] started", "[WARN] low disk", "[ERROR] failed", "shown"}, IO.File.ReadAllLines(traceFile))
         Finally
             LogManager.IsDebug = False
-            While Trace.Listeners.Count > listeners
-                Trace.Listeners(Trace.Listeners.Count - 1).Close()
-                Trace.Listeners.RemoveAt(Trace.Listeners.Count - 1)
-            End While
+            CloseListenersAbove(listeners)
         End Try
         Assert.True(LogManager.ClearLog())
         Assert.False(IO.File.Exists(traceFile))
+    End Sub
+
+    ''' <summary>Closes and removes the trace listeners that a test added above the first count.</summary>
+    Private Shared Sub CloseListenersAbove(count As Integer)
+        While Trace.Listeners.Count > count
+            Trace.Listeners(Trace.Listeners.Count - 1).Close()
+            Trace.Listeners.RemoveAt(Trace.Listeners.Count - 1)
+        End While
     End Sub
 
     <Fact>
@@ -69,10 +74,7 @@ Public Class LogTests
             Assert.Equal({"[INFO] set again"}, IO.File.ReadAllLines(traceFile))
             Assert.Equal(listeners + 1, Trace.Listeners.Count)
         Finally
-            While Trace.Listeners.Count > listeners
-                Trace.Listeners(Trace.Listeners.Count - 1).Close()
-                Trace.Listeners.RemoveAt(Trace.Listeners.Count - 1)
-            End While
+            CloseListenersAbove(listeners)
         End Try
     End Sub
 

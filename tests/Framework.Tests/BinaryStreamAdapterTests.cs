@@ -32,6 +32,8 @@ namespace Framework.Tests
                 Assert.Equal(0x1FFFFFFFFL, adapter.ReadInt64());
                 Assert.Equal(3, adapter.GetRemainingCount());
                 Assert.Equal(new byte[] { 9, 8, 7 }, adapter.ReadBytes(3));
+                adapter.SetPosition(22);
+                Assert.Equal(new byte[] { 8, 7 }, adapter.ReadBytes(4));
                 Assert.False(adapter.HasRemaining());
                 Assert.False(adapter.HasMoreData());
             }

@@ -296,14 +296,14 @@ namespace BinaryIO
         public byte[] ReadBytes(int count)
         {
             // The explicit check makes a negative count throw ArgumentOutOfRangeException. A count
-            // of 0 returns an empty array.
+            // of 0 returns an empty array, and near the end the array holds only the bytes left.
             if (count < 0)
             {
                 throw new ArgumentOutOfRangeException((string)GetMessage(2270));
             }
 
             byte[] result = new byte[count];
-            ReadStream(BaseStream, result, 0, count);
+            Array.Resize(ref result, ReadStream(BaseStream, result, 0, count));
             return result;
         }
 

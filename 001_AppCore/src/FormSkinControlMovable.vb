@@ -12,9 +12,9 @@ Public Partial Class FormSkinControlMovable
 #Region "事件处理器"
 
     '鼠标按下 记录 初始位置处理器
-    Private Sub MoveableControl_MouseDown(ByVal e As Object, ByVal m As MouseEventArgs)
+    Private Sub MoveableControl_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs)
 
-        Dim tCtrl As Control = TryCast(e, Control)
+        Dim tCtrl As Control = TryCast(sender, Control)
         If tCtrl Is Nothing Then
             Return
         End If
@@ -30,14 +30,14 @@ Public Partial Class FormSkinControlMovable
         FFormLocationOriginal = Me.Location
         ' The press point is stored in screen coordinates because the control moves with the form,
         ' so its client coordinates would shift during the drag.
-        FMouseLocationOriginal = tCtrl.PointToScreen(m.Location)
+        FMouseLocationOriginal = tCtrl.PointToScreen(e.Location)
         AddHandler tCtrl.MouseMove, AddressOf ControlForMove_MouseMove
     End Sub
 
     '鼠标移动 处理器
-    Private Sub ControlForMove_MouseMove(ByVal e As Object, ByVal m As MouseEventArgs)
+    Private Sub ControlForMove_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs)
 
-        Dim tCtrl As Control = TryCast(e, Control)
+        Dim tCtrl As Control = TryCast(sender, Control)
         If tCtrl Is Nothing Then
             Return
         End If
@@ -48,7 +48,7 @@ Public Partial Class FormSkinControlMovable
 
         ' Example: pressed at screen (100,100) with the form at (20,30); the mouse now at (110,95)
         ' puts the form at (30,25).
-        Dim tLocation As Point = tCtrl.PointToScreen(m.Location)
+        Dim tLocation As Point = tCtrl.PointToScreen(e.Location)
 
         '窗体新位置 = 鼠标位置发生偏移量 加上窗体位置
         Me.Location = New Point(FFormLocationOriginal.X + (tLocation.X - FMouseLocationOriginal.X), _
@@ -56,9 +56,9 @@ Public Partial Class FormSkinControlMovable
     End Sub
 
     '鼠标弹起 清除
-    Private Sub MoveableControl_MouseUp(ByVal e As Object, ByVal m As MouseEventArgs)
+    Private Sub MoveableControl_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs)
 
-        Dim tCtrl As Control = TryCast(e, Control)
+        Dim tCtrl As Control = TryCast(sender, Control)
         If FControlForMove Is Nothing Then
             Return
         End If

@@ -43,7 +43,7 @@ Partial Public Class FormSkinLayered
 
             Dim topPos As New SkinBase.Win32.Point(Me.Left, Me.Top)
 
-            Dim size__1 As New SkinBase.Win32.Size(Me.Width, Me.Height)
+            Dim windowSize As New SkinBase.Win32.Size(Me.Width, Me.Height)
 
             Dim blender As New SkinBase.Win32.BLENDFUNCTION()
 
@@ -61,7 +61,7 @@ Partial Public Class FormSkinLayered
             blender.AlphaFormat = 1
             blender.BlendFlags = 0
 
-            SkinBase.Win32.UpdateLayeredWindow(Me.Handle, dc, topPos, size__1, ptrcompatibleDC, pointSource, 0, blender, 2)
+            SkinBase.Win32.UpdateLayeredWindow(Me.Handle, dc, topPos, windowSize, ptrcompatibleDC, pointSource, 0, blender, 2)
         Finally
             ' The previous bitmap is selected back first, because a GDI bitmap still selected into
             ' a DC cannot be deleted.
@@ -80,8 +80,8 @@ Partial Public Class FormSkinLayered
 
 #Region "设置为窗体透明"
     Protected Sub SetTransparent()
-        Dim i As Integer = SkinBase.Win32.GetWindowLong(Me.Handle, -20)
-        SkinBase.Win32.SetWindowLong(Me.Handle, -20, i Or &H20)
+        Dim exStyle As Integer = SkinBase.Win32.GetWindowLong(Me.Handle, -20)
+        SkinBase.Win32.SetWindowLong(Me.Handle, -20, exStyle Or &H20)
     End Sub
 #End Region
 End Class

@@ -26,16 +26,16 @@ Partial Public Class FormSkinShadow
     Protected Sub SetComposited(composited As Boolean)
         Const WS_EX_COMPOSITED As Integer = &H2000000
         Const GWL_EXSTYLE As Integer = -20
-        Dim c As Integer
+        Dim exStyle As Integer
 
-        c = SkinBase.Win32.GetWindowLong(Handle, GWL_EXSTYLE)
+        exStyle = SkinBase.Win32.GetWindowLong(Handle, GWL_EXSTYLE)
         If (composited) Then
-            c = c Or WS_EX_COMPOSITED
+            exStyle = exStyle Or WS_EX_COMPOSITED
         Else
-            c = c And Not WS_EX_COMPOSITED
+            exStyle = exStyle And Not WS_EX_COMPOSITED
         End If
 
-        SkinBase.Win32.SetWindowLong(Handle, GWL_EXSTYLE, c)
+        SkinBase.Win32.SetWindowLong(Handle, GWL_EXSTYLE, exStyle)
     End Sub
 
 #End Region

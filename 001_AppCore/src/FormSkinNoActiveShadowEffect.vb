@@ -117,9 +117,8 @@ Public Class FormSkinNoActiveShadowEffect
         newMargin.Top = If(newMargin.Top < 0, 0, newMargin.Top)
         newMargin.Right = If(newMargin.Right < 0, 0, newMargin.Right)
         newMargin.Bottom = If(newMargin.Bottom < 0, 0, newMargin.Bottom)
-        Dim marginChanged As Boolean = (newMargin <> _extraMargin)
         ' An unchanged margin skips the resize and redraw.
-        If Not marginChanged Then
+        If newMargin = _extraMargin Then
             Return
         End If
         _extraMargin = newMargin

@@ -22,8 +22,7 @@ Public Class FormShadowed
             Return _roundStyle
         End Get
         Set(ByVal value As RoundStyle)
-            Dim refresh As Boolean = (_roundStyle <> value)
-            If Not refresh Then
+            If _roundStyle = value Then
                 Return
             End If
             _roundStyle = value
@@ -87,8 +86,7 @@ Public Class FormShadowed
     End Sub
 
     Protected Sub SetShadowStyle(ByVal style As FormShadowStyle)
-        Dim refresh As Boolean = (shadow IsNot Nothing)
-        If Not refresh Then
+        If shadow Is Nothing Then
             Return
         End If
         shadow.ShadowStyle = style

@@ -120,16 +120,12 @@ Namespace FormsBase
             Select Case ShadowStyle
                 Case FormShadowStyle.RoundGray
                     shadowBack = My.Resources.Shadow_gray_round
-                    Exit Select
                 Case FormShadowStyle.RectGray
                     shadowBack = My.Resources.Shadow_gray
-                    Exit Select
                 Case FormShadowStyle.RectBlue
                     shadowBack = My.Resources.Shadow_blue
-                    Exit Select
                 Case Else
                     shadowBack = Nothing
-                    Exit Select
             End Select
             Return shadowBack
         End Function

@@ -5,10 +5,10 @@ Public Class FormSkinShadowEffect
 
 #Region ""
     ''' <summary>
-    ''' 阴影窗体
+    ''' 投下阴影的窗体
     ''' </summary>
     ''' <remarks></remarks>
-    Private m_Shadow As FormSkinShadow
+    Private m_Owner As FormSkinShadow
 
     ''' <summary>
     ''' 阴影区域大小(四周)
@@ -17,9 +17,9 @@ Public Class FormSkinShadowEffect
     Private m_ShadowMargin As Padding
 #End Region
 
-    Public Sub New(ByVal shadow As FormSkinShadow)
+    Public Sub New(ByVal owner As FormSkinShadow)
         InitializeComponent()
-        m_Shadow = shadow
+        m_Owner = owner
         m_ShadowMargin = New Padding(10)
         CreateShadow()
         UpdateWindow()
@@ -31,25 +31,25 @@ Public Class FormSkinShadowEffect
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub CreateShadow()
-        If m_Shadow Is Nothing Then
+        If m_Owner Is Nothing Then
             Return
         End If
 
         AddHandler Me.Shown, AddressOf Me_Shown
 
-        AddHandler m_Shadow.LocationChanged, AddressOf Shadow_LocationChanged
+        AddHandler m_Owner.LocationChanged, AddressOf Owner_LocationChanged
 
-        AddHandler m_Shadow.Resize, AddressOf Shadow_Resize
+        AddHandler m_Owner.Resize, AddressOf Owner_Resize
 
-        AddHandler m_Shadow.VisibleChanged, AddressOf Shadow_VisibleChanged
+        AddHandler m_Owner.VisibleChanged, AddressOf Owner_VisibleChanged
 
-        Me.Visible = m_Shadow.Visible
+        Me.Visible = m_Owner.Visible
         ' The window is the followed form enlarged by the margin on every side, e.g. 400x300 with
         ' 10px margins gives 420x320 placed at (Left-10, Top-10).
-        Me.Width = m_Shadow.Width + m_ShadowMargin.Horizontal
-        Me.Height = m_Shadow.Height + m_ShadowMargin.Vertical
-        Me.Location = New Point(m_Shadow.Left - m_ShadowMargin.Left, m_Shadow.Top - m_ShadowMargin.Top)
-        Me.TopMost = m_Shadow.TopMost
+        Me.Width = m_Owner.Width + m_ShadowMargin.Horizontal
+        Me.Height = m_Owner.Height + m_ShadowMargin.Vertical
+        Me.Location = New Point(m_Owner.Left - m_ShadowMargin.Left, m_Owner.Top - m_ShadowMargin.Top)
+        Me.TopMost = m_Owner.TopMost
     End Sub
 #End Region
 
@@ -61,9 +61,9 @@ Public Class FormSkinShadowEffect
     Public Sub UpdateWindow()
         ' Bitmap cannot be created with zero width or height, so minimized or collapsed sizes skip
         ' drawing.
-        If m_Shadow IsNot Nothing AndAlso Me.Width > 0 AndAlso Me.Height > 0 Then
+        If m_Owner IsNot Nothing AndAlso Me.Width > 0 AndAlso Me.Height > 0 Then
             Try
-                Using shadowMap As New Bitmap(m_Shadow.Width + m_ShadowMargin.Horizontal, m_Shadow.Height + m_ShadowMargin.Vertical)
+                Using shadowMap As New Bitmap(m_Owner.Width + m_ShadowMargin.Horizontal, m_Owner.Height + m_ShadowMargin.Vertical)
 
                     ' Per-pixel alpha is needed for a soft edge; the default 32bppArgb bitmap
                     ' passes this check.
@@ -105,20 +105,20 @@ Public Class FormSkinShadowEffect
     ''' <remarks></remarks>
     Private Sub Me_Shown(ByVal sender As Object, ByVal e As EventArgs)
         ' Same offset as in CreateShadow, reapplied when this window is first shown.
-        Me.Location = New Point(m_Shadow.Left - m_ShadowMargin.Left, m_Shadow.Top - m_ShadowMargin.Top)
+        Me.Location = New Point(m_Owner.Left - m_ShadowMargin.Left, m_Owner.Top - m_ShadowMargin.Top)
     End Sub
-    Private Sub Shadow_LocationChanged(ByVal sender As Object, ByVal e As EventArgs)
-        Me.Location = New Point(m_Shadow.Left - m_ShadowMargin.Left, m_Shadow.Top - m_ShadowMargin.Top)
+    Private Sub Owner_LocationChanged(ByVal sender As Object, ByVal e As EventArgs)
+        Me.Location = New Point(m_Owner.Left - m_ShadowMargin.Left, m_Owner.Top - m_ShadowMargin.Top)
     End Sub
-    Private Sub Shadow_Resize(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub Owner_Resize(ByVal sender As Object, ByVal e As EventArgs)
         ' The bitmap size comes from the followed form's size, so the window is resized before it
         ' is redrawn.
-        Me.Width = m_Shadow.Width + m_ShadowMargin.Horizontal
-        Me.Height = m_Shadow.Height + m_ShadowMargin.Vertical
+        Me.Width = m_Owner.Width + m_ShadowMargin.Horizontal
+        Me.Height = m_Owner.Height + m_ShadowMargin.Vertical
         UpdateWindow()
     End Sub
-    Private Sub Shadow_VisibleChanged(ByVal sender As Object, ByVal e As EventArgs)
-        Me.Visible = m_Shadow.Visible
+    Private Sub Owner_VisibleChanged(ByVal sender As Object, ByVal e As EventArgs)
+        Me.Visible = m_Owner.Visible
     End Sub
 #End Region
 

@@ -116,12 +116,12 @@ Public Class FormSkinNoActiveShadow
     End Sub
     Private Sub UpdatePaint()
         Using path As GraphicsPath = GraphicsPathHelper.CreatePath(New Rectangle(Point.Empty, Me.Size), Radius, RoundStyle, True)
-            Dim _region As Region = New Region(path)
+            Dim formRegion As Region = New Region(path)
             ' The 1-pixel outline is unioned onto the fill region so edge pixels along the rounded
             ' border are not clipped.
             path.Widen(Pens.White)
-            _region.Union(path)
-            Me.Region = _region
+            formRegion.Union(path)
+            Me.Region = formRegion
         End Using
     End Sub
     Public Overloads Sub Show()

@@ -73,7 +73,7 @@ Public Class Utils
     End Sub
 
     Private Shared Function DecryptString(id As Integer) As String
-        Return CStr(Resources2.ResourceStrings.kuFqCv18RG(id))
+        Return CStr(Resources2.ResourceStrings.GetString(id))
     End Function
 
     Public Shared Sub DeleteFile(fileName As String)

@@ -3,7 +3,7 @@
 
 Namespace Resources2
     Public Class ResourceStrings
-        Public Shared Function kuFqCv18RG(ByVal id As Integer) As String
+        Public Shared Function GetString(ByVal id As Integer) As String
             Return String.Format("[string {0}]", id)
         End Function
     End Class

@@ -176,7 +176,7 @@ Partial Public Class FrmUpdate
     ''' <remarks></remarks>
     Private Sub webClient_DownloadProgressChanged(ByVal e As Object, ByVal g As System.Net.DownloadProgressChangedEventArgs)
         Try
-			Me.BeginInvoke(New ProgressHandler(AddressOf UpdateProgressValue), CInt(g.ProgressPercentage))
+			Me.BeginInvoke(New ProgressHandler(AddressOf UpdateProgressValue), g.ProgressPercentage)
 
 			Dim StateDetails As String
 			StateDetails = String.Format("Update Pack = {0}/{1}", StringHelper.GetFileSize(g.BytesReceived), StringHelper.GetFileSize(g.TotalBytesToReceive))

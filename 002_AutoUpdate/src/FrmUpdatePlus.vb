@@ -252,7 +252,7 @@ Partial Public Class FrmUpdatePlus
 
                                 mStream.Write(by, 0, osize)
 
-                                osize = stream.Read(by, 0, CInt(by.Length))
+                                osize = stream.Read(by, 0, by.Length)
 
                                 bIsShowProcess = watch.ElapsedMilliseconds >= 1000 '1秒刷新一次
 

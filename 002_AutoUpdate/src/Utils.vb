@@ -73,7 +73,7 @@ Public Class Utils
     End Sub
 
     Private Shared Function DecryptString(id As Integer) As String
-        Return CStr(Resources2.ResourceStrings.GetString(id))
+        Return Resources2.ResourceStrings.GetString(id)
     End Function
 
     Public Shared Sub DeleteFile(fileName As String)
@@ -135,7 +135,7 @@ Public Class Utils
                 i = i + 1
             End While
 
-            Dim num = CDbl(Math.Round(dblBytes, decimals))
+            Dim num = Math.Round(dblBytes, decimals)
             ' A size of 1024^9 bytes or more reaches index 9, past the table. The catch then
             ' returns an empty string.
             Dim result = num.ToString() & " " & sizes(CInt(Math.Round(i)))

@@ -78,8 +78,7 @@ Public Class Utils
 
     Public Shared Sub DeleteFile(fileName As String)
         Try
-            Dim b = File.Exists(fileName)
-            If b Then
+            If File.Exists(fileName) Then
 
                 File.Delete(fileName)
             End If
@@ -138,9 +137,7 @@ Public Class Utils
             Dim num = Math.Round(dblBytes, decimals)
             ' A size of 1024^9 bytes or more reaches index 9, past the table. The catch then
             ' returns an empty string.
-            Dim result = num.ToString() & " " & sizes(CInt(Math.Round(i)))
-
-            Return result
+            Return num.ToString() & " " & sizes(CInt(Math.Round(i)))
         Catch ex As Exception
 
         End Try
@@ -148,8 +145,6 @@ Public Class Utils
     End Function
 
     Public Shared Function GetHttpAcceptLanguage() As String
-
-        Dim retVal As String
 
         Dim primaryLang = "en"
         Dim subLang = "en"
@@ -163,15 +158,12 @@ Public Class Utils
 
         ' Gives "current culture;installed UI culture", for example "en-US;en-US". The "en"
         ' fallbacks apply only if reading a culture throws.
-        retVal = String.Format("{0};{1}", primaryLang, subLang)
-
-        Return retVal
+        Return String.Format("{0};{1}", primaryLang, subLang)
     End Function
 
     Public Shared Function GetMD5HashFromFile(fileName As String) As String
         Try
             Dim hash As Byte()
-            Dim md5Return As String
             ' A missing or locked file throws here, and the method returns an empty string.
             ' Otherwise the result is 32 lowercase hex characters.
             Dim fs As New FileStream(fileName, FileMode.Open)
@@ -187,9 +179,7 @@ Public Class Utils
                 text.Append(hash(i).ToString("x2"))
             Next
 
-            md5Return = text.ToString()
-
-            Return md5Return
+            Return text.ToString()
         Catch ex As Exception
         End Try
         Return String.Empty
@@ -202,9 +192,7 @@ Public Class Utils
             ' no resource has that name.
             Dim resourcePath = String.Format("{0}.{1}", "AutoUpdate", fileName)
 
-            Dim stream As Stream = Assembly.GetExecutingAssembly().GetManifestResourceStream(resourcePath)
-
-            Return stream
+            Return Assembly.GetExecutingAssembly().GetManifestResourceStream(resourcePath)
         Catch ex As Exception
         End Try
         Return Nothing
@@ -289,9 +277,7 @@ Public Class Utils
 
         ' Reads the first child element named key, or returns an empty string when the node,
         ' the key or the child is missing.
-        Dim retVal As String = If(xmlnode Is Nothing OrElse String.IsNullOrEmpty(key) OrElse xmlnode(key) Is Nothing, String.Empty, xmlnode(key).InnerText)
-
-        Return retVal
+        Return If(xmlnode Is Nothing OrElse String.IsNullOrEmpty(key) OrElse xmlnode(key) Is Nothing, String.Empty, xmlnode(key).InnerText)
 
     End Function
 
@@ -308,9 +294,7 @@ Public Class Utils
 
                     Dim bytes As Byte() = Convert.FromBase64String(content)
 
-                    Dim result = Encoding.UTF8.GetString(bytes)
-
-                    Return result
+                    Return Encoding.UTF8.GetString(bytes)
                 End If
             Catch ex As Exception
             End Try
@@ -324,9 +308,7 @@ Public Class Utils
             ' and trailing spaces are not encoded.
             content = content.Trim()
 
-            Dim result As String = If(String.IsNullOrEmpty(content), String.Empty, Trim(Convert.ToBase64String(Encoding.UTF8.GetBytes(content))))
-
-            Return result
+            Return If(String.IsNullOrEmpty(content), String.Empty, Trim(Convert.ToBase64String(Encoding.UTF8.GetBytes(content))))
         End Function
     End Class
 
@@ -346,7 +328,6 @@ Public Class Utils
     End Function
 
     Public Shared Function GetMD5FileName(input As String) As String
-        Dim md5Return As String
         Dim md5Hasher As System.Security.Cryptography.MD5 = System.Security.Cryptography.MD5.Create()
         Dim inputBytes As Byte() = md5Hasher.ComputeHash(Encoding.ASCII.GetBytes(input))
 
@@ -359,9 +340,7 @@ Public Class Utils
             text.Append(inputBytes(i).ToString("x2"))
         Next
 
-        md5Return = text.ToString()
-
-        Return md5Return
+        Return text.ToString()
     End Function
 
 End Class

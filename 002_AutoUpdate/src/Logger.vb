@@ -34,10 +34,10 @@ Public Class Logger
     Try
       ' Frame 0 is this method and frame 1 is its direct caller. A constructor caller yields no
       ' MethodInfo, so the entry is written without the tag.
-      Dim o = TryCast(New StackTrace().GetFrames()(1).GetMethod(), MethodInfo)
+      Dim caller = TryCast(New StackTrace().GetFrames()(1).GetMethod(), MethodInfo)
 
-      If o IsNot Nothing Then
-        method = o.Name
+      If caller IsNot Nothing Then
+        method = caller.Name
       End If
 
     Catch ex As Exception
@@ -57,10 +57,10 @@ Public Class Logger
   Public Sub [Error](ByVal ex As Exception)
     Dim method As String = String.Empty
     Try
-      Dim o = TryCast(New StackTrace().GetFrames()(1).GetMethod(), MethodInfo)
+      Dim caller = TryCast(New StackTrace().GetFrames()(1).GetMethod(), MethodInfo)
 
-      If o IsNot Nothing Then
-        method = o.Name
+      If caller IsNot Nothing Then
+        method = caller.Name
       End If
 
     Catch
@@ -88,10 +88,10 @@ Public Class Logger
   Public Sub Info(ByVal content As String)
     Dim method As String = String.Empty
     Try
-      Dim o = TryCast(New StackTrace().GetFrames()(1).GetMethod(), MethodInfo)
+      Dim caller = TryCast(New StackTrace().GetFrames()(1).GetMethod(), MethodInfo)
 
-      If o IsNot Nothing Then
-        method = o.Name
+      If caller IsNot Nothing Then
+        method = caller.Name
       End If
 
     Catch
@@ -138,10 +138,10 @@ Public Class Logger
   Public Sub Warn(ByVal content As String)
     Dim method As String = String.Empty
     Try
-      Dim o = TryCast(New StackTrace().GetFrames()(1).GetMethod(), MethodInfo)
+      Dim caller = TryCast(New StackTrace().GetFrames()(1).GetMethod(), MethodInfo)
 
-      If o IsNot Nothing Then
-        method = o.Name
+      If caller IsNot Nothing Then
+        method = caller.Name
       End If
 
     Catch ex As Exception
@@ -165,23 +165,23 @@ Public Class Logger
 #Region "Private methods"
 
   'Write log to file
-  Private Sub WriteLog(ByVal g As String, ByVal o As String)
+  Private Sub WriteLog(ByVal logType As String, ByVal content As String)
     Try
       ' An empty LogFile turns every call into a no-op, so nothing is logged until a path is set.
       Dim logFileExisted As Boolean = Not String.IsNullOrEmpty(LogFile)
       If logFileExisted Then
         ' Only when both type and content are empty, as from newLine, is a bare CRLF written with
         ' no timestamp.
-        If Not String.IsNullOrEmpty(g) OrElse Not String.IsNullOrEmpty(o) Then
-          o = String.Concat(DateTime.Now.ToString(Configer.LOG_DATE_FORMAT), " | ", g, " | ", o, vbCrLf)
+        If Not String.IsNullOrEmpty(logType) OrElse Not String.IsNullOrEmpty(content) Then
+          content = String.Concat(DateTime.Now.ToString(Configer.LOG_DATE_FORMAT), " | ", logType, " | ", content, vbCrLf)
         Else
-          o = vbCrLf
+          content = vbCrLf
         End If
 
         ' The file is opened, appended and closed on every entry, so no handle stays open between
         ' calls.
         Dim streamWriter As StreamWriter = File.AppendText(LogFile)
-        streamWriter.Write(o)
+        streamWriter.Write(content)
         streamWriter.Flush()
         streamWriter.Close()
       End If

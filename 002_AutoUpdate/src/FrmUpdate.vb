@@ -19,7 +19,7 @@ Partial Public Class FrmUpdate
     ''' Ham xu ly khi nhan nut Update
     ''' </summary>
     ''' <remarks></remarks>
-    Private Sub btnUpdate_Click(ByVal e As Object, ByVal g As EventArgs) Handles btnUpdate.Click
+    Private Sub btnUpdate_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnUpdate.Click
         Dim updateThread As System.Threading.Thread
         btnUpdate.Enabled = False
         btnCancel.Enabled = False
@@ -34,7 +34,7 @@ Partial Public Class FrmUpdate
     '''  thi tien cancel Form luon 
     ''' </summary>
     ''' <remarks></remarks>
-    Private Sub btnCancel_Click(ByVal e As Object, ByVal g As EventArgs) Handles btnCancel.Click
+    Private Sub btnCancel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnCancel.Click
         Me.Close()
     End Sub
 #Region " My Custom Procedure "
@@ -42,7 +42,7 @@ Partial Public Class FrmUpdate
 	''' Ham xu ly khi Form load
 	''' </summary>
 	''' <remarks></remarks>
-	Private Sub FrmUpdate_Load(ByVal e As Object, ByVal g As EventArgs) Handles MyBase.Load
+	Private Sub FrmUpdate_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
 		FileDownload = Path.Combine(Path.GetTempPath(), String.Format("{0}", Utils.MD5(UpdateInfo.DownloadURL & UpdateInfo.DownloadVersion, 32)))
 		Dim updater As String
 		updater = Application.StartupPath & "\Updater.exe"
@@ -70,7 +70,7 @@ Partial Public Class FrmUpdate
 	''' xu ly tien trinh thoat
 	''' </summary>
 	''' <remarks></remarks>
-	Private Sub FrmUpdate_Closing(ByVal e As Object, ByVal g As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+	Private Sub FrmUpdate_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
 		Try
 			webClient.CancelAsync()
 			' Application.Exit raises Closing on this form again; Mono does not stop that re-entry.
@@ -147,25 +147,25 @@ Partial Public Class FrmUpdate
     ''' Ham xu ly khi download file xong
     ''' </summary>
     ''' <remarks></remarks>
-    Private Sub webClient_DownloadFileCompleted(ByVal e As Object, ByVal g As ComponentModel.AsyncCompletedEventArgs)
+    Private Sub webClient_DownloadFileCompleted(ByVal sender As Object, ByVal e As ComponentModel.AsyncCompletedEventArgs)
         RemoveHandler webClient.DownloadFileCompleted, AddressOf webClient_DownloadFileCompleted
 
         Dim lock_ As Threading.EventWaitHandle
         Try
-            If IsNothing(g.Error) AndAlso Not g.Cancelled Then
+            If IsNothing(e.Error) AndAlso Not e.Cancelled Then
                 Me.OnDownloadFinished(True)
                 UpdaterLauncher.UpdaterStartup.WaitSeconds(1)
                 ' Su kien nay chay tren thread khac: dong Form tren thread giao dien
                 Me.Invoke(New MethodInvoker(AddressOf Me.Close))
-            ElseIf Not IsNothing(g.Error) Then
-                MessageBox.Show(g.Error.Message)
+            ElseIf Not IsNothing(e.Error) Then
+                MessageBox.Show(e.Error.Message)
             Else
                 MessageBox.Show("System is too late ???")
             End If
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         Finally
-            lock_ = CType(g.UserState, Threading.EventWaitHandle)
+            lock_ = CType(e.UserState, Threading.EventWaitHandle)
             lock_.Set()
         End Try
     End Sub
@@ -174,12 +174,12 @@ Partial Public Class FrmUpdate
     ''' Ham xu ly tien trinh download
     ''' </summary>
     ''' <remarks></remarks>
-    Private Sub webClient_DownloadProgressChanged(ByVal e As Object, ByVal g As System.Net.DownloadProgressChangedEventArgs)
+    Private Sub webClient_DownloadProgressChanged(ByVal sender As Object, ByVal e As System.Net.DownloadProgressChangedEventArgs)
         Try
-			Me.BeginInvoke(New ProgressHandler(AddressOf UpdateProgressValue), g.ProgressPercentage)
+			Me.BeginInvoke(New ProgressHandler(AddressOf UpdateProgressValue), e.ProgressPercentage)
 
 			Dim StateDetails As String
-			StateDetails = String.Format("Update Pack = {0}/{1}", StringHelper.GetFileSize(g.BytesReceived), StringHelper.GetFileSize(g.TotalBytesToReceive))
+			StateDetails = String.Format("Update Pack = {0}/{1}", StringHelper.GetFileSize(e.BytesReceived), StringHelper.GetFileSize(e.TotalBytesToReceive))
             Me.BeginInvoke(New StatusTextHandler(AddressOf SetStatusText), StateDetails)
         Catch ex As Exception
         End Try

@@ -4,8 +4,8 @@ Imports System.Threading
 
 Partial Public Class FrmUpdate
 	Private Delegate Sub StatusTextHandler(ByVal text As String)
-	Private Delegate Sub BusyStateHandler(ByVal isC As Boolean)
-	Private Delegate Sub ProgressHandler(ByVal R As Integer) 'Ham nay dung de cap nhat tien trinh update
+	Private Delegate Sub BusyStateHandler(ByVal isDone As Boolean)
+	Private Delegate Sub ProgressHandler(ByVal percent As Integer) 'Ham nay dung de cap nhat tien trinh update
 	Private FileDownload As String = "" 'Kieu string nay dung de chua tam dia chi cua file download
 	'Bien nay la doi tuong webclient dung de download file
 	Private webClient As Net.WebClient = Nothing
@@ -83,12 +83,10 @@ Partial Public Class FrmUpdate
 	''' <summary>
 	''' Ham nay dung de an Form khi download xong
 	''' </summary>
-	''' <param name="isC"></param>
+	''' <param name="isDone"></param>
 	''' <remarks></remarks>
-	Private Sub SetBusyState(ByVal isC As Boolean)
-		Dim defaultEnable As Boolean = isC
-
-		If defaultEnable = True Then
+	Private Sub SetBusyState(ByVal isDone As Boolean)
+		If isDone = True Then
 			Me.Hide()
 		End If
 	End Sub
@@ -97,11 +95,11 @@ Partial Public Class FrmUpdate
     ''' <summary>
     ''' Ham cap nhat gia tri cua progressbar
     ''' </summary>
-    ''' <param name="R"></param>
+    ''' <param name="percent"></param>
     ''' <remarks></remarks>
-    Private Sub UpdateProgressValue(ByVal R As Integer)
+    Private Sub UpdateProgressValue(ByVal percent As Integer)
 		Try
-			pbDownFile.Value = R
+			pbDownFile.Value = percent
 		Catch ex As Exception
 		End Try
 	End Sub
@@ -115,7 +113,7 @@ Partial Public Class FrmUpdate
 		lbState.Text = text
 	End Sub
 
-    Private Sub OnDownloadFinished(Optional ByVal isC As Boolean = True)
+    Private Sub OnDownloadFinished(Optional ByVal isDone As Boolean = True)
 		Me.BeginInvoke(New StatusTextHandler(AddressOf SetStatusText), "Downloading file update...")
 		Me.BeginInvoke(New BusyStateHandler(AddressOf SetBusyState), True)
 	End Sub

@@ -507,10 +507,10 @@ Partial Public Class FrmUpdatePlus
     End Sub
 
     Private Sub 普通更新软件(ByVal sender As Object, ByVal e As DoWorkEventArgs)
-        Compress()
+        InstallUpdate()
     End Sub
 
-    Private Sub Compress()
+    Private Sub InstallUpdate()
         Dim bforceUpdate As Boolean = UpdateInfo.FullUpdate
         If bforceUpdate Then
             WindowsInst()

@@ -43,13 +43,13 @@ Public Class AutoUpdater
         newFile = New FileStream(UpdateInfo.DownloadedFile, FileMode.Create, FileAccess.Write)
 
         Dim stream As Stream = httpWRes.GetResponseStream()
-        Dim by(1024 * 16) As Byte
-        Dim osize As Integer = stream.Read(by, 0, by.Length)
-        While osize > 0
-            newFile.Write(by, 0, osize)
-            downBytes += osize
+        Dim buffer(1024 * 16) As Byte
+        Dim readCount As Integer = stream.Read(buffer, 0, buffer.Length)
+        While readCount > 0
+            newFile.Write(buffer, 0, readCount)
+            downBytes += readCount
             DownloadProgressChanged()
-            osize = stream.Read(by, 0, by.Length)
+            readCount = stream.Read(buffer, 0, buffer.Length)
         End While
         stream.Close()
         newFile.Close()

@@ -238,21 +238,21 @@ Partial Public Class FrmUpdatePlus
 
                         receiveSize = fileSize
 
-                        Dim by(1024 * 16) As Byte
+                        Dim buffer(1024 * 16) As Byte
 
-                        Dim osize As Long = stream.Read(by, 0, by.Length)
+                        Dim readCount As Long = stream.Read(buffer, 0, buffer.Length)
 
                         Dim bIsShowProcess As Boolean
 
-                        While osize > 0
+                        While readCount > 0
 
-                            receiveSize = receiveSize + osize
+                            receiveSize = receiveSize + readCount
 
                             Try
 
-                                mStream.Write(by, 0, osize)
+                                mStream.Write(buffer, 0, readCount)
 
-                                osize = stream.Read(by, 0, by.Length)
+                                readCount = stream.Read(buffer, 0, buffer.Length)
 
                                 bIsShowProcess = watch.ElapsedMilliseconds >= 1000 '1秒刷新一次
 

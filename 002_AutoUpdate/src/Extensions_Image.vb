@@ -79,11 +79,11 @@ Public Module Extensions_Image
     ''' <summary>
     ''' 设置透明色,需要调整
     ''' </summary>
-    ''' <param name="iamge">需转换的图像</param>
+    ''' <param name="sourceImage">需转换的图像</param>
     <System.Runtime.CompilerServices.Extension()> _
-    Public Function SetTransparent(iamge As Image) As Image
+    Public Function SetTransparent(sourceImage As Image) As Image
         ' Work on a copy so the caller's image is left unchanged.
-        Dim p As New Bitmap(iamge)
+        Dim p As New Bitmap(sourceImage)
         ' The top-left pixel is taken as the background, and every pixel of exactly that
         ' colour becomes transparent.
         Dim color As Color = p.GetPixel(0, 0)

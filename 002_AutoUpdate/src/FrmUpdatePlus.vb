@@ -42,10 +42,10 @@ Partial Public Class FrmUpdatePlus
     Private Sub btnUpdate_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnUpdate.Click
         btnUpdate.Enabled = False
 
-        Dim t As New BackgroundWorker
-        AddHandler t.DoWork, AddressOf DownloadFileIgnoreInfo
+        Dim worker As New BackgroundWorker
+        AddHandler worker.DoWork, AddressOf DownloadFileIgnoreInfo
 
-        t.RunWorkerAsync()
+        worker.RunWorkerAsync()
         Me.TopMost = False
     End Sub
 
@@ -384,10 +384,10 @@ Partial Public Class FrmUpdatePlus
             Logger.Instance.[Error](ex)
         End Try
 
-        Dim t As New BackgroundWorker
-        AddHandler t.DoWork, AddressOf 普通更新软件
-        AddHandler t.RunWorkerCompleted, AddressOf 更新完成
-        t.RunWorkerAsync()
+        Dim worker As New BackgroundWorker
+        AddHandler worker.DoWork, AddressOf 普通更新软件
+        AddHandler worker.RunWorkerCompleted, AddressOf 更新完成
+        worker.RunWorkerAsync()
     End Sub
 
 #End Region
@@ -415,26 +415,26 @@ Partial Public Class FrmUpdatePlus
         End Try
 
         Try
-            Dim t As New Process()
+            Dim installer As New Process()
 
-            t.StartInfo.FileName = UpdateInfo.DownloadedFile
+            installer.StartInfo.FileName = UpdateInfo.DownloadedFile
 
             If UpdateInfo.InstallType = "S" OrElse UpdateInfo.InstallType = "SILENT" Then
-                t.StartInfo.Arguments = "/" & UpdateInfo.InstallType.ToUpper
+                installer.StartInfo.Arguments = "/" & UpdateInfo.InstallType.ToUpper
             End If
 
-            Logger.Instance.Info(String.Format("{0} {1}", t.StartInfo.FileName, t.StartInfo.Arguments))
+            Logger.Instance.Info(String.Format("{0} {1}", installer.StartInfo.FileName, installer.StartInfo.Arguments))
 
-            t.Start()
-            t.WaitForExit()
+            installer.Start()
+            installer.WaitForExit()
 
-            Logger.Instance.Info(String.Format("ExitCode:{0}", t.ExitCode))
+            Logger.Instance.Info(String.Format("ExitCode:{0}", installer.ExitCode))
 
-            If t.ExitCode <> 0 Then
-                MsgBox(String.Format("安装失败,ExitCode:{0}{1}", t.ExitCode, "。"), MsgBoxStyle.Critical, "软件版本更新")
-                t.StartInfo.Arguments = Nothing
-                t.Start()
-                t.WaitForExit()
+            If installer.ExitCode <> 0 Then
+                MsgBox(String.Format("安装失败,ExitCode:{0}{1}", installer.ExitCode, "。"), MsgBoxStyle.Critical, "软件版本更新")
+                installer.StartInfo.Arguments = Nothing
+                installer.Start()
+                installer.WaitForExit()
                 Process.Start(UpdateInfo.ExecutablePath)
                 End
             End If
@@ -469,8 +469,8 @@ Partial Public Class FrmUpdatePlus
             If bHasZip7 Then
                 Dim args As String = String.Format("x ""{1}"" -o""{0}"" -y", Path.GetDirectoryName(UpdateInfo.ExecutablePath), UpdateInfo.DownloadedFile)
 
-                Dim t As New Process()
-                With t
+                Dim extractor As New Process()
+                With extractor
                     With .StartInfo
                         .FileName = UpdateInfo.Zip7Path
                         .UseShellExecute = False
@@ -480,14 +480,14 @@ Partial Public Class FrmUpdatePlus
                         .Arguments = args
                     End With
 
-                    Logger.Instance.Info(String.Format("{0} {1}", t.StartInfo.FileName, t.StartInfo.Arguments))
+                    Logger.Instance.Info(String.Format("{0} {1}", extractor.StartInfo.FileName, extractor.StartInfo.Arguments))
 
                     .Start()
                     .BeginOutputReadLine()
                     .BeginErrorReadLine()
                     .WaitForExit()
 
-                    Logger.Instance.Info(String.Format("ExitCode:{0}", t.ExitCode))
+                    Logger.Instance.Info(String.Format("ExitCode:{0}", extractor.ExitCode))
 
                     Dim bDone As Boolean = .ExitCode = 0
                     If bDone Then

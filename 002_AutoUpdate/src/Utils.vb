@@ -207,32 +207,32 @@ Public Class Utils
         Dim intMaximumComponentLength As Integer = 0, intFileSystemFlags As Integer = 0
 
         Try
-            Dim text = New String(ControlChars.NullChar, 255)
+            Dim volumeName = New String(ControlChars.NullChar, 255)
 
-            Dim daid = New String(ControlChars.NullChar, 255)
+            Dim fileSystemName = New String(ControlChars.NullChar, 255)
 
             Dim letter As String = Directory.GetDirectoryRoot(Environment.GetFolderPath(Environment.SpecialFolder.System))
 
             ' The volume serial of the system drive's root, for example C:\, is the base of
             ' the machine identifier.
-            WinApi.GetVolumeInformation(letter, text, 256, id, intMaximumComponentLength, intFileSystemFlags, daid, 256)
+            WinApi.GetVolumeInformation(letter, volumeName, 256, id, intMaximumComponentLength, intFileSystemFlags, fileSystemName, 256)
 
             Dim strVolumeSerialNumber = CStr(id)
 
-            Dim daname = New StringBuilder(1024)
+            Dim volumeNameBuilder = New StringBuilder(1024)
 
-            Dim buf = New StringBuilder(1024)
+            Dim fileSystemNameBuilder = New StringBuilder(1024)
 
-            Dim capacity = daname.Capacity
+            Dim capacity = volumeNameBuilder.Capacity
 
-            Dim intVolumeSerialNumber As Integer = 0
+            Dim lengthAndFlags As Integer = 0
 
-            Dim id2 As Integer = 0
+            Dim volumeSerial As Integer = 0
 
-            WinApi.GetVolumeInformation(letter, daname, capacity, id2, intVolumeSerialNumber, intVolumeSerialNumber, buf, capacity)
+            WinApi.GetVolumeInformation(letter, volumeNameBuilder, capacity, volumeSerial, lengthAndFlags, lengthAndFlags, fileSystemNameBuilder, capacity)
 
             ' Each hex digit of the serial becomes its character code, so "a1" becomes "9749".
-            Dim serialHex = Convert.ToString(id2, 16)
+            Dim serialHex = Convert.ToString(volumeSerial, 16)
 
             Dim serialCodes = ""
 
@@ -241,25 +241,25 @@ Public Class Utils
                 serialCodes = serialCodes & CStr(Asc(serialHex.Substring(p, 1)))
             Next
 
-            Dim dmd5 = MD5(strVolumeSerialNumber & serialCodes, 32)
+            Dim serialHash = MD5(strVolumeSerialNumber & serialCodes, 32)
 
-            Dim dbyte = ""
+            Dim hashCodes = ""
 
             ' MD5 here yields 16 to 32 hex characters, and each adds two or three code digits.
             ' That gives at least 32 digits, so taking the first 20 below cannot run past the
             ' end.
-            For p = 0 To dmd5.Length - 1
+            For p = 0 To serialHash.Length - 1
 
-                dbyte = dbyte & CStr(Asc(dmd5.Substring(p, 1)))
+                hashCodes = hashCodes & CStr(Asc(serialHash.Substring(p, 1)))
             Next
 
             Dim tp As String
 
-            tp = dbyte.Substring(0, 20)
+            tp = hashCodes.Substring(0, 20)
 
-            Dim validOk As Boolean = String.IsNullOrEmpty(tp)
+            Dim isEmpty As Boolean = String.IsNullOrEmpty(tp)
 
-            If validOk = True Then
+            If isEmpty = True Then
 
                 tp = "unknow"
 

@@ -40,17 +40,17 @@ Public Module SystemOperation
     End Structure
 
     <DllImport("user32.dll", ExactSpelling:=True, CharSet:=CharSet.Auto, SetLastError:=True)>
-    Private Function ExitWindowsEx(p0 As Integer, p1 As Integer) As Boolean
+    Private Function ExitWindowsEx(uFlags As Integer, dwReason As Integer) As Boolean
     End Function
     Private Declare Auto Function OpenProcessToken Lib "advapi32.dll" (ByVal ProcessHandle As IntPtr, ByVal DesiredAccess As Integer, ByRef TokenHandle As IntPtr) As Boolean
     <DllImport("kernel32.dll", ExactSpelling:=True)> _
     Private Function GetCurrentProcess() As IntPtr
     End Function
     <DllImport("advapi32.dll", SetLastError:=True)> _
-    Private Function LookupPrivilegeValue(p0 As String, p1 As String, ByRef p2 As Long) As Boolean
+    Private Function LookupPrivilegeValue(lpSystemName As String, lpName As String, ByRef lpLuid As Long) As Boolean
     End Function
     <DllImport("advapi32.dll", ExactSpelling:=True, CharSet:=CharSet.Auto, SetLastError:=True)> _
-    Private Function AdjustTokenPrivileges(p0 As IntPtr, p1 As Boolean, ByRef p2 As TokPriv1Luid, p3 As Int32, p4 As IntPtr, p5 As IntPtr) As Boolean
+    Private Function AdjustTokenPrivileges(TokenHandle As IntPtr, DisableAllPrivileges As Boolean, ByRef NewState As TokPriv1Luid, BufferLength As Int32, PreviousState As IntPtr, ReturnLength As IntPtr) As Boolean
     End Function
     <DllImport("PowrProf.dll", CharSet:=CharSet.Auto, ExactSpelling:=True)>
     Public Function SetSuspendState(hiberate As Boolean, forceCritical As Boolean, disableWakeEvent As Boolean) As Boolean

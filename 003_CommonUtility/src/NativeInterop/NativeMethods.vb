@@ -15,7 +15,7 @@ Friend Class NativeMethods
 
     <DllImport("user32.dll")> _
     <System.Security.SuppressUnmanagedCodeSecurity> _
-    Public Shared Function EnumWindows(ByVal p0 As EnumWindowsProc, ByVal p1 As IntPtr) As Boolean
+    Public Shared Function EnumWindows(ByVal lpEnumFunc As EnumWindowsProc, ByVal lParam As IntPtr) As Boolean
     End Function
 
     <DllImport("user32.dll", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)> _
@@ -27,27 +27,27 @@ Friend Class NativeMethods
     End Function
 
     <DllImport("user32.dll", CharSet:=CharSet.Auto, SetLastError:=True)> _
-    Public Shared Function GetClassName(ByVal p0 As IntPtr, ByVal p1 As System.Text.StringBuilder, ByVal p2 As Integer) As Integer
+    Public Shared Function GetClassName(ByVal hWnd As IntPtr, ByVal lpClassName As System.Text.StringBuilder, ByVal nMaxCount As Integer) As Integer
     End Function
 
     <DllImport("user32.dll", SetLastError:=True)> _
-    Public Shared Function GetDC(ByVal p0 As IntPtr) As IntPtr
+    Public Shared Function GetDC(ByVal hWnd As IntPtr) As IntPtr
     End Function
 
     <DllImport("gdi32.dll", SetLastError:=True)> _
-    Public Shared Function GetDeviceCaps(ByVal p0 As IntPtr, ByVal p1 As Integer) As Integer
+    Public Shared Function GetDeviceCaps(ByVal hdc As IntPtr, ByVal nIndex As Integer) As Integer
     End Function
 
     <DllImport("user32.dll", CharSet:=CharSet.Ansi)> _
-    Public Shared Function GetWindowText(ByVal p0 As IntPtr, <Out> ByVal p1 As System.Text.StringBuilder, ByVal p2 As Integer) As Boolean
+    Public Shared Function GetWindowText(ByVal hWnd As IntPtr, <Out> ByVal lpString As System.Text.StringBuilder, ByVal nMaxCount As Integer) As Boolean
     End Function
 
     <DllImport("user32.dll", CharSet:=CharSet.Auto, SetLastError:=True)> _
-    Public Shared Function GetWindowTextLength(ByVal p0 As IntPtr) As Integer
+    Public Shared Function GetWindowTextLength(ByVal hWnd As IntPtr) As Integer
     End Function
 
     <DllImport("user32.dll", SetLastError:=True)> _
-    Public Shared Function GetWindowThreadProcessId(ByVal p0 As IntPtr, ByRef p1 As Integer) As Integer
+    Public Shared Function GetWindowThreadProcessId(ByVal hWnd As IntPtr, ByRef lpdwProcessId As Integer) As Integer
     End Function
 
     <DllImport("user32.dll", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)> _
@@ -56,11 +56,11 @@ Friend Class NativeMethods
     End Function
 
     <DllImport("user32.dll")> _
-    Public Shared Function ReleaseDC(ByVal p0 As IntPtr, ByVal p1 As IntPtr) As IntPtr
+    Public Shared Function ReleaseDC(ByVal hWnd As IntPtr, ByVal hDC As IntPtr) As IntPtr
     End Function
 
     <DllImport("user32.dll", CharSet:=CharSet.Auto, SetLastError:=True)> _
-    Public Shared Function SendMessage(ByVal p0 As IntPtr, ByVal p1 As UInteger, ByVal p2 As IntPtr, ByVal p3 As String) As IntPtr
+    Public Shared Function SendMessage(ByVal hWnd As IntPtr, ByVal Msg As UInteger, ByVal wParam As IntPtr, ByVal lParam As String) As IntPtr
     End Function
 
     <DllImport("user32.dll", SetLastError:=True)> _

@@ -49,7 +49,7 @@ Namespace MessagePro
         ''' error log
         ''' </summary>
         Public Sub e(ByVal content As String)
-            Dim class1 As String = String.Empty
+            Dim className As String = String.Empty
             Dim name As String = String.Empty
             Try
                 ' Frame 0 is this method and frame 1 is its direct caller. A constructor caller
@@ -60,13 +60,13 @@ Namespace MessagePro
 
                 If fun IsNot Nothing Then
                     name = fun.Name
-                    class1 = fun.DeclaringType.Name
+                    className = fun.DeclaringType.Name
                 End If
             Catch ex As Exception
             End Try
             ' The prefix is added only when both the class and method names were found.
-            If String.IsNullOrEmpty(class1) = False AndAlso String.IsNullOrEmpty(name) = False Then
-                log(enumLogType.ERRO, [String].Format("[{0}->{1}] {2}", class1, name, content))
+            If String.IsNullOrEmpty(className) = False AndAlso String.IsNullOrEmpty(name) = False Then
+                log(enumLogType.ERRO, [String].Format("[{0}->{1}] {2}", className, name, content))
             Else
                 log(enumLogType.ERRO, content)
             End If
@@ -119,7 +119,7 @@ Namespace MessagePro
         ''' information log
         ''' </summary>
         Public Sub i(ByVal content As String)
-            Dim class1 As String = String.Empty
+            Dim className As String = String.Empty
             Dim name As String = String.Empty
 
             Try
@@ -127,13 +127,13 @@ Namespace MessagePro
 
                 If fun IsNot Nothing Then
                     name = fun.Name
-                    class1 = fun.DeclaringType.Name
+                    className = fun.DeclaringType.Name
                 End If
             Catch ex As Exception
             End Try
 
-            If String.IsNullOrEmpty(class1) = False AndAlso String.IsNullOrEmpty(name) = False Then
-                log(enumLogType.Info, [String].Format("[{0}->{1}] {2}", class1, name, content))
+            If String.IsNullOrEmpty(className) = False AndAlso String.IsNullOrEmpty(name) = False Then
+                log(enumLogType.Info, [String].Format("[{0}->{1}] {2}", className, name, content))
             Else
                 log(enumLogType.Info, content)
             End If
@@ -191,7 +191,7 @@ Namespace MessagePro
         ''' warnning
         ''' </summary>
         Public Sub w(ByVal content As String)
-            Dim class1 As String = String.Empty
+            Dim className As String = String.Empty
             Dim name As String = String.Empty
             Try
 
@@ -199,14 +199,14 @@ Namespace MessagePro
 
                 If fun IsNot Nothing Then
                     name = fun.Name
-                    class1 = fun.DeclaringType.Name
+                    className = fun.DeclaringType.Name
                 End If
             Catch ex As Exception
             End Try
 
 
-            If String.IsNullOrEmpty(class1) = False AndAlso String.IsNullOrEmpty(name) = False Then
-                log(enumLogType.WARN, [String].Format("[{0}->{1}] {2}", class1, name, content))
+            If String.IsNullOrEmpty(className) = False AndAlso String.IsNullOrEmpty(name) = False Then
+                log(enumLogType.WARN, [String].Format("[{0}->{1}] {2}", className, name, content))
             Else
                 log(enumLogType.WARN, content)
             End If

@@ -22,8 +22,8 @@ Public Class Logger
     End Property
 
     Friend Shared Sub [error](ByVal content As Object)
-        Dim logType As String = String.Empty
-        Dim read As String = String.Empty
+        Dim typeName As String = String.Empty
+        Dim methodName As String = String.Empty
         Dim message As String = Nothing
 
         Try
@@ -32,15 +32,15 @@ Public Class Logger
             Dim mth As System.Reflection.MethodInfo = TryCast(New System.Diagnostics.StackTrace().GetFrames()(1).GetMethod(), System.Reflection.MethodInfo)
 
             If mth IsNot Nothing Then
-                read = mth.Name
-                logType = mth.DeclaringType.Name
+                methodName = mth.Name
+                typeName = mth.DeclaringType.Name
             End If
         Catch ex As Exception
         End Try
 
         message = content.ToString
-        If Not String.IsNullOrEmpty(logType) AndAlso Not String.IsNullOrEmpty(read) Then
-            message = String.Format("[{0}][{1}] {2}", logType, read, content.ToString)
+        If Not String.IsNullOrEmpty(typeName) AndAlso Not String.IsNullOrEmpty(methodName) Then
+            message = String.Format("[{0}][{1}] {2}", typeName, methodName, content.ToString)
         End If
 
         ' Only this method writes its text unencrypted.
@@ -48,20 +48,20 @@ Public Class Logger
     End Sub
 
     Friend Shared Sub wtf(ByVal content As Object)
-        Dim logType As String = String.Empty
-        Dim read As String = String.Empty
+        Dim typeName As String = String.Empty
+        Dim methodName As String = String.Empty
 
         Try
             Dim mth As System.Reflection.MethodInfo = TryCast(New System.Diagnostics.StackTrace().GetFrames()(1).GetMethod(), System.Reflection.MethodInfo)
             If mth IsNot Nothing Then
-                read = mth.Name
-                logType = mth.DeclaringType.Name
+                methodName = mth.Name
+                typeName = mth.DeclaringType.Name
             End If
         Catch ex As Exception
         End Try
 
-        If Not String.IsNullOrEmpty(logType) AndAlso Not String.IsNullOrEmpty(read) Then
-            content = String.Format("[{0}][{1}] {2}", logType, read, content)
+        If Not String.IsNullOrEmpty(typeName) AndAlso Not String.IsNullOrEmpty(methodName) Then
+            content = String.Format("[{0}][{1}] {2}", typeName, methodName, content)
         End If
         ' The label goes in before encryption, so only the "wtf - " marker is readable, and it
         ' tells these entries apart from [error] ones at the same level.
@@ -71,22 +71,22 @@ Public Class Logger
     End Sub
 
     Public Shared Sub i(ByVal content As String)
-        Dim logType As String = String.Empty
-        Dim read As String = String.Empty
+        Dim typeName As String = String.Empty
+        Dim methodName As String = String.Empty
         Dim message As String = Nothing
 
         Try
             Dim mth As System.Reflection.MethodInfo = TryCast(New System.Diagnostics.StackTrace().GetFrames()(1).GetMethod(), System.Reflection.MethodInfo)
             If mth IsNot Nothing Then
-                read = mth.Name
-                logType = mth.DeclaringType.Name
+                methodName = mth.Name
+                typeName = mth.DeclaringType.Name
             End If
         Catch ex As Exception
         End Try
 
         message = content
-        If Not String.IsNullOrEmpty(logType) AndAlso Not String.IsNullOrEmpty(read) Then
-            message = String.Format("[{0}][{1}] {2}", logType, read, content)
+        If Not String.IsNullOrEmpty(typeName) AndAlso Not String.IsNullOrEmpty(methodName) Then
+            message = String.Format("[{0}][{1}] {2}", typeName, methodName, content)
         End If
         ' Same order as in wtf: the "I - " marker stays readable while the label is encrypted with
         ' the text.
@@ -96,22 +96,22 @@ Public Class Logger
     End Sub
 
     Public Shared Sub w(ByVal content As String)
-        Dim logType As String = String.Empty
-        Dim read As String = String.Empty
+        Dim typeName As String = String.Empty
+        Dim methodName As String = String.Empty
         Dim message As String = Nothing
 
         Try
             Dim mth As System.Reflection.MethodInfo = TryCast(New System.Diagnostics.StackTrace().GetFrames()(1).GetMethod(), System.Reflection.MethodInfo)
             If mth IsNot Nothing Then
-                read = mth.Name
-                logType = mth.DeclaringType.Name
+                methodName = mth.Name
+                typeName = mth.DeclaringType.Name
             End If
         Catch ex As Exception
         End Try
 
         message = content
-        If Not String.IsNullOrEmpty(logType) AndAlso Not String.IsNullOrEmpty(read) Then
-            message = String.Format("[{0}][{1}] {2}", logType, read, content)
+        If Not String.IsNullOrEmpty(typeName) AndAlso Not String.IsNullOrEmpty(methodName) Then
+            message = String.Format("[{0}][{1}] {2}", typeName, methodName, content)
         End If
         message = "W - " + Utils.EncryptString(message, "")
 

@@ -9,13 +9,13 @@ Public Class XmlHelper
                                   ByVal value As String) As Boolean
 
         Dim element As XmlElement
-        Dim b As Boolean
+        Dim hasAttribute As Boolean
         Try
             Dim xmlDoc As New XmlDocument
             xmlDoc.Load(path)
             element = xmlDoc.SelectSingleNode(node)
-            b = Not attribute.Equals("")
-            If b = True Then
+            hasAttribute = Not attribute.Equals("")
+            If hasAttribute = True Then
                 element.SetAttribute(attribute, value)
             Else
                 element.InnerText = value
@@ -34,14 +34,14 @@ Public Class XmlHelper
 
         Dim currentNode As XmlNode
         Dim currentXe As XmlElement
-        Dim b As Boolean
+        Dim hasAttribute As Boolean
         Try
             Dim xmlDoc As New XmlDocument
             xmlDoc.Load(path)
             currentNode = xmlDoc.SelectSingleNode(node)
             currentXe = currentNode
-            b = Not attribute.Equals("")
-            If b = True Then
+            hasAttribute = Not attribute.Equals("")
+            If hasAttribute = True Then
                 currentXe.RemoveAttribute(attribute)
             Else
                 currentNode.ParentNode.RemoveChild(currentNode)
@@ -61,27 +61,27 @@ Public Class XmlHelper
                                   ByVal value As String) As Boolean
 
         Dim currentNode As XmlNode
-        Dim b1 As Boolean
-        Dim xe As XmlElement
-        Dim b2 As Boolean
-        Dim b3 As Boolean
+        Dim hasElement As Boolean
+        Dim newElement As XmlElement
+        Dim hasAttribute As Boolean
+        Dim hasNodeAttribute As Boolean
         Try
             Dim xmlDoc As New XmlDocument
             xmlDoc.Load(path)
             currentNode = xmlDoc.SelectSingleNode(node)
-            b1 = Not element.Equals("")
-            If b1 = True Then
-                xe = xmlDoc.CreateElement(element)
-                b2 = Not attribute.Equals("")
-                If b2 = True Then
-                    xe.SetAttribute(attribute, value)
+            hasElement = Not element.Equals("")
+            If hasElement = True Then
+                newElement = xmlDoc.CreateElement(element)
+                hasAttribute = Not attribute.Equals("")
+                If hasAttribute = True Then
+                    newElement.SetAttribute(attribute, value)
                 Else
-                    xe.InnerText = value
+                    newElement.InnerText = value
                 End If
-                currentNode.AppendChild(xe)
+                currentNode.AppendChild(newElement)
             Else
-                b3 = Not attribute.Equals("")
-                If b3 = True Then
+                hasNodeAttribute = Not attribute.Equals("")
+                If hasNodeAttribute = True Then
                     CType(currentNode, XmlElement).SetAttribute(attribute, value)
                 End If
             End If
@@ -96,16 +96,16 @@ Public Class XmlHelper
                                 ByVal node As String, _
                                 ByVal attribute As String) As String
         Dim str As String
-        Dim node2 As XmlNode
+        Dim selectedNode As XmlNode
         str = ""
         Try
             Dim xmlDoc As New XmlDocument
             xmlDoc.Load(path)
-            node2 = xmlDoc.SelectSingleNode(node)
+            selectedNode = xmlDoc.SelectSingleNode(node)
             If attribute.Equals("") Then
-                str = node2.InnerText
+                str = selectedNode.InnerText
             Else
-                str = node2.Attributes.ItemOf(attribute).Value
+                str = selectedNode.Attributes.ItemOf(attribute).Value
             End If
         Catch ex As Exception
         End Try

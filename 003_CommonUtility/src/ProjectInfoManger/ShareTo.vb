@@ -40,43 +40,43 @@ Public Class ShareTo
         Me.SelectedIcon = selectedIcon
     End Sub
 
-    Private Shared Function GetShareUrl(ByVal a As ShareDest, ByVal appName As String, ByVal appUrl As String) As String
+    Private Shared Function GetShareUrl(ByVal dest As ShareDest, ByVal appName As String, ByVal appUrl As String) As String
 
         Dim result As String
 
-        Dim FacebookOption As Boolean = (a = ShareDest.Facebook)
+        Dim FacebookOption As Boolean = (dest = ShareDest.Facebook)
 
-        Dim twitterOption As Boolean = (a = ShareDest.Twitter)
+        Dim twitterOption As Boolean = (dest = ShareDest.Twitter)
 
-        Dim gooleplusOption As Boolean = (a = ShareDest.GooglePlus)
+        Dim gooleplusOption As Boolean = (dest = ShareDest.GooglePlus)
 
-        Dim tumblrOption As Boolean = (a = ShareDest.Tumblr)
+        Dim tumblrOption As Boolean = (dest = ShareDest.Tumblr)
 
-        Dim myspaceOption As Boolean = (a = ShareDest.Myspace)
+        Dim myspaceOption As Boolean = (dest = ShareDest.Myspace)
 
-        Dim stumbleuponOption As Boolean = (a = ShareDest.StumbleUpon)
+        Dim stumbleuponOption As Boolean = (dest = ShareDest.StumbleUpon)
 
-        Dim linkdinOption As Boolean = (a = ShareDest.LinkedIn)
+        Dim linkdinOption As Boolean = (dest = ShareDest.LinkedIn)
 
-        Dim pinterestOption As Boolean = (a = ShareDest.Pinterest)
+        Dim pinterestOption As Boolean = (dest = ShareDest.Pinterest)
 
-        Dim diggOption As Boolean = (a = ShareDest.Digg)
+        Dim diggOption As Boolean = (dest = ShareDest.Digg)
 
-        Dim beboOption As Boolean = (a = ShareDest.Bebo)
+        Dim beboOption As Boolean = (dest = ShareDest.Bebo)
 
-        Dim doubanOption As Boolean = (a = ShareDest.Douban)
+        Dim doubanOption As Boolean = (dest = ShareDest.Douban)
 
-        Dim weiboOption As Boolean = (a = ShareDest.SinaWeibo)
+        Dim weiboOption As Boolean = (dest = ShareDest.SinaWeibo)
 
-        Dim qzoneOption As Boolean = (a = ShareDest.QZone)
+        Dim qzoneOption As Boolean = (dest = ShareDest.QZone)
 
-        Dim tencentweiboOption As Boolean = (a = ShareDest.TencentWeibo)
+        Dim tencentweiboOption As Boolean = (dest = ShareDest.TencentWeibo)
 
-        Dim qqOption As Boolean = (a = ShareDest.QQ)
+        Dim qqOption As Boolean = (dest = ShareDest.QQ)
 
-        Dim youtubeOption As Boolean = (a = ShareDest.YouTube)
+        Dim youtubeOption As Boolean = (dest = ShareDest.YouTube)
 
-        Dim noneOption As Boolean = (a = ShareDest.None)
+        Dim noneOption As Boolean = (dest = ShareDest.None)
 
         ' Select Case True runs the first case whose flag is set; at most one flag can be true for
         ' a given value.

@@ -10,10 +10,8 @@ Public Module FileDirectoryProcessor2
     ''' <param name="ext">no dot</param>
     ''' <remarks></remarks>
     Public Sub GetFileTitleAndExt(ByVal fileName As String, <Out()> ByRef title As String, <Out()> ByRef ext As String)
-        Dim ext_ As String = ""
-        Dim title_ As String = ext_
-        ext = ext_
-        title = title_
+        ext = ""
+        title = ""
 
         If String.IsNullOrEmpty(fileName) Then
             Return
@@ -41,7 +39,6 @@ Public Module FileDirectoryProcessor2
     ''' <returns>only file name without extension</returns>
     ''' <remarks></remarks>
     Public Function GetFileTitle(ByVal fullPath As String) As String
-        Dim result As String
         Dim title As String = Nothing
         Dim path As String = Nothing
         Dim name As String
@@ -65,9 +62,7 @@ Public Module FileDirectoryProcessor2
             End If
         End If
 
-        result = name
-
-        Return result
+        Return name
     End Function
     ''' <summary>
     ''' Get the file's directory path and name with extension
@@ -77,12 +72,8 @@ Public Module FileDirectoryProcessor2
     ''' <param name="name">file name with extension</param>
     ''' <remarks></remarks>
     Public Sub GetFileDirAndName(ByVal fullPath As String, <Out()> ByRef dir As String, <Out()> ByRef name As String)
-        Dim dir2, name2 As String
-
-        name2 = ""
-        dir2 = name2
-        name = name2
-        dir = dir2
+        name = ""
+        dir = ""
 
         If String.IsNullOrEmpty(fullPath) Then
             Return

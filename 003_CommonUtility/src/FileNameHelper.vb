@@ -23,7 +23,6 @@ Public Class FileNameHelper
         FileNameErrorChars = Path.GetInvalidFileNameChars()
     End Sub
     Private Shared Function ResolvePattern() As String
-        Dim result As String
         Dim number As Integer
         Dim text As String = Pattern
         Dim hasYear As Boolean = False
@@ -87,8 +86,7 @@ Public Class FileNameHelper
             number = GetNextNumber()
             text = text.Replace("%c", number.ToString())
         End If
-        result = text
-        Return result
+        Return text
     End Function
     Private Shared Function GenerateFileNameForDatetime() As String
         Dim currentTime As Date = Date.Now
@@ -110,21 +108,17 @@ Public Class FileNameHelper
     Public Shared Function GenerateFileName(fileNameRule As FileNameRule) As String
         Dim result As String
         Try
-            Dim num As Integer
-
             Select Case fileNameRule
                 Case FileNameRule.Pattern
                     result = GenerateFileNameForPattern()
                 Case FileNameRule.Datetime
                     result = GenerateFileNameForDatetime()
                 Case FileNameRule.Number
-                    num = GetNextNumber()
-                    result = num.ToString()
+                    result = GetNextNumber().ToString()
                 Case Else
                     result = GetFileNameFromTime()
             End Select
-        Catch exception1 As System.Exception
-            Dim exception = exception1
+        Catch exception As System.Exception
             log.ErrorFormat("generate filename errors. {0},{1}", fileNameRule.ToString(), exception.Message)
             result = "FileNameHelper_Generate_Errors"
         End Try

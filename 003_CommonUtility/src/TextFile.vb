@@ -12,12 +12,9 @@ Public Module TextFile
         Dim blnNotExist As Boolean
         blnNotExist = Not file.Exists
         Dim strReader As StreamReader
-        Dim obj1
 
         If blnNotExist = True Then
-            obj1 = Nothing
-            text = obj1
-            Return obj1
+            Return Nothing
         Else
             Try
                 ' WriteTemp keeps the password encrypted for the current Windows user.
@@ -35,7 +32,7 @@ Public Module TextFile
     Public Function WriteLog(ByVal _LogFile As String, ByVal Msg As String) As Boolean
         Dim isSuccess As Boolean
         Dim streamWrite As StreamWriter = Nothing
-        Dim now0 As DateTime
+        Dim logTime As DateTime
 
         isSuccess = False
         Try
@@ -44,8 +41,8 @@ Public Module TextFile
             Else
                 streamWrite = File.CreateText(_LogFile)
             End If
-            now0 = DateTime.Now
-            streamWrite.WriteLine("" + now0.ToString + "::" + Msg)
+            logTime = DateTime.Now
+            streamWrite.WriteLine("" + logTime.ToString + "::" + Msg)
             isSuccess = True
         Catch ex As Exception
         End Try

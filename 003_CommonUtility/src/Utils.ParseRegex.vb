@@ -12,15 +12,12 @@ Partial Public Class Utils
             If Not String.IsNullOrEmpty(str) Then
                 ' Valid JSON whose root is an array or scalar yields Nothing here. Invalid JSON is
                 ' caught below and also yields Nothing.
-                Dim json As JObject = TryCast(Newtonsoft.Json.JsonConvert.DeserializeObject(str), JObject)
-                Return json
+                Return TryCast(Newtonsoft.Json.JsonConvert.DeserializeObject(str), JObject)
             End If
         Catch ex As Exception
-            Dim json As JObject = Nothing
-            Return json
+            Return Nothing
         End Try
-        Dim json_ As JObject = Nothing
-        Return json_
+        Return Nothing
     End Function
 
     Public Shared Function ParseQueryStringFromDictionary(Params As Dictionary(Of Object, Object)) As String
@@ -31,11 +28,9 @@ Partial Public Class Utils
             For Each key As String In Params.Keys
                 values.Add(key & "=" & HttpUtility.UrlEncode(Params(key)))
             Next
-            Dim str As String = String.Join("&", values.ToArray())
-            Return str
+            Return String.Join("&", values.ToArray())
         Catch ex As Exception
-            Dim str As String = String.Empty
-            Return str
+            Return String.Empty
         End Try
     End Function
 
@@ -46,21 +41,17 @@ Partial Public Class Utils
                 ' Values are joined as stored, without URL-encoding.
                 values.Add(key & "=" & Params(key))
             Next
-            Dim str As String = String.Join("&", values.ToArray())
-            Return str
+            Return String.Join("&", values.ToArray())
         Catch
-            Dim str As String = String.Empty
-            Return str
+            Return String.Empty
         End Try
     End Function
 
     Public Shared Function ParseQueryStringToDictionary(str As String) As Dictionary(Of Object, Object)
         Try
-            Dim dic As Dictionary(Of Object, Object) = NameValueCollectionToDictionary(System.Web.HttpUtility.ParseQueryString(str), True)
-            Return dic
+            Return NameValueCollectionToDictionary(System.Web.HttpUtility.ParseQueryString(str), True)
         Catch ex As Exception
-            Dim dic As New Dictionary(Of Object, Object)()
-            Return dic
+            Return New Dictionary(Of Object, Object)()
         End Try
     End Function
 
@@ -68,19 +59,15 @@ Partial Public Class Utils
         Try
             If Not String.IsNullOrEmpty(url) Then
                 ' Relative addresses cannot be parsed and yield Nothing.
-                Dim u As New Uri(url)
-                Return u
+                Return New Uri(url)
             End If
         Catch ex As Exception
-            Dim u As Uri = Nothing
-            Return u
+            Return Nothing
         End Try
-        Dim u_ As Uri = Nothing
-        Return u_
+        Return Nothing
     End Function
 
     Public Shared Function ParseWindowSize(m_size As String, Optional min_size As Size = Nothing) As Size
-        Dim result As Size
         If Not String.IsNullOrEmpty(m_size) AndAlso m_size.Contains("x") Then
             Dim w As Integer = 0, h As Integer = 0
             ' Only a lowercase "x" separates the parts, and only the first two parts are read.
@@ -92,21 +79,17 @@ Partial Public Class Utils
                     ' 0x0 as having no minimum.
                     Dim ok2 As Boolean = min_size = New Size()
                     If ok2 Then
-                        result = New Size(w, h)
-                        Return result
+                        Return New Size(w, h)
                     ElseIf w < min_size.Width OrElse h < min_size.Height Then
                         ' A size below the minimum returns the same Size.Empty as unparsable text.
-                        result = Size.Empty
-                        Return result
+                        Return Size.Empty
                     Else
-                        result = New Size(w, h)
-                        Return result
+                        Return New Size(w, h)
                     End If
                 End If
             End If
         End If
-        result = Size.Empty
-        Return result
+        Return Size.Empty
     End Function
 
     Public Shared Function RegexGet(content As String, regexp As String, Optional IgnoreCase As Boolean = True) As String
@@ -114,13 +97,11 @@ Partial Public Class Utils
             ' Only the first match is returned. No match or an invalid pattern gives an empty
             ' string.
             For Each m As Match In Regex.Matches(content, regexp, CType(IIf(IgnoreCase, RegexOptions.IgnoreCase, RegexOptions.None), RegexOptions))
-                Dim str As String = m.ToString()
-                Return str
+                Return m.ToString()
             Next
         Catch
         End Try
-        Dim str_ As String = String.Empty
-        Return str_
+        Return String.Empty
     End Function
 
     Public Shared Function RegexGet(content As String, regexps As String(), Optional IgnoreCase As Boolean = True) As String
@@ -134,11 +115,9 @@ Partial Public Class Utils
                     Exit For
                 Next
             Next
-            Dim s As String = content
-            Return s
+            Return content
         Catch
-            Dim s As String = ""
-            Return s
+            Return ""
         End Try
     End Function
 
@@ -148,8 +127,7 @@ Partial Public Class Utils
         For Each m As Match In Regex.Matches(content, regexp, CType(IIf(IgnoreCase, RegexOptions.IgnoreCase, RegexOptions.None), RegexOptions))
             list.Add(m.ToString())
         Next
-        Dim arr As String() = list.ToArray()
-        Return arr
+        Return list.ToArray()
     End Function
 
     Public Shared Function RegexGetGroup(content As String, regexp As String, groupIndex As Integer, Optional IgnoreCase As Boolean = True) As String
@@ -159,14 +137,12 @@ Partial Public Class Utils
                 If groupIndex >= 0 Then
                     Dim gc As GroupCollection = m.Groups
                     If gc IsNot Nothing AndAlso gc.Count >= groupIndex Then
-                        Dim str As String = gc(groupIndex).ToString()
-                        Return str
+                        Return gc(groupIndex).ToString()
                     End If
                 End If
             Next
         Catch
         End Try
-        Dim str_ As String = String.Empty
-        Return str_
+        Return String.Empty
     End Function
 End Class

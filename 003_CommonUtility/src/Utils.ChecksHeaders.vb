@@ -246,11 +246,9 @@ Partial Public Class Utils
         End If
     End Sub
     Public Shared Function ParaseDictionaryFromJson(json As String) As Dictionary(Of Object, Object)
-        Dim rv1 As Dictionary(Of Object, Object)
         Dim rv As Dictionary(Of Object, Object)
         Try
-            rv1 = CType(JsonConvert.DeserializeObject(json, GetType(Dictionary(Of Object, Object))), Dictionary(Of Object, Object))
-            rv = rv1
+            rv = CType(JsonConvert.DeserializeObject(json, GetType(Dictionary(Of Object, Object))), Dictionary(Of Object, Object))
         Catch ex As Exception
             rv = Nothing
         End Try

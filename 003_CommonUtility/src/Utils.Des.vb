@@ -216,7 +216,6 @@ Partial Public Class Utils
     ''' <param name="Password">The password with which to encrypt.</param>
     ''' <returns>The encrypted Base64 string or the original string if encryption failed.</returns>
     Public Shared Function DESEncodeEncodeWithBase64(ClearString As String, Optional Password As String = "") As String
-        Dim a_return As String
         Try
 
             Password = CommonUtility.Utils.preventInject(Password)
@@ -250,15 +249,12 @@ Partial Public Class Utils
 
                 End Using
 
-                a_return = StrEncode
-                Return a_return
+                Return StrEncode
 
             End Using
         Catch ex As Exception
         End Try
-        a_return = ClearString
-
-        Return a_return
+        Return ClearString
 
     End Function
 
@@ -326,11 +322,11 @@ Partial Public Class Utils
         Return a_return
 
     End Function
-    Friend Shared Function NormalizeText(a As Object) As String
+    Friend Shared Function NormalizeText(text As Object) As String
 
-        a = CStr(a).Replace(" ", "")
+        text = CStr(text).Replace(" ", "")
 
-        Return CStr(a)
+        Return CStr(text)
     End Function
     Public Shared Sub FixHostsEntryForSupportDomain()
 

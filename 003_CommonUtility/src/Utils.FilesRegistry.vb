@@ -15,19 +15,16 @@ Partial Public Class Utils
     ''' or input made Regex throw.
     ''' </summary>
     Public Shared Function RegexGetGroups(content As String, regexp As String, Optional IgnoreCase As Boolean = True) As GroupCollection
-        Dim result As GroupCollection
         Try
             Dim mc As IEnumerator
             mc = Regex.Matches(content, regexp, If(IgnoreCase, RegexOptions.IgnoreCase, RegexOptions.None)).GetEnumerator()
             ' The loop never gets past its first pass because it returns right away.
             While mc.MoveNext()
-                result = DirectCast(mc.Current, Match).Groups
-                Return result
+                Return DirectCast(mc.Current, Match).Groups
             End While
         Catch e As Exception
         End Try
-        result = Nothing
-        Return result
+        Return Nothing
     End Function
 
     Public Shared Function RemoveHtmlTags(result As String) As String
@@ -165,8 +162,7 @@ Partial Public Class Utils
     End Function
 
     Public Shared Function ScheduledTimerWithInterval(interval As Integer, repeats As Boolean, callback As Func(Of Long, Boolean)) As Object
-        Dim timer As Object = Nothing
-        Return timer
+        Return Nothing
     End Function
 
     Public Shared Sub SendDirToRecycleBin(dir As String)
@@ -231,14 +227,12 @@ Partial Public Class Utils
         Dim Stream As Byte() = System.Text.Encoding.UTF8.GetBytes(ClearString)
         Dim EncryptStream As Byte() = HMAC.ComputeHash(Stream)
         Dim sb As StringBuilder = New StringBuilder()
-        Dim bb As Byte() = EncryptStream
         Dim j As Integer
-        While j < bb.Length
-            Dim b As Byte = bb(j)
+        While j < EncryptStream.Length
+            Dim b As Byte = EncryptStream(j)
             sb.Append(b.ToString("X2"))
             j += 1
         End While
-        Dim SHA1String As String = sb.ToString()
-        Return SHA1String
+        Return sb.ToString()
     End Function
 End Class

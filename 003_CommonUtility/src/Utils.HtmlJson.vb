@@ -188,8 +188,6 @@ Partial Public Class Utils
                                                ByVal key As String,
                    Optional ByVal default_value As Object = "") As Object
 
-        Dim Ret As Object
-
         Try
 
             If Not json Is Nothing Then
@@ -197,8 +195,7 @@ Partial Public Class Utils
                 ' The indexer returns Nothing only for a missing key. A JSON null is still a
                 ' JValue, so it is returned instead of the default.
                 If Not json(key) Is Nothing Then
-                    Ret = json(key)
-                    Return Ret
+                    Return json(key)
                 End If
 
             End If
@@ -209,9 +206,7 @@ Partial Public Class Utils
 
         End Try
 
-        Ret = [default_value]
-
-        Return Ret
+        Return [default_value]
 
     End Function
 
@@ -220,8 +215,6 @@ Partial Public Class Utils
                                                ByVal keys As String(),
               Optional ByVal default_value As Object = Nothing) As String
 
-        Dim Ret As String
-
         Try
 
             If Not keys Is Nothing Then
@@ -229,24 +222,20 @@ Partial Public Class Utils
                 For Each _key As String In keys
 
                     If json.GetType.ToString <> "Newtonsoft.Json.Linq.JObject" Then
-                        Ret = [default_value]
-                        Return Ret
+                        Return [default_value]
                     End If
 
                     json = json(_key)
 
                     If json Is Nothing Then
-                        Ret = [default_value]
-                        Return Ret
+                        Return [default_value]
                     End If
 
                 Next
 
                 ' An empty keys array returns the input's own text. A keys array of Nothing falls
                 ' through to default_value.
-                Ret = json.ToString()
-
-                Return Ret
+                Return json.ToString()
 
             End If
 
@@ -254,17 +243,12 @@ Partial Public Class Utils
             LogException(ex)
         End Try
 
-        Ret = [default_value]
-
-        Return Ret
+        Return [default_value]
 
     End Function
 
     Public Shared Function GetJsonValueFromKey(ByVal json As Object,
                                                ByVal keys As String()) As Object
-
-        Dim Ret As Object
-
 
         Try
 
@@ -273,8 +257,7 @@ Partial Public Class Utils
                 For Each _key As String In keys
 
                     If json.GetType.ToString <> "Newtonsoft.Json.Linq.JObject" Then
-                        Ret = json
-                        Return Ret
+                        Return json
                     End If
 
                     ' A missing key gives Nothing here. The next key then throws on GetType, and
@@ -283,9 +266,7 @@ Partial Public Class Utils
 
                 Next
 
-                Ret = json
-
-                Return Ret
+                Return json
 
             End If
 
@@ -295,9 +276,7 @@ Partial Public Class Utils
 
         End Try
 
-        Ret = Nothing
-
-        Return Ret
+        Return Nothing
 
     End Function
 

@@ -65,7 +65,6 @@ Partial Public Class Utils
 	''' </summary>
 	Public Shared Function GetOSLanguage() As String
 		Dim CultureName As String
-		Dim flag As Boolean
 
 		CultureName = String.Empty
 
@@ -75,9 +74,7 @@ Partial Public Class Utils
 		End Try
 
 
-		flag = String.IsNullOrWhiteSpace(CultureName)
-
-		If flag = True Then
+		If String.IsNullOrWhiteSpace(CultureName) Then
 			Try
 				CultureName = System.Globalization.CultureInfo.InstalledUICulture.Name
 			Catch e As Exception
@@ -85,9 +82,7 @@ Partial Public Class Utils
 		End If
 
 
-		flag = String.IsNullOrWhiteSpace(CultureName)
-
-		If flag = True Then
+		If String.IsNullOrWhiteSpace(CultureName) Then
 			CultureName = ""
 		End If
 
@@ -107,12 +102,7 @@ Partial Public Class Utils
 		Dim foundProcess As Process
 		foundProcess = Nothing
 
-		Dim flag As Boolean
-
-
-		flag = String.IsNullOrWhiteSpace(id)
-
-		If flag = False Then
+		If Not String.IsNullOrWhiteSpace(id) Then
 			Try
 				foundProcess = Process.GetProcessById(Integer.Parse(id))
 				Return foundProcess
@@ -205,25 +195,20 @@ Partial Public Class Utils
 	''' when every attempt fails.
 	''' </summary>
 	Public Shared Function GetRandomUnusedPort(Ports As Integer()) As Integer
-		Dim result As Integer
-		Dim Random As Integer
-		Dim flag As Boolean
+		Dim freePort As Integer
 		Dim retryCount As Integer
 
-		flag = (Ports Is Nothing)
-
-		If flag Then
+		If Ports Is Nothing Then
 			retryCount = 0
 			Do
 				Try
 					Dim listener = New TcpListener(IPAddress.Loopback, 0)
 
 					listener.Start()
-					Random = DirectCast(listener.LocalEndpoint, IPEndPoint).Port
+					freePort = DirectCast(listener.LocalEndpoint, IPEndPoint).Port
 					listener.[Stop]()
 
-					result = Random
-					Return result
+					Return freePort
 				Catch e As Exception
 					retryCount += 1
 				End Try
@@ -234,20 +219,16 @@ Partial Public Class Utils
 					Dim listener = New TcpListener(IPAddress.Loopback, port)
 
 					listener.Start()
-					Random = DirectCast(listener.LocalEndpoint, IPEndPoint).Port
+					freePort = DirectCast(listener.LocalEndpoint, IPEndPoint).Port
 					listener.[Stop]()
 
-					result = Random
-					Return result
+					Return freePort
 				Catch e As Exception
 				End Try
 			Next
 		End If
 
-		Random = 54321
-		result = Random
-
-		Return result
+		Return 54321
 	End Function
 
 
@@ -293,28 +274,19 @@ Partial Public Class Utils
 	''' Returns an empty string for a null key, a blank name, a missing value or any error.
 	''' </summary>
 	Public Shared Function GetRegistryValue(registryKey As RegistryKey, keyName As String) As String
-		Dim result As String
-		Dim registryValue As String
 		Dim value As Object
-		Dim flag As Boolean
 
 		Try
-			flag = (registryKey IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(keyName))
-			If flag Then
+			If registryKey IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(keyName) Then
 				value = registryKey.GetValue(keyName)
-				flag = (value IsNot Nothing)
-				If flag Then
-					registryValue = value.ToString()
-					result = registryValue
-					Return result
+				If value IsNot Nothing Then
+					Return value.ToString()
 				End If
 			End If
 		Catch e As Exception
 		End Try
 
-		registryValue = String.Empty
-		result = registryValue
-		Return result
+		Return String.Empty
 	End Function
 
 	''' <summary>
@@ -323,9 +295,7 @@ Partial Public Class Utils
 	Public Shared Function GetResource(fileName As String, Optional assembly As Assembly = Nothing) As Stream
 		'https://stackoverflow.com/questions/3314140/how-to-read-embedded-resource-text-file
 		Try
-			Dim flag As Boolean = assembly Is Nothing
-
-			If flag Then
+			If assembly Is Nothing Then
 				assembly = Assembly.GetEntryAssembly()
 			End If
 

@@ -43,7 +43,7 @@ Public Class AutoUpdate
 	'是否加载完成
 	Private Shared UpdateConfigLoadComplete As Boolean
 	' Determines whether new version is available
-	Private Shared init As Boolean
+	Private Shared hasNewVersion As Boolean
 	Public Shared isAutoUpdate As Boolean = True
 
 	''' <summary>
@@ -66,9 +66,9 @@ Public Class AutoUpdate
 
 				versionNode = xmlDoc.SelectSingleNode("//" & StringHelper.StringToUpperOne(Companys.GetDomain) & "/version")
 				If Not versionNode Is Nothing AndAlso Not AppInfo.Version Is Nothing Then
-					Dim ver2 As String = versionNode.InnerText.Trim()
-					Dim ver1 As String = AppInfo.Version.Trim()
-					If New Version(ver1) < New Version(ver2) Then
+					Dim serverVersion As String = versionNode.InnerText.Trim()
+					Dim currentVersion As String = AppInfo.Version.Trim()
+					If New Version(currentVersion) < New Version(serverVersion) Then
 						LoadUpdateConfig = True
 					End If
 
@@ -117,7 +117,7 @@ Public Class AutoUpdate
 	Public Shared Sub CheckUpdateNew()
 		Dim updateThr As Thread = New Thread(AddressOf ThreadUpdate)
 		UpdateConfigLoadComplete = False
-		init = False
+		hasNewVersion = False
 		updateThr.Start()
 		Dim tmr = New System.Windows.Forms.Timer
 		AddHandler tmr.Tick, AddressOf Tmr_Tick
@@ -134,7 +134,7 @@ Public Class AutoUpdate
 		Dim errorStr = String.Empty
 		Try
 
-			init = LoadUpdateConfig()
+			hasNewVersion = LoadUpdateConfig()
 		Catch ex As System.Net.WebException
 			errorStr = "获取服务器更新信息-错误 "
 		Catch ex As FileNotFoundException
@@ -160,7 +160,7 @@ Public Class AutoUpdate
 				tmr.Dispose()
 			End If
 
-			If init Then
+			If hasNewVersion Then
 				Dim updateExe As String = System.Windows.Forms.Application.StartupPath & "/IOOBDBUSCOM.exe"
 
 				If Not File.Exists(updateExe) Then

@@ -14,16 +14,16 @@ Public Class LangUtils
         Dim Files() As String
         ' True when no path is given, in which case the "Languages" folder beside the program is
         ' used.
-        Dim CustomLangPath As Boolean = String.IsNullOrEmpty(LangPath)
-        If CustomLangPath = True Then
+        Dim DefaultLangPath As Boolean = String.IsNullOrEmpty(LangPath)
+        If DefaultLangPath = True Then
             Me.LangPath = Application.StartupPath
             Me.LangPath = Path.Combine(Me.LangPath, "Languages")
         Else
             Me.LangPath = LangPath
         End If
 
-        Dim Langini As Boolean = Not Directory.Exists(Me.LangPath)
-        If Langini Then
+        Dim missingDir As Boolean = Not Directory.Exists(Me.LangPath)
+        If missingDir Then
             ' Thrown before any file is read, so a missing folder never yields a partial list.
             Throw New Exception(String.Format("Langpath {0} does not exist", Me.LangPath))
         End If
@@ -35,17 +35,17 @@ Public Class LangUtils
             ' A file that fails to parse, has a non-object root or lacks "LanguageInfo" is
             ' skipped, and the rest still load.
             Try
-                Dim jsonObject As String
+                Dim displayName As String
                 Using sr As StreamReader = File.OpenText(langFile)
                     Using reader As JsonTextReader = New JsonTextReader(sr)
                         Dim o As JObject = CType(JToken.ReadFrom(reader), JObject)
-                        jsonObject = o("LanguageInfo").ToString()
+                        displayName = o("LanguageInfo").ToString()
                     End Using
                 End Using
-                If Not jsonObject Is Nothing Then
+                If Not displayName Is Nothing Then
                     Dim origfilename As String = Path.GetFileNameWithoutExtension(langFile)
                     Dim objLangInfo As New LangInfo()
-                    objLangInfo.DisplayName = jsonObject
+                    objLangInfo.DisplayName = displayName
                     objLangInfo.FilePath = langFile
                     objLangInfo.LanguageName = origfilename
                     objLangInfo.ImageFile = GetImageFile(origfilename)

@@ -27,10 +27,10 @@ Public Module Languages
 
 
     Public Function GetCorrectLangName(ByVal langName As String) As String
-        Dim retStr, langNameX As String
+        Dim matchedName As String
         Dim dicLangName As String()
-        Dim kk As Integer
-        Dim flag, langFull As Boolean
+        Dim index As Integer
+        Dim differs, langFull As Boolean
 
         langFull = langName = "🇲🇽 Español"
 
@@ -41,25 +41,24 @@ Public Module Languages
         dicLangName = New String() {"English", "Français", "中文(繁體)", "简体中文", "Deutsch", "中文(简体)", "简体中文 + English", "简体中文 + 繁體中文", "简体中文 + Français", "简体中文 + Deutsch", "简体中文 + Español", "简体中文 + Русский", "Español", "简体中文 + 日本語", "简体中文 + Português", _
        "🇲🇽  Español", "简体中文 + Srpski", "简体中文 + 한국어", "简体中文 + Italian", "简体中文 + Nederlands", "简体中文 + العربية"}
 
-        kk = 0
+        index = 0
         While True
             ' A name not in the list falls back to "中文(简体)".
-            If kk >= dicLangName.Length Then
-                langNameX = "中文(简体)"
+            If index >= dicLangName.Length Then
+                matchedName = "中文(简体)"
                 Exit While
             End If
             ' The match ignores case, but the caller's own spelling is returned, not the list
             ' entry.
-            flag = dicLangName(kk).ToLower() <> langName.ToLower()
-            If Not flag Then
-                langNameX = langName
+            differs = dicLangName(index).ToLower() <> langName.ToLower()
+            If Not differs Then
+                matchedName = langName
                 Exit While
             End If
-            kk = kk + 1
+            index = index + 1
         End While
 
-        retStr = langNameX
-        Return retStr
+        Return matchedName
     End Function
 
 

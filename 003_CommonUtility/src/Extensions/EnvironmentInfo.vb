@@ -3,24 +3,23 @@ Namespace Global.Extensions
 Module EnvironmentInfo
 
     Public Function GetSystemVersion() As CommonUtility.SystemVersion
-        Dim result As SystemVersion
-        Dim majorVersion As Integer = 0, minorVersion As Integer = 0, minorVersion2 As Integer = 0, minorVersion1 As Integer = 0
+        Dim majorVersion As Integer = 0, nt5Minor As Integer = 0, nt6Minor As Integer = 0, win9xMinor As Integer = 0
         ' Starting at UnKnown means any unmatched inner case still returns a defined value.
-        Dim semiVer As SystemVersion = SystemVersion.UnKnown
+        Dim detected As SystemVersion = SystemVersion.UnKnown
         Dim osInfo As OperatingSystem = System.Environment.OSVersion
 
         Select Case osInfo.Platform
             Case PlatformID.Win32Windows
-                minorVersion1 = osInfo.Version.Minor
+                win9xMinor = osInfo.Version.Minor
                 ' Only the minor number is checked here; values other than 0, 10 and 90 leave
                 ' UnKnown.
-                Select Case minorVersion1
+                Select Case win9xMinor
                     Case 0
-                        semiVer = SystemVersion.Win95
+                        detected = SystemVersion.Win95
                     Case 10
-                        semiVer = SystemVersion.Win98
+                        detected = SystemVersion.Win98
                     Case 90
-                        semiVer = SystemVersion.WinMe
+                        detected = SystemVersion.WinMe
                 End Select
 
             Case PlatformID.Win32NT
@@ -29,46 +28,44 @@ Module EnvironmentInfo
                 ' UnKnown.
                 Select Case majorVersion
                     Case 4
-                        semiVer = SystemVersion.NT40
+                        detected = SystemVersion.NT40
                     Case 3
-                        semiVer = SystemVersion.NT351
+                        detected = SystemVersion.NT351
                     Case 5
-                        minorVersion = osInfo.Version.Minor
-                        Select Case minorVersion
+                        nt5Minor = osInfo.Version.Minor
+                        Select Case nt5Minor
                             Case 0
-                                semiVer = SystemVersion.Win2000
+                                detected = SystemVersion.Win2000
                             ' Any 5.x version other than 5.0 is reported as XP, so 5.1 and 5.2
                             ' both give XP.
                             Case Else
-                                semiVer = SystemVersion.XP
+                                detected = SystemVersion.XP
                         End Select
                     Case 6
-                        minorVersion2 = osInfo.Version.Minor
-                        Select Case minorVersion2
+                        nt6Minor = osInfo.Version.Minor
+                        Select Case nt6Minor
                             Case 0
-                                semiVer = SystemVersion.Vista
+                                detected = SystemVersion.Vista
                             Case 1
-                                semiVer = SystemVersion.Win7
+                                detected = SystemVersion.Win7
                             ' Every 6.x version with a minor number above 1 is reported as Win8,
                             ' so 6.2 and 6.3 both give Win8.
                             Case Else
-                                semiVer = SystemVersion.Win8
+                                detected = SystemVersion.Win8
                         End Select
                 End Select
 
             Case PlatformID.Win32S
-                semiVer = SystemVersion.Win32S
+                detected = SystemVersion.Win32S
             Case PlatformID.WinCE
-                semiVer = SystemVersion.WinCE
+                detected = SystemVersion.WinCE
             Case PlatformID.Unix
-                semiVer = SystemVersion.Unix
+                detected = SystemVersion.Unix
             Case Else
-                semiVer = SystemVersion.UnKnown
+                detected = SystemVersion.UnKnown
         End Select
 
-        result = semiVer
-
-        Return result
+        Return detected
     End Function
 End Module
 End Namespace

@@ -142,37 +142,37 @@ Public Class ImageHelper
             ' 即需要剪裁(宽高不一致的情况下)
             If dWidth <> dHeight Then
                 Dim saveImage As Image = Nothing
-                Dim g3 As Graphics = Nothing
+                Dim squareGraphics As Graphics = Nothing
                 If dWidth <= dHeight Then
                     '先把原始图片转成宽高一致的图片
                     saveImage = New Bitmap(dWidth, dWidth)
-                    g3 = Graphics.FromImage(saveImage)
-                    g3.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
-                    g3.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
+                    squareGraphics = Graphics.FromImage(saveImage)
+                    squareGraphics.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
+                    squareGraphics.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
                     ' CInt on the Double half-difference rounds to even. For example, 600x1001
                     ' gives 401/2=200.5, so Y=200.
                     Dim fromRect As Rectangle = New Rectangle(0, CInt((dHeight - dWidth) / 2), dWidth, dWidth)
                     Dim toRect As Rectangle = New Rectangle(0, 0, dWidth, dWidth)
-                    g3.DrawImage(iSource, toRect, fromRect, GraphicsUnit.Pixel)
+                    squareGraphics.DrawImage(iSource, toRect, fromRect, GraphicsUnit.Pixel)
                     ' The later source rectangle reads dWidth x dHeight from the square copy,
                     ' so both must now equal the square edge.
                     dHeight = dWidth
                 Else
                     '先把原始图片转成宽高一致的图片
                     saveImage = New Bitmap(dHeight, dHeight)
-                    g3 = Graphics.FromImage(saveImage)
-                    g3.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
-                    g3.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
+                    squareGraphics = Graphics.FromImage(saveImage)
+                    squareGraphics.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
+                    squareGraphics.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
                     Dim fromRect As Rectangle = New Rectangle(CInt((dWidth - dHeight) / 2), 0, dHeight, dHeight)
                     Dim toRect As Rectangle = New Rectangle(0, 0, dHeight, dHeight)
-                    g3.DrawImage(iSource, toRect, fromRect, GraphicsUnit.Pixel)
+                    squareGraphics.DrawImage(iSource, toRect, fromRect, GraphicsUnit.Pixel)
                     dWidth = dHeight
                 End If
                 ' The decoded upload is disposed and the square copy replaces iSource, so that
-                ' saveImage and g3 can be disposed now. The clone is the image disposed at the end.
+                ' saveImage and squareGraphics can be disposed now. The clone is the image disposed at the end.
                 iSource.Dispose()
                 iSource = DirectCast(saveImage.Clone(), Image)
-                g3.Dispose()
+                squareGraphics.Dispose()
                 saveImage.Dispose()
             End If
 
@@ -234,31 +234,31 @@ Public Class ImageHelper
             ' 即需要剪裁(宽高不一致的情况下)
             If dWidth <> dHeight Then
                 Dim saveImage As Image = Nothing
-                Dim g3 As Graphics = Nothing
+                Dim squareGraphics As Graphics = Nothing
                 If dWidth <= dHeight Then
                     '先把原始图片转成宽高一致的图片
                     saveImage = New Bitmap(dWidth, dWidth)
-                    g3 = Graphics.FromImage(saveImage)
-                    g3.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
-                    g3.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
+                    squareGraphics = Graphics.FromImage(saveImage)
+                    squareGraphics.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
+                    squareGraphics.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
                     Dim fromRect As Rectangle = New Rectangle(0, CInt((dHeight - dWidth) / 2), dWidth, dWidth)
                     Dim toRect As Rectangle = New Rectangle(0, 0, dWidth, dWidth)
-                    g3.DrawImage(iSource, toRect, fromRect, GraphicsUnit.Pixel)
+                    squareGraphics.DrawImage(iSource, toRect, fromRect, GraphicsUnit.Pixel)
                     dHeight = dWidth
                 Else
                     '先把原始图片转成宽高一致的图片
                     saveImage = New Bitmap(dHeight, dHeight)
-                    g3 = Graphics.FromImage(saveImage)
-                    g3.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
-                    g3.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
+                    squareGraphics = Graphics.FromImage(saveImage)
+                    squareGraphics.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
+                    squareGraphics.SmoothingMode = Drawing2D.SmoothingMode.HighQuality
                     Dim fromRect As Rectangle = New Rectangle(CInt((dWidth - dHeight) / 2), 0, dHeight, dHeight)
                     Dim toRect As Rectangle = New Rectangle(0, 0, dHeight, dHeight)
-                    g3.DrawImage(iSource, toRect, fromRect, GraphicsUnit.Pixel)
+                    squareGraphics.DrawImage(iSource, toRect, fromRect, GraphicsUnit.Pixel)
                     dWidth = dHeight
                 End If
                 iSource.Dispose()
                 iSource = DirectCast(saveImage.Clone(), Image)
-                g3.Dispose()
+                squareGraphics.Dispose()
                 saveImage.Dispose()
             End If
 
@@ -358,22 +358,22 @@ Public Class ImageHelper
 
         Dim z As Integer = 0
         Do While z < tempNodes.Count
-            Dim ele_z As XmlElement = CType(tempNodes(z), XmlElement)
-            t_name = ele_z.GetAttribute(EL.GetString(13710)).ToString()
+            Dim groupElement As XmlElement = CType(tempNodes(z), XmlElement)
+            t_name = groupElement.GetAttribute(EL.GetString(13710)).ToString()
             ' GetAttribute returns an empty string when the attribute is absent, so a missing
             ' or non-numeric size makes Convert.ToInt32 throw FormatException.
-            t_w = Convert.ToInt32(ele_z.GetAttribute(EL.GetString(13768)).ToString())
-            t_h = Convert.ToInt32(ele_z.GetAttribute(EL.GetString(13782)).ToString())
+            t_w = Convert.ToInt32(groupElement.GetAttribute(EL.GetString(13768)).ToString())
+            t_h = Convert.ToInt32(groupElement.GetAttribute(EL.GetString(13782)).ToString())
 
-            Dim nodes1 As XmlNodeList = ele_z.ChildNodes
+            Dim itemNodes As XmlNodeList = groupElement.ChildNodes
             Dim j As Integer = 0
-            Do While j < nodes1.Count
+            Do While j < itemNodes.Count
                 ' Every child of a matched node must be an element. A comment or text node
                 ' fails this cast.
-                Dim xx As XmlElement = CType(nodes1.Item(j), XmlElement)
-                Dim i_name As String = xx.GetAttribute(EL.GetString(13798)).ToString()
-                Dim x As Integer = Convert.ToInt32(xx.GetAttribute(EL.GetString(13806)).ToString())
-                Dim y As Integer = Convert.ToInt32(xx.GetAttribute(EL.GetString(13818)).ToString())
+                Dim itemElement As XmlElement = CType(itemNodes.Item(j), XmlElement)
+                Dim i_name As String = itemElement.GetAttribute(EL.GetString(13798)).ToString()
+                Dim x As Integer = Convert.ToInt32(itemElement.GetAttribute(EL.GetString(13806)).ToString())
+                Dim y As Integer = Convert.ToInt32(itemElement.GetAttribute(EL.GetString(13818)).ToString())
 
                 Dim dRect As Rectangle = New Rectangle(x, y, t_w, t_h)
 
@@ -522,7 +522,7 @@ Public Class ImageHelper
             If watermarkImage <> "" AndAlso File.Exists(watermarkImage) Then
                 Using copyImage As Image = Image.FromFile(watermarkImage)
                     If img.Width >= copyImage.Width AndAlso img.Height >= copyImage.Height Then
-                        Dim graphic2 As Graphics = Graphics.FromImage(img)
+                        Dim watermarkGraphics As Graphics = Graphics.FromImage(img)
                         Dim imageAtt As New ImageAttributes()
                         Dim cm As New ColorMap()
                         cm.OldColor = Color.FromArgb(255, 0, 255, 0)
@@ -537,8 +537,8 @@ Public Class ImageHelper
                             New Single() {0, 0, 0, 0, 1}
                         }
                         imageAtt.SetColorMatrix(New ColorMatrix(colours), ColorMatrixFlag.Default, ColorAdjustType.Bitmap)
-                        graphic2.DrawImage(copyImage, New Rectangle(img.Width - copyImage.Width, img.Height - copyImage.Height, copyImage.Width, copyImage.Height), 0, 0, copyImage.Width, copyImage.Height, GraphicsUnit.Pixel, imageAtt)
-                        graphic2.Dispose()
+                        watermarkGraphics.DrawImage(copyImage, New Rectangle(img.Width - copyImage.Width, img.Height - copyImage.Height, copyImage.Width, copyImage.Height), 0, 0, copyImage.Width, copyImage.Height, GraphicsUnit.Pixel, imageAtt)
+                        watermarkGraphics.Dispose()
                     End If
                     copyImage.Dispose()
                 End Using

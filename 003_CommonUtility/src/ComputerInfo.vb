@@ -48,19 +48,19 @@ Public Class ComputerInfo
         ' Nothing. GetIPAddressMethod relies on that when it checks Length.
         ReDim IpList(-1)
         Try
-            Dim scope As New ManagementScope(CType("\\" & System.Net.Dns.GetHostName(), String))
+            Dim scope As New ManagementScope("\\" & System.Net.Dns.GetHostName())
             scope.Connect()
 
             ' Only adapters with IP enabled are listed, so disabled or unbound adapters add
             ' nothing.
-            Dim query As New ObjectQuery(CType("SELECT * FROM Win32_NetworkAdapterConfiguration WHERE IpEnabled = TRUE", String))
+            Dim query As New ObjectQuery("SELECT * FROM Win32_NetworkAdapterConfiguration WHERE IpEnabled = TRUE")
             Dim search As New ManagementObjectSearcher(scope, query)
             Dim count As Integer
             Dim i As Integer
             For Each mo As ManagementObject In search.Get()
                 ' One adapter can report several addresses. All of them are added in the order
                 ' WMI returns them.
-                arrIP = CType(mo.Properties(CType("IpAddress", String)).Value, String())
+                arrIP = CType(mo.Properties("IpAddress").Value, String())
                 count = arrIP.Length - 1
                 For i = 0 To count
                     Call lst.Add(arrIP(i))
@@ -113,10 +113,8 @@ Public Class ComputerInfo
 
             Dim managerClass As New System.Management.ManagementClass("win32_processor") '使用Win32_Processor类来获取CPU信息
             Dim managerObj As System.Management.ManagementObjectCollection = managerClass.GetInstances()
-            Dim cpuText As String
             For Each mo As System.Management.ManagementObject In managerObj
-                cpuText = (mo.Properties("ProcessorId").Value.ToString())
-                cpuInfo = (CType(cpuText, String))
+                cpuInfo = (mo.Properties("ProcessorId").Value.ToString())
             Next
 
             Return cpuInfo
@@ -160,10 +158,8 @@ Public Class ComputerInfo
             Dim strHDID As String = ""
             Dim Searcher As New System.Management.ManagementClass("win32_DiskDrive")
             Dim MoCol As System.Management.ManagementObjectCollection = Searcher.GetInstances()
-            Dim HardDiskID As String
             For Each mo As System.Management.ManagementObject In MoCol
-                HardDiskID = Convert.ToString(mo.Properties("SerialNumber").Value)
-                strHDID = HardDiskID
+                strHDID = Convert.ToString(mo.Properties("SerialNumber").Value)
             Next
             Return strHDID
         Catch
@@ -181,7 +177,7 @@ Public Class ComputerInfo
 
         Dim DriveList() As DriveInfo = DriveInfo.GetDrives()
         Dim I As Integer = 0
-        Dim FontGiven As Boolean
+        Dim DriveFound As Boolean
         Dim DriveFreeSpace As Long
 
         Do While I < DriveList.Length
@@ -189,13 +185,13 @@ Public Class ComputerInfo
             ' characters of aDrive, so "C:\" or "C:\Temp" both match. An argument shorter than
             ' three characters throws here, because nothing catches it.
             If DriveList(I).Name = aDrive.Substring(0, 3) Then
-                FontGiven = True
+                DriveFound = True
                 Exit Do
             End If
 
             I = I + 1
         Loop
-        If FontGiven = True Then
+        If DriveFound = True Then
             ' Bytes are converted to whole megabytes with Math.Round, for example
             ' 1,073,741,824 bytes gives 1024 and then "1024 MB". TotalFreeSpace counts all
             ' free space on the drive, with no per-user quota taken into account. An unknown
@@ -300,17 +296,17 @@ Public Class ComputerInfo
 
         Dim DriveList() As DriveInfo = DriveInfo.GetDrives()
         Dim I As Integer = 0
-        Dim FontGiven As Boolean
+        Dim DriveFound As Boolean
         Dim DriveTotalSpace As Long
 
         Do While I < DriveList.Length
             If DriveList(I).Name = aDrive.Substring(0, 3) Then
-                FontGiven = True
+                DriveFound = True
                 Exit Do
             End If
             I = I + 1
         Loop
-        If FontGiven = True Then
+        If DriveFound = True Then
             ' Same conversion as the free-space helper, for example 53,687,091,200 bytes gives
             ' "51200 MB". An unknown drive returns String.Empty.
             DriveTotalSpace = Math.Round(CDbl(DriveList(I).TotalSize / 1024 / 1024))
@@ -334,7 +330,7 @@ Public Class ComputerInfo
             For Each m As System.Management.ManagementObject In searcher
                 ' The TotalPhysicalMemory bytes of the first instance are returned as whole megabytes
                 ' with "MB" appended and no space, unlike the " MB" used by the disk helpers.
-                MemSize = (CULng(m(CType("TotalPhysicalMemory", String))) \ 1024 \ 1024).ToString + "MB"
+                MemSize = (CULng(m("TotalPhysicalMemory")) \ 1024 \ 1024).ToString + "MB"
                 Return MemSize
             Next
             ' If there are no instances or the query fails, "CPU Name" is returned, so callers

@@ -50,8 +50,8 @@ Public Module DriveProcessorcs
         Dim DefaultDriveDesc = IO.Path.GetTempPath
 
         Dim drives = GetDrivesInfoOrdered()
-        Dim firstReady = drives Is Nothing
-        If Not firstReady Then
+        Dim noDrives = drives Is Nothing
+        If Not noDrives Then
             ' Only the first non-null drive is examined, because both branches return.
             For Each driveInfo In drives
                 If driveInfo IsNot Nothing Then

@@ -23,25 +23,25 @@ Public Module SizeHelper
 
 	End Function
 	Public Function GetFileSize(ByVal bytes As Long) As String
-		Dim f As Single
-		Dim k As String
+		Dim size As Single
+		Dim unit As String
 
 		If bytes >= 1073741824 Then
 			' Single keeps about seven significant digits. Output is rounded to two decimals using
 			' the current culture's separator.
-			f = bytes / 1073741824.0F
-			k = My.Resources.FileSize_GB
+			size = bytes / 1073741824.0F
+			unit = My.Resources.FileSize_GB
 		ElseIf bytes >= 1048576 Then
-			f = bytes / 1048576.0F
-			k = My.Resources.FileSize_MB
+			size = bytes / 1048576.0F
+			unit = My.Resources.FileSize_MB
 		ElseIf bytes >= 1024 Then
-			f = bytes / 1024.0F
-			k = My.Resources.FileSize_KB
+			size = bytes / 1024.0F
+			unit = My.Resources.FileSize_KB
 		Else
-			f = bytes
-			k = ""
+			size = bytes
+			unit = ""
 		End If
-		Return f.ToString("f2") & k
+		Return size.ToString("f2") & unit
 	End Function
 
 	''' <summary>

@@ -43,16 +43,13 @@ Public Class Companys
     End Property
 
     Friend Shared Function IsOurDomain(ByVal url As Object) As Boolean
-        Dim flag As Boolean
         Dim domains As String() = Companys.OurDomains
         Dim val As String
         For Each val In domains
             ' The url argument must hold a Uri. A host that merely contains a listed domain
             ' counts, so "shop.ixvitro.example" matches.
-            Dim flag2 As Boolean = Not CType(url, Uri).Host.Contains(val)
-            If Not flag2 Then
-                flag = True
-                Return flag
+            If CType(url, Uri).Host.Contains(val) Then
+                Return True
             End If
         Next
         Return False

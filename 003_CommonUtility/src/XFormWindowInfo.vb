@@ -7,9 +7,9 @@ Imports System.Windows.Threading
 
 Public Class XFormWindowInfo
     Inherits Form
-    Private isloaded As Boolean = False
+    Private ownerFailed As Boolean = False
 
-    Private isopen As Boolean = False
+    Private dispatcherRunning As Boolean = False
 
     Public Property Win32Window As CommWindowInfo
 
@@ -44,9 +44,9 @@ Public Class XFormWindowInfo
         Me.StartPosition = FormStartPosition.Manual
         If Not Utils.IsDesignMode() Then
             RectPosition = Utils.GetCenterLocationInRectangle(MyBase.Size, My.Computer.Screen.WorkingArea)
-            ' Centre over the owner only when it was attached; isloaded means showing with it
+            ' Centre over the owner only when it was attached; ownerFailed means showing with it
             ' failed.
-            If Me.Win32Window IsNot Nothing AndAlso Not Me.isloaded Then
+            If Me.Win32Window IsNot Nothing AndAlso Not Me.ownerFailed Then
                 RectPosition = Utils.GetCenterLocationInRectangle(MyBase.Size, Me.Win32Window.Rectangle)
             End If
             ' If the centred bounds leave the screen's working area, centre on the screen
@@ -61,8 +61,7 @@ Public Class XFormWindowInfo
     End Sub
 
     Protected Overrides Sub OnClosed(ByVal e As EventArgs)
-        Dim flag As Boolean = Me.isopen
-        If flag Then
+        If Me.dispatcherRunning Then
             ' Ends the loop started by Dispatcher.Run in Show, so that call can return.
             System.Windows.Threading.Dispatcher.CurrentDispatcher.InvokeShutdown()
         End If
@@ -71,7 +70,7 @@ Public Class XFormWindowInfo
 
     Protected Overrides Sub OnShown(ByVal e As EventArgs)
         MyBase.OnShown(e)
-        If Me.isloaded Then
+        If Me.ownerFailed Then
             ' With no owner attached, TopMost keeps this window above other windows.
             MyBase.TopMost = True
         End If
@@ -86,13 +85,12 @@ Public Class XFormWindowInfo
             Catch ex As Exception
                 ' Marks the owner as not attached, so OnLoad centres on the screen and OnShown
                 ' sets TopMost.
-                Me.isloaded = True
+                Me.ownerFailed = True
                 MyBase.Show()
             End Try
         End If
-        Me.isopen = DispatcherInvoke
-        Dim isrun As Boolean = Me.isopen
-        If isrun Then
+        Me.dispatcherRunning = DispatcherInvoke
+        If Me.dispatcherRunning Then
             ' Blocks here, pumping messages, until OnClosed shuts this thread's dispatcher
             ' down; the flag is set first so OnClosed knows a loop is running.
             System.Windows.Threading.Dispatcher.Run()
@@ -106,7 +104,7 @@ Public Class XFormWindowInfo
             Try
                 MyBase.ShowDialog(Me.Win32Window.Win32Window())
             Catch ex As Exception
-                Me.isloaded = True
+                Me.ownerFailed = True
                 MyBase.ShowDialog()
             End Try
         End If

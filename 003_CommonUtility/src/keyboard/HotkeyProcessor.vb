@@ -150,15 +150,15 @@ Namespace keyboard
 
             ' These bits are Keys.Alt, Keys.Control and Keys.Shift, turned into the MOD_ flags the
             ' API expects.
-            If ((CInt(modifier) And CInt(&H40000)) > 0) Then
+            If ((CInt(modifier) And CInt(Keys.Alt)) > 0) Then
                 fsModifiers = fsModifiers Or MOD_ALT
             End If
 
-            If ((CInt(modifier) And CInt(&H20000)) > 0) Then
+            If ((CInt(modifier) And CInt(Keys.Control)) > 0) Then
                 fsModifiers = fsModifiers Or MOD_CONTROL
             End If
 
-            If ((CInt(modifier) And CInt(&H10000)) > 0) Then
+            If ((CInt(modifier) And CInt(Keys.Shift)) > 0) Then
                 fsModifiers = fsModifiers Or MOD_SHIFT
             End If
 
@@ -168,7 +168,6 @@ Namespace keyboard
             End If
 
             Dim notOk As Boolean = Not User32.RegisterHotKey(_handleWindow, _id, fsModifiers, CUInt(key))
-            Dim didOk As Boolean = False
 
             If notOk Then Return False
 
@@ -177,9 +176,8 @@ Namespace keyboard
             Dim id As Integer = _id
             _id += 1
             _handlers.Add(id, handler)
-            didOk = True
 
-            Return didOk
+            Return True
         End Function
 
         ''' <summary>

@@ -27,7 +27,6 @@ Public Module HotkeyHelper
     ''' Names are joined with no separator; the result is "" when nothing failed.
     ''' </summary>
     Public Function GetFailedKeyNames() As String
-        Dim ret As String
         Dim msg As String = ""
         Dim k As Integer = 0
         Dim hasFailed As Boolean = (k < mFailedKeyNames.Count)
@@ -36,8 +35,7 @@ Public Module HotkeyHelper
             k = k + 1
             hasFailed = (k < mFailedKeyNames.Count)
         End While
-        ret = msg
-        Return ret
+        Return msg
     End Function
 
     ''' <summary>
@@ -47,7 +45,6 @@ Public Module HotkeyHelper
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function GetHotkeyFromString(ByVal hotkey As String) As Keys
-        Dim ret As Keys
         Dim key As Keys = Keys.None
 
         Dim isValidKeyCode As Boolean = Not String.IsNullOrEmpty(hotkey)
@@ -70,14 +67,10 @@ Public Module HotkeyHelper
             End Try
         End If
 
-        ret = key
-
-        Return ret
+        Return key
     End Function
 
     Public Function GetHotkeyModifiersFromString(ByVal modifiersString As String) As Keys
-        Dim ret As Keys
-
         Dim modifiers As Keys = Keys.None
 
         Dim hasModifiers As Boolean = Not String.IsNullOrEmpty(modifiersString)
@@ -104,24 +97,19 @@ Public Module HotkeyHelper
             End If
         End If
 
-        ret = modifiers
-
-        Return ret
+        Return modifiers
 
     End Function
 
 
     'Process Windows messages; returns True for every WM_HOTKEY message
     Public Function HandleMessages(ByRef m As Message) As Boolean
-        Dim ret As Boolean
-
         ' WParam of WM_HOTKEY carries the id given to RegisterHotKey, which is the mId key of
         ' mHotkeyHandlers.
         Dim notHotkey As Boolean = Not (m.Msg = &H312) 'WM_HOTKEY
 
         If (notHotkey) Then
-            ret = False
-            Return ret
+            Return False
         End If
 
         SyncLock (mHotkeyHandlers)
@@ -136,14 +124,11 @@ Public Module HotkeyHelper
         End SyncLock
 
         ' True is returned even when no handler matches the id.
-        ret = True
-        Return ret
+        Return True
     End Function
 
     'Create a registration function to register and manage the keys
     Public Function RegisterHotkeys(ByVal hwnd As IntPtr, ByVal hotkeyInfoList As List(Of HotkeyInfo)) As Boolean
-        Dim ret As Boolean
-
         ' This window handle is also the one used later by UnRegisterHotkeys.
         mHwnd = hwnd 'Set window hWnd
 
@@ -162,10 +147,10 @@ Public Module HotkeyHelper
             Try
 
                 'Register the key
-                Dim model = GetHotkeyModifiersFromString(hotkeyInfo.Key)
+                Dim modifiers = GetHotkeyModifiersFromString(hotkeyInfo.Key)
                 Dim key = GetHotkeyFromString(hotkeyInfo.Key)
 
-                Dim registeredOK As Boolean = RegisterKey(model, key, hotkeyInfo.Handler)
+                Dim registeredOK As Boolean = RegisterKey(modifiers, key, hotkeyInfo.Handler)
 
                 If (registeredOK) Then
 
@@ -187,8 +172,7 @@ Public Module HotkeyHelper
 
         Next
 
-        ret = allOK
-        Return ret
+        Return allOK
     End Function
 
     Private Function RegisterKey(ByVal modifiers As Keys, ByVal key As Keys, ByVal handler As Object) As Boolean

@@ -6,76 +6,76 @@ Public Class IniFile
     Public Shared Property IniFilePath As String
 
     Public Shared Function [Get](ByVal section As String, ByVal keyName As String, ByVal defaultValue As String) As String
-        Dim c As Boolean
-        Dim v As String
+        Dim hasValue As Boolean
+        Dim value As String
         ' After trimming, a blank or whitespace-only value counts as missing and returns
         ' defaultValue.
-        v = INI.GetINI(section, keyName, defaultValue, IniFile.IniFilePath).Trim
-        c = Not String.IsNullOrEmpty(v)
-        If Not c Then
+        value = INI.GetINI(section, keyName, defaultValue, IniFile.IniFilePath).Trim
+        hasValue = Not String.IsNullOrEmpty(value)
+        If Not hasValue Then
             Return defaultValue
         End If
-        Return v
+        Return value
     End Function
     Public Shared Function [Get](ByVal section As String, ByVal keyName As String, ByVal defaultValue As Integer) As Integer
-        Dim c As Boolean
-        Dim v As Integer
+        Dim parsed As Boolean
+        Dim value As Integer
         ' The default's own text is the fallback, so a missing key parses back to defaultValue.
         ' Unparseable text also returns defaultValue.
-        c = Integer.TryParse(INI.GetINI(section, keyName, defaultValue.ToString, IniFile.IniFilePath), v)
-        If c Then
-            Return v
+        parsed = Integer.TryParse(INI.GetINI(section, keyName, defaultValue.ToString, IniFile.IniFilePath), value)
+        If parsed Then
+            Return value
         End If
         Return defaultValue
     End Function
     Public Shared Function [Get](ByVal section As String, ByVal keyName As String, ByVal defaultValue As Single) As Single
-        Dim c As Boolean
-        Dim v As Single
+        Dim parsed As Boolean
+        Dim value As Single
         ' ToString and TryParse both use the current culture, as Write does.
-        c = Single.TryParse(INI.GetINI(section, keyName, defaultValue.ToString, IniFile.IniFilePath), v)
-        If c Then
-            Return v
+        parsed = Single.TryParse(INI.GetINI(section, keyName, defaultValue.ToString, IniFile.IniFilePath), value)
+        If parsed Then
+            Return value
         End If
         Return defaultValue
     End Function
     Public Shared Function [Get](ByVal section As String, ByVal keyName As String, ByVal defaultValue As Double) As Double
-        Dim c As Boolean
-        Dim v As Double
+        Dim parsed As Boolean
+        Dim value As Double
 
-        c = Double.TryParse(INI.GetINI(section, keyName, defaultValue.ToString, IniFile.IniFilePath), v)
+        parsed = Double.TryParse(INI.GetINI(section, keyName, defaultValue.ToString, IniFile.IniFilePath), value)
 
-        If c Then
-            Return v
+        If parsed Then
+            Return value
         End If
         Return defaultValue
     End Function
     Public Shared Function [Get](ByVal section As String, ByVal keyName As String, ByVal defaultValue As Boolean) As Boolean
-        Dim c As Boolean
-        Dim v As String
+        Dim hasValue As Boolean
+        Dim value As String
 
         ' Only "true", in any letter case, gives True. Any other non-empty text, such as "yes" or
         ' "1", gives False.
-        v = INI.GetINI(section, keyName, defaultValue.ToString, IniFile.IniFilePath).ToLower.Trim
-        c = Not String.IsNullOrEmpty(v)
-        If c Then
-            Return v = "true"
+        value = INI.GetINI(section, keyName, defaultValue.ToString, IniFile.IniFilePath).ToLower.Trim
+        hasValue = Not String.IsNullOrEmpty(value)
+        If hasValue Then
+            Return value = "true"
         End If
         Return defaultValue
     End Function
     Public Shared Function [Get](ByVal section As String, ByVal keyName As String, ByVal defaultValue As System.Drawing.Color) As System.Drawing.Color
-        Dim colva As String
-        Dim colInt As Integer
-        Dim c, a As Boolean
+        Dim text As String
+        Dim argb As Integer
+        Dim isEmpty, parsed As Boolean
         ' The empty fallback sends a missing key to defaultValue. Named colours such as "Red" fail
         ' to parse and also return defaultValue.
-        colva = INI.GetINI(section, keyName, "", IniFile.IniFilePath).Trim
-        c = String.IsNullOrEmpty(colva)
-        If c Then
+        text = INI.GetINI(section, keyName, "", IniFile.IniFilePath).Trim
+        isEmpty = String.IsNullOrEmpty(text)
+        If isEmpty Then
             Return defaultValue
         End If
-        a = Integer.TryParse(colva, colInt)
-        If a Then
-            Return System.Drawing.Color.FromArgb(colInt)
+        parsed = Integer.TryParse(text, argb)
+        If parsed Then
+            Return System.Drawing.Color.FromArgb(argb)
         End If
         Return defaultValue
     End Function

@@ -40,10 +40,8 @@ Public Class ResMgr
     ''' </summary>
     ''' <param name="filename">图片名，相对路径</param>
     Public Shared Function GetImage(ByVal filename As String) As Image
-        Dim ret As Image = Nothing
-
-        Dim b As Image
-        Dim hasCache As Boolean
+        Dim img As Image
+        Dim loaded As Boolean
 
         ' An empty character array makes TrimEnd remove trailing white space.
         filename = defPath + filename.TrimEnd(New Char() {})
@@ -51,17 +49,15 @@ Public Class ResMgr
         If filename <> "" AndAlso File.Exists(filename.Trim) Then
             ' Each call loads a new Image from disk; the caller owns it, and the file stays locked
             ' until it is disposed.
-            b = Image.FromFile(filename)
-            hasCache = b IsNot Nothing
+            img = Image.FromFile(filename)
+            loaded = img IsNot Nothing
 
-            If hasCache Then
-                ret = b
-                Return ret
+            If loaded Then
+                Return img
             End If
         End If
 
-        ret = Nothing
-        Return ret
+        Return Nothing
     End Function
 
     Public Shared Property Icon As Icon

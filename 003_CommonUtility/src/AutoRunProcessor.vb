@@ -69,7 +69,6 @@ Public Class AutoRunProcessor
         ' This replaces the shared name, so later IsAutoRun calls check this name and not the
         ' product name.
         main_value_name = ProgramName
-        Dim nFind As Integer = 0
         If (runWhenWinStart) Then
             Return SetAutoRunWhenWinStartFromExePath()
         Else

@@ -40,8 +40,7 @@ Public Class CommWindowInfo
             GetWindowRect(Me.Handle, rct)
             ' The Win32 RECT holds edges, not a size. For example, left 100 and right 400 give
             ' a width of 300.
-            Dim ret As System.Drawing.Rectangle = New System.Drawing.Rectangle(rct.left, rct.top, rct.right - rct.left, rct.bottom - rct.top)
-            Return ret
+            Return New System.Drawing.Rectangle(rct.left, rct.top, rct.right - rct.left, rct.bottom - rct.top)
         End Get
     End Property
 

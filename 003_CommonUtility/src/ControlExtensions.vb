@@ -14,8 +14,7 @@ Public Module ControlExtensions
     <Extension()>
     Public Sub SafeBeginInvokeCallback(ByVal ctrl As Control, ByVal callback As MethodInvoker)
         Try
-            Dim flag As Boolean = Not ctrl.InvokeRequired
-            If flag Then
+            If Not ctrl.InvokeRequired Then
                 callback.Invoke()
             Else
                 ' BeginInvoke only queues the callback and returns at once; exceptions it
@@ -120,8 +119,7 @@ Public Module ControlExtensions
     <Extension>
     Public Sub SafeInvokeCallback(ByVal ctrl As Control, ByVal callback As MethodInvoker)
         Try
-            Dim flag As Boolean = Not ctrl.InvokeRequired
-            If flag Then
+            If Not ctrl.InvokeRequired Then
                 callback.Invoke()
             Else
                 ' Invoke waits for the UI thread to run the callback, so calling this while

@@ -27,10 +27,8 @@ Public Module CryptoString
                             decryptStream.Read(result, 0, result.Length)
                             decryptText = Encoding.UTF8.GetString(result)
                             Dim pos As Integer
-                            Dim iscontine As Boolean
                             pos = decryptText.IndexOf(Chr(0))
-                            iscontine = pos >= 0
-                            If (iscontine) Then
+                            If (pos >= 0) Then
                                 decryptText = decryptText.Remove(pos)
                             End If
                         End Using

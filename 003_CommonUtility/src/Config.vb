@@ -45,15 +45,15 @@ Public Class Config
     Public Shared ReadOnly Property MyDocuments As String
         Get
             Dim mytemp As String
-            Dim resutl As Boolean
+            Dim result As Boolean
 
             ' The documents folder is created if it is missing, so callers can write into it
             ' straight away.
             mytemp = Environment.GetFolderPath(Environment.SpecialFolder.Personal)
 
-            resutl = Directory.Exists(mytemp)
+            result = Directory.Exists(mytemp)
 
-            If resutl = False Then
+            If result = False Then
 
                 Directory.CreateDirectory(mytemp)
 

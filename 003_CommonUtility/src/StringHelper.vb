@@ -81,14 +81,14 @@ Public Module StringHelper
         Dim dst As New StringBuilder()
         Dim srcString As String = src
         Dim idx As Integer
-        Dim contains As Boolean
+        Dim isValid As Boolean
         Dim c As Char
         idx = 0
         While idx < srcString.Length
             c = srcString(idx)
             ' Invalid characters are dropped, not replaced, so "a:b.txt" becomes "ab.txt".
-            contains = Not invalidFileNameChars.Contains(c)
-            If (contains = True) Then
+            isValid = Not invalidFileNameChars.Contains(c)
+            If (isValid = True) Then
                 dst.Append(c)
             End If
             idx += 1

@@ -36,12 +36,12 @@ Public Module App
     ''' <remarks></remarks>
     Public Function VerifyInternetConnected() As Boolean
         Dim result As Boolean
-        Dim err As Integer
-        Dim bcon As Boolean
+        Dim flags As Integer
+        Dim connected As Boolean
         ' This reports only the local connection state. It does not prove a remote server is
         ' reachable.
-        bcon = InternetGetConnectedState(err, 0)
-        If bcon = False Then
+        connected = InternetGetConnectedState(flags, 0)
+        If connected = False Then
             result = False
         Else
             result = True

@@ -54,20 +54,20 @@ Public Module TextFile
 
     Public Sub WriteTemp(ByVal user As String, ByVal password As String)
         Dim path As String
-        Dim binaryfolder As String
+        Dim binaryFile As String
         path = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData)
-        binaryfolder = path + "\" + "Simulator\USER\" + user + ".binary"
+        binaryFile = path + "\" + "Simulator\USER\" + user + ".binary"
         Dim fs As FileStream
         Dim data As Byte()
-        Dim fileExist As Boolean
-        fileExist = Not File.Exists(binaryfolder)
-        If fileExist = True Then
-            File.Create(binaryfolder).Close()
+        Dim fileMissing As Boolean
+        fileMissing = Not File.Exists(binaryFile)
+        If fileMissing = True Then
+            File.Create(binaryFile).Close()
         End If
         ' The folder is shared by all users, so the password is stored encrypted for the current
         ' Windows user (DPAPI) and no other account can read it.
         data = ProtectedData.Protect(System.Text.Encoding.Unicode.GetBytes(password), Nothing, DataProtectionScope.CurrentUser)
-        fs = New FileStream(binaryfolder.ToString, FileMode.Truncate)
+        fs = New FileStream(binaryFile.ToString, FileMode.Truncate)
         fs.Write(data, 0, data.Length)
         fs.Close()
     End Sub

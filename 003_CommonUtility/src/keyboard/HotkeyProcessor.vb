@@ -97,9 +97,9 @@ Namespace keyboard
             If isNotNullOrEmpty Then
                 ' A '+' at index 0 is not a separator, so "+" alone is parsed as is and gives
                 ' Keys.None.
-                Dim isHaveModifire As Boolean = hotkey.LastIndexOf("+"c) > 0
+                Dim hasModifier As Boolean = hotkey.LastIndexOf("+"c) > 0
 
-                If isHaveModifire Then
+                If hasModifier Then
                     ' Keeps only the text after the last '+': "ctrl+shift+A" gives "A".
                     hotkey = hotkey.Remove(0, hotkey.LastIndexOf("+"c) + 1).Trim()
                 End If

@@ -230,11 +230,9 @@ Public Module StringHelper
 
         ' length counts UTF-16 bytes at two per character, so length 10 keeps 5 characters and
         ' then appends ConstCharacters.SPRIT.
-        Dim s As String = If(Encoding.Unicode.GetByteCount(src) > length, _
+        Return If(Encoding.Unicode.GetByteCount(src) > length, _
                              Encoding.Unicode.GetString(srcByteArr, 0, length) & ConstCharacters.SPRIT, _
                              Encoding.Unicode.GetString(srcByteArr))
-
-        Return s
     End Function
 #End Region
 

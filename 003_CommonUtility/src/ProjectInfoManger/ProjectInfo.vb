@@ -71,8 +71,7 @@ Public Class Urls
     Public Shared Property SerialNumberBlock As String
 
     Private Function GetParentDir() As String
-        Dim result As String
-        Return result
+        Return Nothing
     End Function
 End Class
 End Namespace

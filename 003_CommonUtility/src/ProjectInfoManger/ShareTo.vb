@@ -179,8 +179,7 @@ Public Class ShareTo
     Public Function ShareDestName(ByVal ShareID As String) As Object
         Dim ShareName As Object
         Dim sID As String = ShareID
-        Dim result As Boolean = sID = CStr(ShareDest.None)
-        If result Then
+        If sID = CStr(ShareDest.None) Then
 
             ShareName = ""
         ElseIf sID = CStr(ShareDest.Facebook) Then

@@ -39,30 +39,30 @@ Public Module FileDirectoryProcessor2
     ''' <returns>only file name without extension</returns>
     ''' <remarks></remarks>
     Public Function GetFileTitle(ByVal fullPath As String) As String
-        Dim title As String = Nothing
-        Dim path As String = Nothing
-        Dim name As String
+        Dim fileName As String = Nothing
+        Dim dir As String = Nothing
+        Dim title As String
 
         ' Only the name part is examined, so dots in folder names are ignored. "c:\x.y\f.tar.gz"
         ' gives "f.tar", and a folder path ending in a separator gives "".
-        GetFileDirAndName(fullPath, path, title)
+        GetFileDirAndName(fullPath, dir, fileName)
 
-        name = ""
+        title = ""
 
-        If Not String.IsNullOrEmpty(title) Then
-            Dim index As Integer = title.LastIndexOf("."c)
+        If Not String.IsNullOrEmpty(fileName) Then
+            Dim index As Integer = fileName.LastIndexOf("."c)
             If index <> -1 Then
-                If index = title.Length - 1 Then   '***  .~  *** this is a file
-                    name = title.Substring(0, index)
+                If index = fileName.Length - 1 Then   '***  .~  *** this is a file
+                    title = fileName.Substring(0, index)
                 Else
-                    name = title.Substring(0, index)
+                    title = fileName.Substring(0, index)
                 End If
             Else
-                name = title
+                title = fileName
             End If
         End If
 
-        Return name
+        Return title
     End Function
     ''' <summary>
     ''' Get the file's directory path and name with extension
@@ -155,14 +155,12 @@ Public Module FileDirectoryProcessor2
 
     Public Sub OpenDirectory(ByVal dirPath As String, Optional ByVal targetFile As String = "")
         Try
-            Dim b As Boolean
             ' An existing target file is shown selected in its folder instead of dirPath.
             ' All failures are swallowed.
             If Not String.IsNullOrEmpty(targetFile) AndAlso File.Exists(targetFile) Then
                 Process.Start("explorer.exe", String.Format("/select,""{0}""", targetFile))
             Else
-                b = Directory.Exists(dirPath)
-                If b Then
+                If Directory.Exists(dirPath) Then
                     Process.Start(New ProcessStartInfo(dirPath) With {.UseShellExecute = True})
                 End If
             End If
@@ -206,9 +204,7 @@ Public Module FileDirectoryProcessor2
         ' Path.Combine runs outside the Try, so dir must not be null or hold invalid path
         ' characters.
         sd = IO.Path.Combine(DefaultOutputDirectory, "Schedule")
-        Dim c As Boolean
-        c = IO.Directory.Exists(sd)
-        If Not c Then
+        If Not IO.Directory.Exists(sd) Then
             Try
                 IO.Directory.CreateDirectory(sd)
             Catch ex As Exception

@@ -11,9 +11,9 @@ Public Class DirectoryHelper
         Dim fname As String
         Dim isfiledir As Boolean
         Dim desfilename As String
-        Dim isdesexists As Boolean
-        Dim issrcexists As Boolean
-        Dim temp As String
+        Dim desMissing As Boolean
+        Dim subdirMissing As Boolean
+        Dim subdir As String
         ' The last segment of srcdir names the copy, e.g. "C:\a\logs" into "D:\bak" gives
         ' "D:\bak\logs". A trailing "\" leaves it empty.
         foldername = srcdir.Substring(srcdir.LastIndexOf("\") + 1) '分割到文件名    
@@ -33,17 +33,17 @@ Public Class DirectoryHelper
                 desfilename = desfolderdir & "\" & desfilename
                 ' The target folder is made only when a file is copied, so an empty srcdir creates
                 ' nothing.
-                isdesexists = Not Directory.Exists(desfolderdir)
-                If isdesexists = True Then
+                desMissing = Not Directory.Exists(desfolderdir)
+                If desMissing = True Then
                     Directory.CreateDirectory(desfolderdir)
                 End If
                 ' Without overwrite, this throws if the target file already exists.
                 File.Copy(fname, desfilename)
             Else
-                temp = desfolderdir & "\" & fname.Substring(fname.LastIndexOf("\") + 1)
-                issrcexists = Not Directory.Exists(temp)
-                If issrcexists = True Then
-                    Directory.CreateDirectory(temp)
+                subdir = desfolderdir & "\" & fname.Substring(fname.LastIndexOf("\") + 1)
+                subdirMissing = Not Directory.Exists(subdir)
+                If subdirMissing = True Then
+                    Directory.CreateDirectory(subdir)
                 End If
                 ' The parent is passed, because the call appends the subfolder name itself.
                 CopyDirectory(fname, desfolderdir)
@@ -55,7 +55,7 @@ Public Class DirectoryHelper
     Public Shared Sub DeleteFolder(ByVal deleteDirectory As String)
 
         Dim folders As String()
-        Dim isfolderexists As Boolean
+        Dim isFolder As Boolean
         Dim dir As String
         Dim y As Integer
 
@@ -64,8 +64,8 @@ Public Class DirectoryHelper
             folders = Directory.GetFileSystemEntries(deleteDirectory)
             For y = 0 To folders.Length - 1
                 dir = folders(y)
-                isfolderexists = Not File.Exists(dir)
-                If (isfolderexists = True) Then
+                isFolder = Not File.Exists(dir)
+                If (isFolder = True) Then
                     DeleteFolder(dir)
                 Else
                     ' Clearing ReadOnly keeps File.Delete from refusing the file.

@@ -18,7 +18,7 @@ Public Module TimeHelper
         Dim result As String
         Dim hour As Long, minute As Long, second As Long
         Dim day As Long
-        Dim negative As Boolean, isMinMoreThanOneDay As Boolean
+        Dim negative As Boolean, underOneDay As Boolean
 
         negative = totoalSeconds < 0
 
@@ -36,9 +36,9 @@ Public Module TimeHelper
             second = totoalSeconds - hour * 3600 - minute * 60
 
             ' True when the value is under one day; then the day-less format is used.
-            isMinMoreThanOneDay = day <= 0
+            underOneDay = day <= 0
 
-            If Not isMinMoreThanOneDay Then
+            If Not underOneDay Then
                 result = String.Format(DTOSummary.formattedSecondStrDay, day, hour, minute, second)
             Else
                 result = String.Format(DTOSummary.formattedSecondStr, hour, minute, second)
@@ -52,7 +52,7 @@ Public Module TimeHelper
     Public Function SecondToFormattedTimeNoDay(ByVal totoalSeconds As Long) As String
         Dim result As String
         Dim hour As Long, minute As Long, second As Long
-        Dim negative As Boolean, isHourMoreThanOneDay As Boolean
+        Dim negative As Boolean, underOneHour As Boolean
 
         negative = totoalSeconds < 0
 
@@ -65,9 +65,9 @@ Public Module TimeHelper
             second = totoalSeconds - hour * 3600 - minute * 60
 
             ' True when under one hour; then only minutes and seconds are shown.
-            isHourMoreThanOneDay = hour <= 0
+            underOneHour = hour <= 0
 
-            If Not isHourMoreThanOneDay Then
+            If Not underOneHour Then
                 result = String.Format(DTOSummary.formattedSecondStr, hour, minute, second)
             Else
                 result = String.Format(DTOSummary.twoDigitFormattedSecondStr, minute, second)
@@ -82,7 +82,7 @@ Public Module TimeHelper
         Dim result As String
         Dim hour As Long, minute As Long, second As Long
         Dim day As Long
-        Dim negative As Boolean, isMinMoreThanOneDay As Boolean, isHourMoreThanOneDay As Boolean
+        Dim negative As Boolean, underOneDay As Boolean, underOneHour As Boolean
         negative = totoalSeconds < 0
 
         If negative Then
@@ -96,14 +96,14 @@ Public Module TimeHelper
             second = totoalSeconds - hour * 3600 - minute * 60
 
             ' Picks the widest needed format: with days, with hours, or minutes and seconds only.
-            isMinMoreThanOneDay = day <= 0
+            underOneDay = day <= 0
 
-            If Not isMinMoreThanOneDay Then
+            If Not underOneDay Then
                 result = String.Format(DTOSummary.formattedSecondStrDay, day, hour, minute, second)
             Else
-                isHourMoreThanOneDay = hour <= 0
+                underOneHour = hour <= 0
 
-                If Not isHourMoreThanOneDay Then
+                If Not underOneHour Then
                     result = String.Format(DTOSummary.formattedSecondStr, hour, minute, second)
                 Else
                     result = String.Format(DTOSummary.twoDigitFormattedSecondStr, minute, second)

@@ -20,8 +20,7 @@ Partial Public Class Utils
                         ' Decoded text with leading or trailing whitespace also fails, because
                         ' Encode trims it.
                         If Encode(decoded) = content Then
-                            returnValue = decoded
-                            Return returnValue
+                            Return decoded
                         End If
                     End If
 

@@ -164,14 +164,14 @@ Partial Public Class Utils
 
     Public Shared Function MD5(ByVal strSource As String, Optional ByVal Code As Short = 32) As String
         Dim rv As String
-        Using MyMD5_Test As System.Security.Cryptography.MD5 = System.Security.Cryptography.MD5.Create
+        Using md5Hasher As System.Security.Cryptography.MD5 = System.Security.Cryptography.MD5.Create
             Dim originalByte As Byte()
             Dim encryptedByte As Byte()
             Dim MD5Str As String
             ' Encoding.Default is the machine's ANSI code page, so the same text can hash
             ' differently on another system.
             originalByte = UnicodeEncoding.Default.GetBytes(strSource)
-            encryptedByte = MyMD5_Test.ComputeHash(originalByte)
+            encryptedByte = md5Hasher.ComputeHash(originalByte)
             MD5Str = BitConverter.ToString(encryptedByte)
             ' 16 hash bytes give 32 uppercase hex characters once the dashes are removed.
             MD5Str = MD5Str.Replace("-", "")

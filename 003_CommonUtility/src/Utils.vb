@@ -41,7 +41,6 @@ Partial Public Class Utils
     ''' <param name="input">10进制值</param>
     ''' <returns>36进制字符串</returns>
     Public Shared Function Base10To36(ByVal input As Int64) As String
-        Dim returnValue As String
         Try
             ' Zero and negative inputs skip the loop and return an empty string, not "0".
             If input > 0 Then
@@ -53,13 +52,11 @@ Partial Public Class Utils
                     stack.Push(carry((input Mod 36)))
                     input = input \ 36
                 End While
-                returnValue = New String(stack.ToArray())
-                Return returnValue
+                Return New String(stack.ToArray())
             End If
         Catch ex As Exception
         End Try
-        returnValue = String.Empty
-        Return returnValue
+        Return String.Empty
     End Function
 
     ''' <summary>
@@ -71,7 +68,7 @@ Partial Public Class Utils
         Dim returnValue As Int64 = 0
         Try
             Dim power As Integer = 0
-            Dim str As String = "0123456789abcdefghijklmnopqrstuvwxyz"
+            Dim digits As String = "0123456789abcdefghijklmnopqrstuvwxyz"
             Dim reversedInput As String = StrReverse(LCase(input))
             Dim intLength As Integer = reversedInput.Length()
             For i As Integer = 0 To intLength
@@ -79,7 +76,7 @@ Partial Public Class Utils
                 ' The input is reversed so that index i holds the digit for 36^i. For example,
                 ' "1z" becomes "z1", which gives 35*1 + 1*36 = 71. A character outside 0-9 and a-z
                 ' has IndexOf -1, so it subtracts instead of adding.
-                returnValue += str.IndexOf(currentChar) * CLng(36 ^ power)
+                returnValue += digits.IndexOf(currentChar) * CLng(36 ^ power)
                 power += 1
             Next
         Catch ex As Exception

@@ -7,7 +7,7 @@ namespace Localization
 {
     internal static class StringLookup
     {
-        internal static string qlDmCEhVpv(int id)
+        internal static string GetString(int id)
         {
             return "[string " + id.ToString(CultureInfo.InvariantCulture) + "]";
         }
@@ -20,7 +20,7 @@ namespace Framework
     {
         internal static string TtS(this int id)
         {
-            return Localization.StringLookup.qlDmCEhVpv(id);
+            return Localization.StringLookup.GetString(id);
         }
     }
 }

@@ -531,7 +531,7 @@ namespace BinaryIO
         [MethodImpl(MethodImplOptions.NoInlining)]
         internal static object GetMessage(int id)
         {
-            return Localization.StringLookup.qlDmCEhVpv(id);
+            return Localization.StringLookup.GetString(id);
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]

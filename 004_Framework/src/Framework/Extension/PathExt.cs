@@ -233,7 +233,7 @@ namespace Framework.Extension
         
         [MethodImpl(MethodImplOptions.NoInlining)]
         private static string GetResourceString(int id) {
-            return (string)StringLookup.qlDmCEhVpv(id);
+            return (string)StringLookup.GetString(id);
         }
     }
 }

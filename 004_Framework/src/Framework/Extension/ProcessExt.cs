@@ -106,7 +106,7 @@ namespace Framework.Extension
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
         internal static object ResolveString(int a)
         {
-            return Localization.StringLookup.qlDmCEhVpv(a);
+            return Localization.StringLookup.GetString(a);
         }
 
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]

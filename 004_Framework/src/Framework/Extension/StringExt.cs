@@ -803,7 +803,7 @@ namespace Framework.Extension
         {
             // Every id-based string in this class is resolved here. The result is cast to string,
             // so a non-string result throws InvalidCastException.
-            return (string)Localization.StringLookup.qlDmCEhVpv(id);
+            return (string)Localization.StringLookup.GetString(id);
         }
     }
 }

@@ -21,7 +21,6 @@ namespace BinaryIO
         public BinaryStreamAdapter()
         {
             InitializeRuntime();
-            NttxSWu32xOAc7ZvDNT(this);
             BaseStream = new MemoryStream();
             // Shared scratch space for the fixed-width writes. Two calls running at once on one
             // instance would overwrite each other's bytes.
@@ -34,7 +33,6 @@ namespace BinaryIO
         public BinaryStreamAdapter(Encoding textEncoding)
         {
             InitializeRuntime();
-            NttxSWu32xOAc7ZvDNT(this);
             BaseStream = new MemoryStream();
             buffer = new byte[16];
             encoding = textEncoding;
@@ -52,7 +50,6 @@ namespace BinaryIO
         public BinaryStreamAdapter(byte[] data, int index, int count)
         {
             InitializeRuntime();
-            NttxSWu32xOAc7ZvDNT(this);
             BinaryStreamAdapter self = this;
             // The stream is read-only and bounded to data[index..index+count], so every write
             // method throws NotSupportedException. Position 0 here maps to data[index].
@@ -68,7 +65,6 @@ namespace BinaryIO
         public BinaryStreamAdapter(byte[] data, Encoding textEncoding)
         {
             InitializeRuntime();
-            NttxSWu32xOAc7ZvDNT(this);
             BinaryStreamAdapter self = this;
             // This stream is writable but fixed to data.Length. Writes change the caller's array,
             // and writing past its end throws NotSupportedException.
@@ -427,7 +423,6 @@ namespace BinaryIO
         [MethodImpl(MethodImplOptions.NoInlining)]
         internal static void InitializeRuntime()
         {
-            RuntimeSupport.DcidDumUrDg8T1uIilo.NoOperation();
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]

@@ -205,7 +205,6 @@ namespace Framework.Extension
 		{
 			public Converter()
 			{
-				TsMjX5eiI9n3dIIqxB2(this);
 			}
 
 			public override bool CanConvertFrom(ITypeDescriptorContext context, Type sourceType)

@@ -20,7 +20,6 @@ namespace BinaryIO
         [MethodImpl(MethodImplOptions.NoInlining)]
         public BinaryStreamAdapter()
         {
-            InitializeRuntime();
             BaseStream = new MemoryStream();
             // Shared scratch space for the fixed-width writes. Two calls running at once on one
             // instance would overwrite each other's bytes.
@@ -32,7 +31,6 @@ namespace BinaryIO
         [MethodImpl(MethodImplOptions.NoInlining)]
         public BinaryStreamAdapter(Encoding textEncoding)
         {
-            InitializeRuntime();
             BaseStream = new MemoryStream();
             buffer = new byte[16];
             encoding = textEncoding;
@@ -43,13 +41,11 @@ namespace BinaryIO
         public BinaryStreamAdapter(byte[] data)
                 : this(data, 0, data.Length)
         {
-            InitializeRuntime();
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
         public BinaryStreamAdapter(byte[] data, int index, int count)
         {
-            InitializeRuntime();
             BinaryStreamAdapter self = this;
             // The stream is read-only and bounded to data[index..index+count], so every write
             // method throws NotSupportedException. Position 0 here maps to data[index].
@@ -64,7 +60,6 @@ namespace BinaryIO
         [MethodImpl(MethodImplOptions.NoInlining)]
         public BinaryStreamAdapter(byte[] data, Encoding textEncoding)
         {
-            InitializeRuntime();
             BinaryStreamAdapter self = this;
             // This stream is writable but fixed to data.Length. Writes change the caller's array,
             // and writing past its end throws NotSupportedException.
@@ -415,14 +410,8 @@ namespace BinaryIO
         [MethodImpl(MethodImplOptions.NoInlining)]
         static BinaryStreamAdapter()
         {
-            InitializeRuntime();
             // A shared instance over an empty expandable stream, built once per type load.
             Default = new BinaryStreamAdapter();
-        }
-
-        [MethodImpl(MethodImplOptions.NoInlining)]
-        internal static void InitializeRuntime()
-        {
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]

@@ -21,7 +21,7 @@ namespace Framework.Extension
         // The method is owned by IntPtrExt and skips visibility checks. It returns void and takes
         // (address, value, length) to match Action<IntPtr, byte, int>.
         var method = new DynamicMethod(
-        "fNSrZknhtM", MethodAttributes.Static | MethodAttributes.FamANDAssem | 
+        "MemSet", MethodAttributes.Static | MethodAttributes.FamANDAssem | 
         MethodAttributes.Family, CallingConventions.Standard, null,
         new Type[3] { typeof(IntPtr), typeof(byte), typeof(int) }, typeof(IntPtrExt), 
        true);
@@ -74,9 +74,9 @@ namespace Framework.Extension
     }
 
     [MethodImpl(MethodImplOptions.NoInlining)]
-    internal static IntPtr ToIntPtr(long a)
+    internal static IntPtr ToIntPtr(long value)
     {
-      return (IntPtr)a;
+      return (IntPtr)value;
     }
 
     [MethodImpl(MethodImplOptions.NoInlining)]
@@ -98,9 +98,9 @@ namespace Framework.Extension
     }
     
     [MethodImpl(MethodImplOptions.NoInlining)]
-    internal static GCHandle PinObject(object a, GCHandleType b)
+    internal static GCHandle PinObject(object value, GCHandleType type)
     {
-      return GCHandle.Alloc(a, b);
+      return GCHandle.Alloc(value, type);
     }
   }
 }

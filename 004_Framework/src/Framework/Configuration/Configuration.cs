@@ -127,7 +127,7 @@ namespace Framework.Configuration
                             // property must be writable here and readable on the source. A name
                             // matching several properties throws AmbiguousMatchException, caught
                             // below like any other failure.
-                            PropertyInfo sProp = this.GetType().GetProperty((string)member.Name);
+                            PropertyInfo sProp = this.GetType().GetProperty(member.Name);
                             if (sProp != null && sProp.CanWrite && ((PropertyInfo)member).CanRead)
                             {
                                 sProp.FastSetValue(this, ((PropertyInfo)member).FastGetValue(source));
@@ -136,7 +136,7 @@ namespace Framework.Configuration
                     }
                     else
                     {
-                        FieldInfo sField = this.GetType().GetField((string)member.Name);
+                        FieldInfo sField = this.GetType().GetField(member.Name);
                         // Readonly and const fields cannot be assigned and are skipped.
                         if (sField != null && sField.IsInitOnly == false && sField.IsLiteral == false)
                         {

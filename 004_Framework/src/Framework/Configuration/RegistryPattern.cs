@@ -30,7 +30,7 @@ namespace Framework.Configuration
 				{
 					if (attr is HKeyAttribute hAttr)
 					{
-						hKey = (RegistryKey)hAttr.HKey;
+						hKey = hAttr.HKey;
 						return;
 					}
 				}
@@ -62,7 +62,7 @@ namespace Framework.Configuration
 			// The hive replaces the stored root for this and later calls, and a member's
 			// HKeyAttribute still overrides it.
 			if ((parameter != null))
-				hKey = (RegistryKey)RegistryHiveResolver.GetRootKey((RegistryHive)parameter);
+				hKey = RegistryHiveResolver.GetRootKey((RegistryHive)parameter);
 			object result = Activator.CreateInstance(type);
 			RegistryKey parentKey;
 			string hName;
@@ -85,10 +85,10 @@ namespace Framework.Configuration
 				defaultValue = "";
 				TrySubKeyObject(member, out hKeyAttr, out subKeyAttr);
 				if ((hKeyAttr != null))
-					parentKey = (RegistryKey)hKeyAttr.HKey;
+					parentKey = hKeyAttr.HKey;
 				if ((subKeyAttr != null))
 				{
-					hName = (string)subKeyAttr.Path;
+					hName = subKeyAttr.Path;
 					if (hName == "")
 						hName = Path.DirectorySeparatorChar.ToString();
 					// The path always ends in a separator, and an empty path becomes just the
@@ -97,7 +97,7 @@ namespace Framework.Configuration
 						hName = hName + Path.DirectorySeparatorChar.ToString();
 					defaultValue = subKeyAttr.DefaultValue;
 					if ((subKeyAttr.Name != null))
-						sPath = (string)subKeyAttr.Name;
+						sPath = subKeyAttr.Name;
 				}
 
 				if (member.MemberType == MemberTypes.Field)
@@ -159,7 +159,7 @@ namespace Framework.Configuration
 		public void SaveToFile(string fileName, object parameter, object obj)
 		{
 			if ((parameter != null))
-				hKey = (RegistryKey)RegistryHiveResolver.GetRootKey((RegistryHive)parameter);
+				hKey = RegistryHiveResolver.GetRootKey((RegistryHive)parameter);
 
 			RegistryKey parentKey;
 			string hName;
@@ -183,16 +183,16 @@ namespace Framework.Configuration
 				regKind = RegistryValueKind.Unknown;
 				TrySubKeyObject(member, out hKeyAttr, out subKeyAttr);
 				if ((hKeyAttr != null))
-					parentKey = (RegistryKey)hKeyAttr.HKey;
+					parentKey = hKeyAttr.HKey;
 				if ((subKeyAttr != null))
 				{
-					hName = (string)subKeyAttr.Path;
+					hName = subKeyAttr.Path;
 					if (hName == "")
 						hName = Path.DirectorySeparatorChar.ToString();
 					if (hName[hName.Length - 1] != '\\')
 						hName = hName + Path.DirectorySeparatorChar.ToString();
 					if ((subKeyAttr.Name != null))
-						sPath = (string)subKeyAttr.Name;
+						sPath = subKeyAttr.Name;
 					regKind = subKeyAttr.ValueKind;
 				}
 

@@ -184,7 +184,7 @@ namespace Framework.Extension
 
 		public override string ToString()
 		{
-			return string.Format(CultureInfo.InvariantCulture, (string)StringLookup.GetString(3888), LeftTop, RightTop, LeftBottom, RightBottom);
+			return string.Format(CultureInfo.InvariantCulture, StringLookup.GetString(3888), LeftTop, RightTop, LeftBottom, RightBottom);
 		}
 
 		public bool Equals(ArcRadius other)
@@ -222,7 +222,7 @@ namespace Framework.Extension
 						// Empty pieces are dropped, so repeated separators still count as one.
 						// Anything other than exactly four pieces, or an unparsable piece, goes to
 						// the base converter.
-						string[] array = text.Split(((string)StringLookup.GetString(1742)).ToCharArray(), StringSplitOptions.RemoveEmptyEntries);
+						string[] array = text.Split(StringLookup.GetString(1742).ToCharArray(), StringSplitOptions.RemoveEmptyEntries);
 						if (array.Length == 4)
 						{
 							// Parsed negatives are clamped to 0 by the constructor.
@@ -248,7 +248,7 @@ namespace Framework.Extension
 				{
 					return base.ConvertTo(context, culture, value, destinationType);
 				}
-				string separator = (string)StringLookup.GetString(8124);
+				string separator = StringLookup.GetString(8124);
 				string[] parts = new string[4];
 				// Order matches the constructor and ConvertFrom: LeftTop, RightTop, LeftBottom,
 				// RightBottom.

@@ -23,10 +23,10 @@ namespace Framework.Extension {
         /// null and the matching extension throws on first use.
         /// </summary>
         private static readonly MethodInfo Method_CreateStringFormat =
-            typeof(ButtonBase).GetMethod((string)global::Localization.StringLookup.GetString(4226), BindingFlags.NonPublic | BindingFlags.Instance)!;
+            typeof(ButtonBase).GetMethod(global::Localization.StringLookup.GetString(4226), BindingFlags.NonPublic | BindingFlags.Instance)!;
 
         private static readonly MethodInfo Method_CreateTextFormatFlags =
-            typeof(ButtonBase).GetMethod((string)global::Localization.StringLookup.GetString(4266), BindingFlags.NonPublic | BindingFlags.Instance)!;
+            typeof(ButtonBase).GetMethod(global::Localization.StringLookup.GetString(4266), BindingFlags.NonPublic | BindingFlags.Instance)!;
 
         [MethodImpl(MethodImplOptions.NoInlining)]
         private static void SendCueBanner(this HandleRef handle, string? cue = null, bool showFocused = false) {

@@ -72,9 +72,9 @@ namespace Framework.Extension
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static RectangleF Scale(this Rectangle rectangle, Size oldContainerSize, Size newContainerSize)
         {
-            // The cast to Size sends this call through the SizeF/Size overload, which converts the
+            // The cast to SizeF sends this call through the SizeF/Size overload, which converts the
             // new size in turn.
-            return Scale(rectangle, (SizeF)oldContainerSize, (Size)newContainerSize);
+            return Scale(rectangle, (SizeF)oldContainerSize, newContainerSize);
         }
 
         /// <summary>
@@ -83,7 +83,7 @@ namespace Framework.Extension
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static RectangleF Scale(this Rectangle rectangle, SizeF oldContainerSize, Size newContainerSize)
         {
-            return Scale(rectangle, (SizeF)oldContainerSize, (SizeF)newContainerSize);
+            return Scale(rectangle, oldContainerSize, (SizeF)newContainerSize);
         }
 
        

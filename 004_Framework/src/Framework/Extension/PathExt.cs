@@ -233,7 +233,7 @@ namespace Framework.Extension
         
         [MethodImpl(MethodImplOptions.NoInlining)]
         private static string GetResourceString(int id) {
-            return (string)StringLookup.GetString(id);
+            return StringLookup.GetString(id);
         }
     }
 }

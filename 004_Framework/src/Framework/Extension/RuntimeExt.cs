@@ -16,12 +16,12 @@ namespace Framework.Extension
         {
             // Binds to the framework's own Invoke(object[]), since instance methods win over
             // extensions, so this call does not recurse.
-            return info.Invoke((object[])parameters);
+            return info.Invoke(parameters);
         }
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static object Invoke(this MethodInfo info, object instance = null, params object[] parameters)
         {
-            return info.Invoke(instance, (object[])parameters);
+            return info.Invoke(instance, parameters);
         }
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static object GetValue(this FieldInfo info, object instance = null)
@@ -37,12 +37,12 @@ namespace Framework.Extension
         public static object GetValue(this PropertyInfo info, object instance = null, params object[] index)
         {
             // index stays empty for ordinary properties and holds the arguments for indexers.
-            return info.GetValue(instance, (object[])index);
+            return info.GetValue(instance, index);
         }
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static void SetValue(this PropertyInfo info, object instance, object value, params object[] index)
         {
-            info.SetValue(instance, value, (object[])index);
+            info.SetValue(instance, value, index);
         }
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static object InvokeMethod(this string methodName, object target, params object[] args)

@@ -801,9 +801,8 @@ namespace Framework.Extension
 
         internal static string LookupString(int id)
         {
-            // Every id-based string in this class is resolved here. The result is cast to string,
-            // so a non-string result throws InvalidCastException.
-            return (string)Localization.StringLookup.GetString(id);
+            // Every id-based string in this class is resolved here.
+            return Localization.StringLookup.GetString(id);
         }
     }
 }

@@ -46,12 +46,11 @@ namespace BinaryIO
         [MethodImpl(MethodImplOptions.NoInlining)]
         public BinaryStreamAdapter(byte[] data, int index, int count)
         {
-            BinaryStreamAdapter self = this;
             // The stream is read-only and bounded to data[index..index+count], so every write
             // method throws NotSupportedException. Position 0 here maps to data[index].
             MemoryStream stream = new MemoryStream(data, index, count, false);
             SetStreamPosition(stream, 0L);
-            self.BaseStream = stream;
+            BaseStream = stream;
             buffer = new byte[16];
             encoding = GetDefaultEncoding();
             encoder = CreateEncoder(encoding);
@@ -60,12 +59,11 @@ namespace BinaryIO
         [MethodImpl(MethodImplOptions.NoInlining)]
         public BinaryStreamAdapter(byte[] data, Encoding textEncoding)
         {
-            BinaryStreamAdapter self = this;
             // This stream is writable but fixed to data.Length. Writes change the caller's array,
             // and writing past its end throws NotSupportedException.
             MemoryStream stream = new MemoryStream(data);
             SetStreamPosition(stream, 0L);
-            self.BaseStream = stream;
+            BaseStream = stream;
             buffer = new byte[16];
             encoding = textEncoding;
             encoder = CreateEncoder(encoding);
@@ -106,8 +104,7 @@ namespace BinaryIO
         {
             // The int offset is widened to long, so a single seek moves at most int.MaxValue
             // bytes.
-            long position = SeekStream(BaseStream, offset, origin);
-            return position;
+            return SeekStream(BaseStream, offset, origin);
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
@@ -121,8 +118,7 @@ namespace BinaryIO
         {
             // This is the same test as HasRemaining, but it compares the long values directly, so
             // no int overflow check applies.
-            bool result = GetStreamPosition(BaseStream) < GetStreamLength(BaseStream);
-            return result;
+            return GetStreamPosition(BaseStream) < GetStreamLength(BaseStream);
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
@@ -260,8 +256,7 @@ namespace BinaryIO
         public bool ReadBoolean()
         {
             // Any nonzero byte reads as true, while WriteBoolean only ever writes 1 or 0.
-            bool result = ReadByte2() != 0;
-            return result;
+            return ReadByte2() != 0;
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
@@ -269,8 +264,7 @@ namespace BinaryIO
         {
             // At end of stream ReadByte returns -1, which fails this checked cast with
             // OverflowException instead of returning a value.
-            byte result = checked((byte)ReadStreamByte(BaseStream));
-            return result;
+            return checked((byte)ReadStreamByte(BaseStream));
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
@@ -301,8 +295,7 @@ namespace BinaryIO
         [MethodImpl(MethodImplOptions.NoInlining)]
         public char ReadChar()
         {
-            char result = (char)ReadUInt16();
-            return result;
+            return (char)ReadUInt16();
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
@@ -319,8 +312,7 @@ namespace BinaryIO
         public ushort ReadUInt16()
         {
             // The combined value is at most 0xFFFF, so this checked cast never overflows.
-            ushort result = checked((ushort)(ReadByte2() << 8 | ReadByte2()));
-            return result;
+            return checked((ushort)(ReadByte2() << 8 | ReadByte2()));
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
@@ -339,15 +331,13 @@ namespace BinaryIO
             // C# evaluates operands left to right, so the first byte read becomes the most
             // significant. Bytes are promoted to int, so a first byte of 0x80 or above makes the
             // result negative: 80 00 00 01 gives -2147483647.
-            int result = ReadByte2() << 24 | ReadByte2() << 16 | ReadByte2() << 8 | ReadByte2();
-            return result;
+            return ReadByte2() << 24 | ReadByte2() << 16 | ReadByte2() << 8 | ReadByte2();
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
         public uint ReadUInt32()
         {
-            uint result = unchecked((uint)ReadInt32());
-            return result;
+            return unchecked((uint)ReadInt32());
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
@@ -358,24 +348,21 @@ namespace BinaryIO
             // high and low are read as uint so the low word is not sign-extended; with an int low
             // word, a set top bit would fill the upper 32 bits with ones. Example: 00 00 00 01 FF
             // FF FF FF gives 0x1FFFFFFFF = 8589934591.
-            long result = ((long)high << 32) | low;
-            return result;
+            return ((long)high << 32) | low;
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
         [SpecialName]
         public int GetLength()
         {
-            int result = checked((int)GetStreamLength(BaseStream));
-            return result;
+            return checked((int)GetStreamLength(BaseStream));
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
         [SpecialName]
         public int GetPosition()
         {
-            int result = checked((int)GetStreamPosition(BaseStream));
-            return result;
+            return checked((int)GetStreamPosition(BaseStream));
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
@@ -390,15 +377,13 @@ namespace BinaryIO
         {
             // A position set past the end gives a negative count here, and HasRemaining then
             // reports false.
-            int result = checked((int)(GetStreamLength(BaseStream) - GetStreamPosition(BaseStream)));
-            return result;
+            return checked((int)(GetStreamLength(BaseStream) - GetStreamPosition(BaseStream)));
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
         public bool HasRemaining()
         {
-            bool result = GetRemainingCount() > 0;
-            return result;
+            return GetRemainingCount() > 0;
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]

@@ -29,8 +29,7 @@ namespace Framework.Configuration
             [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
             get
             {
-                string value = this.fileName;
-                return value;
+                return this.fileName;
             }
             [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
             set
@@ -46,8 +45,7 @@ namespace Framework.Configuration
             [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
             get
             {
-                object value = this.parameter;
-                return value;
+                return this.parameter;
             }
             [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
             private set
@@ -63,11 +61,9 @@ namespace Framework.Configuration
             [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
             get
             {
-                Pattern value = default(Pattern);
                 // This is the resolved pattern, which may be Xml even when the attribute asked for
                 // another.
-                value = this.pattern.Pattern;
-                return value;
+                return this.pattern.Pattern;
             }
         }
 
@@ -78,8 +74,7 @@ namespace Framework.Configuration
             [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
             get
             {
-                bool value = this.readOnly;
-                return value;
+                return this.readOnly;
             }
             [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
             set
@@ -95,8 +90,7 @@ namespace Framework.Configuration
             [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
             get
             {
-                Exception value = this.error;
-                return value;
+                return this.error;
             }
             [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
             private set
@@ -278,12 +272,10 @@ namespace Framework.Configuration
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
         public virtual void Save()
         {
-            bool r = default(bool);
             this.Error = null;
 
             // A read-only instance never writes its file, and Error stays null.
-            r = this.ReadOnly;
-            if (r)
+            if (this.ReadOnly)
             {
                 return;
             }
@@ -311,8 +303,7 @@ namespace Framework.Configuration
         protected virtual void Dispose(bool disposing)
         {
             // Both disposal and finalization save here. The disposing flag is not consulted.
-            bool notsaved = !this.ReadOnly;
-            if (!notsaved)
+            if (this.ReadOnly)
             {
                 return;
             }

@@ -103,15 +103,13 @@ namespace Framework.Extension
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static object InvokeAllways(this Control control, Delegate method, params object[] args)
         {
-            var obj = InvokeAllways(control, true, method, args);
-            return obj;
+            return InvokeAllways(control, true, method, args);
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static object InvokeIfRequired(this Control control, Delegate method, params object[] args)
         {
-            var obj = InvokeIfRequired(control, true, method, args);
-            return obj;
+            return InvokeIfRequired(control, true, method, args);
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
@@ -420,7 +418,6 @@ namespace Framework.Extension
         {
             // Reading Handle creates the window handle if it does not exist yet.
             var handleRef = new HandleRef(control, control.Handle);
-            var num = (NativeMethods.WindowMessages) EmSetCueBanner;
             var str = watermark;
             if (watermark == null)
             {
@@ -428,7 +425,7 @@ namespace Framework.Extension
             }
             // With showFocused true, the hint stays visible while the box has focus. A null
             // watermark sends empty text, which removes the hint.
-            NativeMethods.SendMessage(handleRef, num, showFocused, str);
+            NativeMethods.SendMessage(handleRef, (NativeMethods.WindowMessages) EmSetCueBanner, showFocused, str);
         }
     }
 }

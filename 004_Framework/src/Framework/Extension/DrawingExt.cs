@@ -18,8 +18,7 @@ namespace Framework.Extension
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static PointF ScaleBy(this PointF point, PointF scale)
         {
-            PointF newPoint = new PointF(point.X * scale.X, point.Y * scale.Y);
-            return newPoint;
+            return new PointF(point.X * scale.X, point.Y * scale.Y);
         }
 
 
@@ -29,8 +28,7 @@ namespace Framework.Extension
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static SizeF ScaleBy(this SizeF size, PointF scale)
         {
-            SizeF newSize = new SizeF(size.Width * scale.X, size.Height * scale.Y);
-            return newSize;
+            return new SizeF(size.Width * scale.X, size.Height * scale.Y);
         }
 
         /// <summary>
@@ -40,8 +38,7 @@ namespace Framework.Extension
         public static RectangleF ScaleBy(this RectangleF rectangle, PointF scale)
         {
             // Location is scaled too, so the rectangle moves; ScaleByNoMove keeps X and Y.
-            RectangleF newRectangle = new RectangleF(rectangle.Location.ScaleBy(scale), rectangle.Size.ScaleBy(scale));
-            return newRectangle;
+            return new RectangleF(rectangle.Location.ScaleBy(scale), rectangle.Size.ScaleBy(scale));
         }
 
         /// <summary>
@@ -50,8 +47,7 @@ namespace Framework.Extension
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static RectangleF ScaleByNoMove(this RectangleF rectangle, PointF scale)
         {
-            RectangleF newRectangle = new RectangleF(rectangle.Location, rectangle.Size.ScaleBy(scale));
-            return newRectangle;
+            return new RectangleF(rectangle.Location, rectangle.Size.ScaleBy(scale));
         }
         
         /// <summary>
@@ -62,8 +58,7 @@ namespace Framework.Extension
         {
             // Math.Ceiling rounds each side up, so 5 scaled by 1.5 gives 8. Convert.ToInt32 throws
             // OverflowException when a result is outside the Int32 range.
-            Padding newPadding = new Padding(Convert.ToInt32(Math.Ceiling(padding.Left * scale.X)), Convert.ToInt32(Math.Ceiling(padding.Top * scale.Y)), Convert.ToInt32(Math.Ceiling(padding.Right * scale.X)), Convert.ToInt32(Math.Ceiling(padding.Bottom * scale.Y)));
-            return newPadding;
+            return new Padding(Convert.ToInt32(Math.Ceiling(padding.Left * scale.X)), Convert.ToInt32(Math.Ceiling(padding.Top * scale.Y)), Convert.ToInt32(Math.Ceiling(padding.Right * scale.X)), Convert.ToInt32(Math.Ceiling(padding.Bottom * scale.Y)));
         }
 
         /// <summary>

@@ -10,8 +10,7 @@ namespace Framework.Extension {
             var property = ExtractProperty(propertyExpression);
             if (property == null) { throw new ArgumentException("Member info is null.", "propertyExpression"); }
             if (property.GetGetMethod(true) == null) { throw new ArgumentException("Property does not have a getter.", "propertyExpression"); }
-            var result = property.Name;
-            return result;
+            return property.Name;
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
@@ -23,8 +22,7 @@ namespace Framework.Extension {
             if (memberExpression == null) { throw new ArgumentException("Expression is not valid.", "propertyExpression"); }
             var propertyInfo = memberExpression.Member as PropertyInfo;
             if (propertyInfo == null) { throw new ArgumentException("Member info is null.", "propertyExpression"); }
-            var result = propertyInfo;
-            return result;
+            return propertyInfo;
         }
     }
 }

@@ -10,15 +10,13 @@ namespace Framework.Extension {
             // The full path is the key, compared ignoring case, so differently cased paths share
             // one stream and count. FileShare.ReadWrite leaves other readers and writers
             // unblocked.
-            var result = ReferenceCountingExt.AcquireMapping<string, FileStream>(file.FullName, StringComparer.OrdinalIgnoreCase, new object[] { file.FullName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite });
-            return result;
+            return ReferenceCountingExt.AcquireMapping<string, FileStream>(file.FullName, StringComparer.OrdinalIgnoreCase, new object[] { file.FullName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite });
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static FileStream ReleaseFileLock(this FileInfo file) {
             // Uses the same key, comparer and arguments as AcquireFileLock.
-            var result = ReferenceCountingExt.ReleaseMapping<string, FileStream>(file.FullName, StringComparer.OrdinalIgnoreCase, new object[] { file.FullName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite });
-            return result;
+            return ReferenceCountingExt.ReleaseMapping<string, FileStream>(file.FullName, StringComparer.OrdinalIgnoreCase, new object[] { file.FullName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite });
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
@@ -46,8 +44,7 @@ namespace Framework.Extension {
 
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static Encoding GuessTextEncoding(this FileInfo file) {
-            var result = GuessTextEncoding(file, Encoding.Default);
-            return result;
+            return GuessTextEncoding(file, Encoding.Default);
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]

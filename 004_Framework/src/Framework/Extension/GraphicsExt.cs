@@ -227,36 +227,31 @@ namespace Framework.Extension
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static GraphicsPath CreateRoundPath(this Rectangle rectangle, int allRadius, float scaleX = 1f, float scaleY = 1f)
         {
-            var path = CreateRoundPath((RectangleF)rectangle, Convert.ToSingle(allRadius), scaleX, scaleY);
-            return path;
+            return CreateRoundPath((RectangleF)rectangle, Convert.ToSingle(allRadius), scaleX, scaleY);
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static GraphicsPath CreateRoundPath(this Rectangle rectangle, ArcRadius arcRadius, float scaleX = 1f, float scaleY = 1f)
         {
-            var path = CreateRoundPath(rectangle, (ArcRadiusF)arcRadius, scaleX, scaleY);
-            return path;
+            return CreateRoundPath(rectangle, (ArcRadiusF)arcRadius, scaleX, scaleY);
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static GraphicsPath CreateRoundPath(this Rectangle rectangle, ArcRadiusF arcRadius, float scaleX = 1f, float scaleY = 1f)
         {
-            var path = CreateRoundPath((RectangleF)rectangle, arcRadius, scaleX, scaleY);
-            return path;
+            return CreateRoundPath((RectangleF)rectangle, arcRadius, scaleX, scaleY);
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static GraphicsPath CreateRoundPath(this RectangleF rectangle, float allRadius, float scaleX = 1f, float scaleY = 1f)
         {
-            var path = CreateRoundPath(rectangle, new ArcRadiusF(allRadius), scaleX, scaleY);
-            return path;
+            return CreateRoundPath(rectangle, new ArcRadiusF(allRadius), scaleX, scaleY);
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static GraphicsPath CreateRoundPath(this RectangleF rectangle, ArcRadius arcRadius, float scaleX = 1f, float scaleY = 1f)
         {
-            var path = CreateRoundPath(rectangle, (ArcRadiusF)arcRadius, scaleX, scaleY);
-            return path;
+            return CreateRoundPath(rectangle, (ArcRadiusF)arcRadius, scaleX, scaleY);
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
@@ -392,12 +387,11 @@ namespace Framework.Extension
             // Floors left and top and ceils right and bottom, so the integer rectangle always
             // covers the float one. Example: (0.4, 0.6) to (10.6, 5.7) gives (0, 0, 11, 6). With x
             // = y = 1 it gives (-1, -1, 12, 7).
-            var rectangle = Rectangle.FromLTRB(
+            return Rectangle.FromLTRB(
                 Convert.ToInt32(Math.Floor(rect.Left - x)),
                 Convert.ToInt32(Math.Floor(rect.Top - y)),
                 Convert.ToInt32(Math.Ceiling(rect.Right + x)),
                 Convert.ToInt32(Math.Ceiling(rect.Bottom + y)));
-            return rectangle;
         }
 
         /// <summary>
@@ -442,7 +436,6 @@ namespace Framework.Extension
                                     AlphaFormat = 1
                                 };
 
-                var arg = blend;
                 // GetHbitmap creates a GDI bitmap that this method owns and deletes in the finally
                 // block.
                 bHandle = bitmap.GetHbitmap(Color.FromArgb(0));
@@ -456,7 +449,7 @@ namespace Framework.Extension
                     memDc,
                     ref topLeft,
                     0,
-                    ref arg,
+                    ref blend,
                     NativeMethods.UpdateLayeredWindowFlags.ULW_ALPHA);
             }
             finally

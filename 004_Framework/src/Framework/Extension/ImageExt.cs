@@ -130,11 +130,9 @@ namespace Framework.Extension
             var size2 = image.Size;
 
             // A matching size always returns a clone, whatever the layout mode.
-            bool flag = size2 == size;
-            if (flag)
+            if (size2 == size)
             {
-                img = image.Clone() as Image;
-                return img;
+                return image.Clone() as Image;
             }
 
             var dstRect = new RectangleF();
@@ -196,8 +194,7 @@ namespace Framework.Extension
             Image img;
             if (rect.Location.IsEmpty && rect.Size == image.Size)
             {
-                img = image.Clone() as Image;
-                return img;
+                return image.Clone() as Image;
             }
 
             img = new Bitmap(rect.Width, rect.Height, indexedPixelFormats.Contains(image.PixelFormat) ? PixelFormat.Format32bppArgb : image.PixelFormat);

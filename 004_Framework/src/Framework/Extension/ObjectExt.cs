@@ -25,9 +25,7 @@ namespace Framework.Extension
 		[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public static T IfDefaultThen<T>(this T obj, T valueIfDefault)
     {
-	    T local = default(T);
-	    T t = IfThen<T>(obj, object.Equals((object) obj, (object) local), valueIfDefault);
-      return t;
+	    return IfThen<T>(obj, object.Equals((object) obj, (object) default(T)), valueIfDefault);
     }
 
 		/// <summary>
@@ -37,9 +35,7 @@ namespace Framework.Extension
 		[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
 		public static T IfDefaultThen<T>(this T obj, T valueIfDefault, T valueIfNotDefault)
     {
-	    T local = default(T);
-	    T t = IfThen<T>(obj, object.Equals((object) obj, (object) local), valueIfDefault, valueIfNotDefault);
-      return t;
+	    return IfThen<T>(obj, object.Equals((object) obj, (object) default(T)), valueIfDefault, valueIfNotDefault);
     }
 
     /// <summary> Returns valueIfTrue if isTrue is true, otherwise obj. </summary>
@@ -162,9 +158,7 @@ namespace Framework.Extension
 		public static string ToArgbString(this Color color, string prefix = "#")
     {
       // For example, A=255, R=16, G=32, B=48 gives "#ff102030".
-      var str = string.Format("{0}{1:x2}{2:x2}{3:x2}{4:x2}", prefix, color.A, color.R, color.G, color.B);
-
-      return str;
+      return string.Format("{0}{1:x2}{2:x2}{3:x2}{4:x2}", prefix, color.A, color.R, color.G, color.B);
     }
 
 		[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
@@ -186,9 +180,7 @@ namespace Framework.Extension
 		public static string ToAbgrString(this Color color, string prefix = "&H")
     {
       // The same colour as above gives "&Hff302010", with blue before red.
-      var str = string.Format("{0}{1:x2}{2:x2}{3:x2}{4:x2}", prefix, color.A, color.B, color.G, color.R);
-
-      return str;
+      return string.Format("{0}{1:x2}{2:x2}{3:x2}{4:x2}", prefix, color.A, color.B, color.G, color.R);
     }
 
 		[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]

@@ -14,8 +14,7 @@ namespace Framework.Extension
     {
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static string ToExplorerParameter(this string str, bool select = false) {
-            var a = string.Format(GetResourceString(6626), '"', str, select ? GetResourceString(6654) : string.Empty);
-            return a;
+            return string.Format(GetResourceString(6626), '"', str, select ? GetResourceString(6654) : string.Empty);
         }
         
         [MethodImpl(MethodImplOptions.NoInlining)]
@@ -68,22 +67,19 @@ namespace Framework.Extension
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static string GetValidPath(this string path, string[] existsPaths = null) {
             path = path.GetValidPathname();
-            var a = GetValidPath(Path.GetDirectoryName(path), Path.GetFileName(path), existsPaths);
-            return a;
+            return GetValidPath(Path.GetDirectoryName(path), Path.GetFileName(path), existsPaths);
         }
         
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static string PathExists(this string path, string[] existsPaths = null) {
             path = path.GetValidPathname();
-            var a = GetValidPath(Path.GetDirectoryName(path), Path.GetFileName(path), existsPaths);
-            return a;
+            return GetValidPath(Path.GetDirectoryName(path), Path.GetFileName(path), existsPaths);
         }
         
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static string GetValidPath(this string dir, string name, string[] existsPaths = null) {
             name = name.GetValidPathname();
-            var a = GetValidPath(dir, Path.GetFileNameWithoutExtension(name), Path.GetExtension(name), existsPaths);
-            return a;
+            return GetValidPath(dir, Path.GetFileNameWithoutExtension(name), Path.GetExtension(name), existsPaths);
         }
         
         [MethodImpl(MethodImplOptions.NoInlining)]
@@ -179,8 +175,7 @@ namespace Framework.Extension
         /// <returns>The temp file path.</returns>
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static string GetTempFilePath() {
-            string a = GetTempFilePath(null);
-            return a;
+            return GetTempFilePath(null);
         }
         
         /// <summary>

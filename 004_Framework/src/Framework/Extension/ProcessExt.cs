@@ -81,8 +81,7 @@ namespace Framework.Extension
         {
             // Resolves the pid to its counter instance name, then reads that instance's creator
             // counter.
-            Process functionReturnValue = (Process)GetCreatorProcessAsObject(ResolveProcessNameAsObject(GetProcessId(process)));
-            return functionReturnValue;
+            return (Process)GetCreatorProcessAsObject(ResolveProcessNameAsObject(GetProcessId(process)));
         }
 
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]

@@ -70,9 +70,7 @@ namespace Framework.Extension
             // The checked cast throws OverflowException for streams longer than int.MaxValue.
             // Length bytes are requested from the current position, so fewer come back if the
             // position is not zero.
-            byte[] a = ToBytes(stream, checked((int)stream.Length));
-
-            return a;
+            return ToBytes(stream, checked((int)stream.Length));
         }
 
         /// <summary>
@@ -131,9 +129,7 @@ namespace Framework.Extension
 
             // The result is trimmed to the bytes actually read. For example, asking for 10 bytes
             // with 4 left gives a 4-byte array.
-            bool flag3 = totalOffsetLength != buffer.Length;
-
-            if (flag3)
+            if (totalOffsetLength != buffer.Length)
             {
                 //返回数据长度小于请求长度，将缓冲区大小
                 Array.Resize(ref buffer, totalOffsetLength);
@@ -150,9 +146,7 @@ namespace Framework.Extension
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static Encoding GuessTextEncoding(this Stream stream)
         {
-            Encoding buffer = GuessTextEncoding(stream, Encoding.Default);
-
-            return buffer;
+            return GuessTextEncoding(stream, Encoding.Default);
         }
 
         /// <summary>
@@ -202,9 +196,7 @@ namespace Framework.Extension
                 buffer = defaultEncoding;
             }
 
-            Encoding buf = buffer;
-
-            return buf;
+            return buffer;
         }
     }
 }

@@ -364,11 +364,10 @@ namespace Framework.Extension
                 return text;
             }
 
-            var withnull = IntPtr.Zero;
             // Measures against the screen's device context, so no control is needed and width is
             // supplied by the caller. The rest of this overload follows the Control overload step
             // for step.
-            using (var g = Graphics.FromHwnd(withnull))
+            using (var g = Graphics.FromHwnd(IntPtr.Zero))
             {
                 var size = g.MeasureString(text, font);
                 if (size.Width <= width)

@@ -15,7 +15,6 @@ namespace Framework.SystemEx
 
         private string ToLowerInvariant(string name)
         {
-            string localname;
             // Names are matched ignoring case; a null or empty list, or a name not listed, comes
             // back unchanged.
             if (string.IsNullOrEmpty(name) || Names.IsNullOrEmpty() || !Names.Contains(name, StringComparer.OrdinalIgnoreCase))
@@ -23,8 +22,7 @@ namespace Framework.SystemEx
 
             // Added to the name table so the result is atomized and can be compared by reference
             // like the reader's own names.
-            localname = NameTable.Add(name.ToLowerInvariant());
-            return localname;
+            return NameTable.Add(name.ToLowerInvariant());
         }
 
         public override bool MoveToAttribute(string name, string ns)

@@ -18,8 +18,7 @@ namespace Framework.SystemEx
         {
             get
             {
-                T instance = GetInstance();
-                return instance;
+                return GetInstance();
             }
         }
         #region HasInstance
@@ -27,8 +26,7 @@ namespace Framework.SystemEx
         {
             get
             {
-                var result = Singleton<T>.InstanceOf() != null;
-                return result;
+                return Singleton<T>.InstanceOf() != null;
             }
         }
         #endregion
@@ -41,8 +39,7 @@ namespace Framework.SystemEx
         {
             T instance = Singleton<T>.InstanceOf();
             T result = instance;
-            var isReleased = instance == null;
-            if (isReleased)
+            if (instance == null)
             {
                 // Checked without a lock; Initialize rechecks under the write lock so only the
                 // first caller creates.
@@ -54,13 +51,11 @@ namespace Framework.SystemEx
         public static void Release()
         {
             IDisposable disposable;
-            bool isReleased;
             Singleton<T>.instanceLock.EnterWriteLock();
             disposable = Singleton<T>.instance as IDisposable;
             try
             {
-                T value = default(T);
-                Singleton<T>.instance = value;
+                Singleton<T>.instance = default(T);
             }
             finally
             {
@@ -69,8 +64,7 @@ namespace Framework.SystemEx
 
             // Dispose runs after the lock is released, since the non-recursive lock would throw if
             // Dispose used Singleton<T>.
-            isReleased = disposable != null;
-            if (isReleased)
+            if (disposable != null)
             {
                 disposable.Dispose();
             }
@@ -96,11 +90,9 @@ namespace Framework.SystemEx
         private static T Initialize(params object[] parameters)
         {
             Singleton<T>.instanceLock.EnterWriteLock();
-            bool isValid;
             try
             {
-                isValid = Singleton<T>.instance == null;
-                if (isValid)
+                if (Singleton<T>.instance == null)
                 {
                     Singleton<T>.instance = ObjectExt.CreateInstance(typeof(T), parameters) as T;
                 }
@@ -111,8 +103,7 @@ namespace Framework.SystemEx
             }
             // If creation throws, the error reaches the caller; if it yields a non-T, null is
             // returned. Either way the field stays null and the next call retries.
-            T result = InstanceOf();
-            return result;
+            return InstanceOf();
         }
         #endregion
         #endregion

@@ -21,9 +21,7 @@ namespace Framework.MouseKeyHook.HotKeys
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
             get
             {
-                DateTime time;
-                time = this._time;
-                 return time;
+                return this._time;
             }
 
         }

@@ -53,8 +53,7 @@ struct Fraction
     /// </summary>
     public static explicit operator double(Fraction a)
     {
-        double value = a.ComputeValue();
-        return value;
+        return a.ComputeValue();
     }
 
     public uint Numerator;

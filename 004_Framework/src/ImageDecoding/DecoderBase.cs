@@ -31,30 +31,26 @@ namespace ImageDecoding
         public int LookupByte(byte value)
         {
             // The mask leaves a byte unchanged, so the index is always 0 to 255.
-            int num = (int)value & (int)byte.MaxValue;
-            int num1 = ((BitTables.PackedBitTable)Source).ReadEntry(num);
-            return num1;
+            int index = (int)value & (int)byte.MaxValue;
+            return ((BitTables.PackedBitTable)Source).ReadEntry(index);
         }
 
         public int LookupIndexed(int column, int row)
         {
             // Row-major index: with Stride 10, column 2 and row 3 read entry 32. Checked
             // arithmetic throws OverflowException rather than wrapping.
-            int num = checked(row * Stride + column);
-            int num1 = ((BitTables.PackedBitTable)Target).ReadEntry(num);
-            return num1;
+            int index = checked(row * Stride + column);
+            return ((BitTables.PackedBitTable)Target).ReadEntry(index);
         }
 
         public int GetOffset(int index)
         {
-            int num = ((int[])Offsets)[index];
-            return num;
+            return ((int[])Offsets)[index];
         }
 
         public string GetLabel()
         {
-            string str = (string)Label;
-            return str;
+            return (string)Label;
         }
     }
 }

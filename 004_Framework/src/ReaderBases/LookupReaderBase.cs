@@ -28,34 +28,29 @@ namespace ReaderBases
         {
             // The index is 0 to 255; a ShortTable with fewer than 256 entries throws for high
             // codes.
-            int num = (int)value & (int)byte.MaxValue;
-            short num1 = ((short[])ShortTable)[num];
-            return num1;
+            int index = (int)value & (int)byte.MaxValue;
+            return ((short[])ShortTable)[index];
         }
 
         public byte GetByte(int index)
         {
             // A negative or too-large index throws IndexOutOfRangeException.
-            byte num = ((byte[])ByteData)[index];
-            return num;
+            return ((byte[])ByteData)[index];
         }
 
         public float GetScale()
         {
-            float num = Scale;
-            return num;
+            return Scale;
         }
 
         public bool GetFlag()
         {
-            bool flag = Flag;
-            return flag;
+            return Flag;
         }
 
         public string GetTitle()
         {
-            string str = (string)Title;
-            return str;
+            return (string)Title;
         }
     }
 }

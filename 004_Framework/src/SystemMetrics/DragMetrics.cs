@@ -17,19 +17,13 @@ namespace SystemMetrics
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
         public static int GetDragWidth()
         {
-            int a;
-            a = GetSystemMetrics(68);
-             return a;
-            
+            return GetSystemMetrics(68);
         }
 
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
         public static int GetDragHeight()
         {
-            int a;
-            a = GetSystemMetrics(69);
-             return a;
-            
+            return GetSystemMetrics(69);
         }
     }
 }

@@ -183,7 +183,7 @@ namespace Framework.Configuration
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
         private void GetPattern()
         {
-            Pattern longPattern = default(Pattern), ordinaryPattern = default(Pattern);
+            Pattern requestedPattern = default(Pattern), realPattern = default(Pattern);
             object[] atts = GetType().GetCustomAttributes(typeof(ConfigurationPatternAttribute), false);
             if (atts != null)
             {
@@ -200,25 +200,25 @@ namespace Framework.Configuration
                 // Without an attribute the pattern is Xml with no parameter.
                 if (att != null)
                 {
-                    longPattern = att.Pattern;
+                    requestedPattern = att.Pattern;
                     this.Parameter = att.Parameter;
                 }
                 else
                 {
-                    longPattern = Pattern.Xml;
+                    requestedPattern = Pattern.Xml;
                     this.Parameter = null;
                 }
             }
             else
             {
-                longPattern = Pattern.Xml;
+                requestedPattern = Pattern.Xml;
                 this.Parameter = null;
             }
-            this.pattern = this.GetPattern(longPattern, out ordinaryPattern);
+            this.pattern = this.GetPattern(requestedPattern, out realPattern);
             // Whenever XML ends up being used, including as the fallback for a pattern no type
             // provides, the attribute's parameter is dropped, so the XML pattern always receives a
             // null Parameter.
-            if (ordinaryPattern == Pattern.Xml)
+            if (realPattern == Pattern.Xml)
             {
                 this.Parameter = null;
             }

@@ -22,7 +22,7 @@ namespace Framework.Extension
         /// Non-public System.Drawing members looked up once in the static constructor. DrawImage
         /// reads native handles through them.
         /// </summary>
-        private static readonly MethodInfo DrawRectangleReflMethod;
+        private static readonly MethodInfo CheckErrorStatusMethod;
         private static readonly FieldInfo GraphicsNativeFieldInfo;
         private static readonly FieldInfo FontNativeFieldInfo;
         private static readonly FieldInfo BrushNativeFieldInfo;
@@ -40,7 +40,7 @@ namespace Framework.Extension
         {
             // These names are internal members of the System.Drawing classes, so the lookups
             // depend on that library's private layout.
-            DrawRectangleReflMethod = typeof(Graphics).GetMethod("CheckErrorStatus", BindingFlags.Instance | BindingFlags.NonPublic);
+            CheckErrorStatusMethod = typeof(Graphics).GetMethod("CheckErrorStatus", BindingFlags.Instance | BindingFlags.NonPublic);
             GraphicsNativeFieldInfo = typeof(Graphics).GetField("nativeGraphics", BindingFlags.Instance | BindingFlags.NonPublic);
             FontNativeFieldInfo = typeof(Font).GetField("nativeFont", BindingFlags.Instance | BindingFlags.NonPublic);
             BrushNativeFieldInfo = typeof(Brush).GetField("nativeBrush", BindingFlags.Instance | BindingFlags.NonPublic);
@@ -528,7 +528,7 @@ namespace Framework.Extension
                 status = 0;
             }
 
-            DrawRectangleReflMethod.Invoke(
+            CheckErrorStatusMethod.Invoke(
                 graphics,
                 new object[]
                     { status });

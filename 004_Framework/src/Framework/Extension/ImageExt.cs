@@ -43,26 +43,26 @@ namespace Framework.Extension
 
         public static byte[] ToBytes(this Image image)
         {
-            MemoryStream str = null;
-            byte[] b;
+            MemoryStream stream = null;
+            byte[] bytes;
 
             try
             {
                 // A null image yields null instead of an empty array.
-                str = image?.ToMemoryStream();
-                b = str?.ToArray();
+                stream = image?.ToMemoryStream();
+                bytes = stream?.ToArray();
             }
             finally
             {
-                str?.Dispose();
+                stream?.Dispose();
             }
 
-            return b;
+            return bytes;
         }
 
         public static byte[] ToBytes(this Icon icon)
         {
-            byte[] b;
+            byte[] bytes;
             MemoryStream stream = null;
 
             if (icon == null) { return null; }
@@ -71,14 +71,14 @@ namespace Framework.Extension
             {
                 stream = new MemoryStream();
                 icon.Save(stream);
-                b = stream.ToArray();
+                bytes = stream.ToArray();
             }
             finally
             {
                 stream?.Dispose();
             }
 
-            return b;
+            return bytes;
         }
 
         public static Image AlphaImage(this Image image, float alpha)

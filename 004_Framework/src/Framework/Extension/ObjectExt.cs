@@ -86,12 +86,12 @@ namespace Framework.Extension
         {
           // 匹配参数最少的构造函数
 
-          var maxParametersConstructor = type.GetConstructors(BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic)
+          var minParametersConstructor = type.GetConstructors(BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic)
 						.OrderBy(c => c.GetParameters().Length).FirstOrDefault();
 
-          if (maxParametersConstructor != null)
+          if (minParametersConstructor != null)
           {
-            result = maxParametersConstructor.FastInvoke(new object[maxParametersConstructor.GetParameters().Length]);
+            result = minParametersConstructor.FastInvoke(new object[minParametersConstructor.GetParameters().Length]);
           }
           else
           {

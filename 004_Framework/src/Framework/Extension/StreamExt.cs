@@ -158,7 +158,7 @@ namespace Framework.Extension
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static Encoding GuessTextEncoding(this Stream stream, Encoding defaultEncoding)
         {
-            Encoding buffer;
+            Encoding encoding;
 
             try
             {
@@ -187,16 +187,16 @@ namespace Framework.Extension
 
                 string enc = det.GetDetectedCharset();
                 det.Reset();
-                buffer = Encoding.GetEncoding(enc);
+                encoding = Encoding.GetEncoding(enc);
             }
             catch
             {
                 // Any exception, such as a charset name that GetEncoding does not know, falls back
                 // to defaultEncoding.
-                buffer = defaultEncoding;
+                encoding = defaultEncoding;
             }
 
-            return buffer;
+            return encoding;
         }
     }
 }

@@ -10,13 +10,13 @@ struct Fraction
     /// <summary>
     /// Creates new instance of this class.
     /// </summary>
-    /// <param name="a">First value</param>
-    /// <param name="b">Second value</param>
-    public Fraction(uint a, uint b)
+    /// <param name="numerator">First value</param>
+    /// <param name="denominator">Second value</param>
+    public Fraction(uint numerator, uint denominator)
     {
         this = new Fraction();
-        this.Numerator = a;
-        this.Denominator = b;
+        this.Numerator = numerator;
+        this.Denominator = denominator;
     }
 
     public override string ToString()
@@ -51,9 +51,9 @@ struct Fraction
     /// <summary>
     /// This gives the same result as ComputeValue, so a zero denominator converts to NaN.
     /// </summary>
-    public static explicit operator double(Fraction a)
+    public static explicit operator double(Fraction fraction)
     {
-        return a.ComputeValue();
+        return fraction.ComputeValue();
     }
 
     public uint Numerator;

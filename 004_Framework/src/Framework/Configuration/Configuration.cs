@@ -191,10 +191,10 @@ namespace Framework.Configuration
                 // If several attributes are returned, the last one wins.
                 for (int i = 0; i < atts.Length; i++)
                 {
-                    object a = atts[i];
-                    if (a is ConfigurationPatternAttribute)
+                    object attribute = atts[i];
+                    if (attribute is ConfigurationPatternAttribute)
                     {
-                        att = (ConfigurationPatternAttribute)a;
+                        att = (ConfigurationPatternAttribute)attribute;
                     }
                 }
                 // Without an attribute the pattern is Xml with no parameter.

@@ -94,12 +94,12 @@ namespace Framework.Configuration
                     // The parameter must be a string or null, otherwise the cast throws.
                     string section = (string)parameter;
                     string key = member.Name;
-                    SectionAttribute s;
+                    SectionAttribute sectionAttr;
                     KeyAttribute attr;
-                    GetSectionKey(member, out s, out attr);
-                    if (s != null)
+                    GetSectionKey(member, out sectionAttr, out attr);
+                    if (sectionAttr != null)
                     {
-                        section = s.Section;
+                        section = sectionAttr.Section;
                     }
                     if (attr != null)
                     {
@@ -198,10 +198,10 @@ namespace Framework.Configuration
                         GetSectionKey(member, out section, out attr);
                         // Section and key are resolved as in LoadFromFile, so a save and a later
                         // load hit the same entry.
-                        string s = (string)parameter;
+                        string sectionName = (string)parameter;
                         if (section != null)
                         {
-                            s = section.Section;
+                            sectionName = section.Section;
                         }
                         string key = member.Name;
                         if (attr != null)
@@ -216,7 +216,7 @@ namespace Framework.Configuration
                         if (hasObsolete)
                         {
                             // A null value makes WritePrivateProfileString delete the key.
-                            NativeMethods.WritePrivateProfileString(s, key, null, fileName);
+                            NativeMethods.WritePrivateProfileString(sectionName, key, null, fileName);
                         }
                         else
                         {
@@ -234,7 +234,7 @@ namespace Framework.Configuration
                                 }
                             }
                             // Convert.ToString turns null into an empty string.
-                            NativeMethods.WritePrivateProfileString(s, key, Convert.ToString(value), fileName);
+                            NativeMethods.WritePrivateProfileString(sectionName, key, Convert.ToString(value), fileName);
                         }
                     }
                 }

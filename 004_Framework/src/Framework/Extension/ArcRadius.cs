@@ -222,11 +222,11 @@ namespace Framework.Extension
 						// Empty pieces are dropped, so repeated separators still count as one.
 						// Anything other than exactly four pieces, or an unparsable piece, goes to
 						// the base converter.
-						string[] array = text.Split(StringLookup.GetString(1742).ToCharArray(), StringSplitOptions.RemoveEmptyEntries);
-						if (array.Length == 4)
+						string[] parts = text.Split(StringLookup.GetString(1742).ToCharArray(), StringSplitOptions.RemoveEmptyEntries);
+						if (parts.Length == 4)
 						{
 							// Parsed negatives are clamped to 0 by the constructor.
-							return new ArcRadius(Convert.ToInt32(array[0], CultureInfo.InvariantCulture), Convert.ToInt32(array[1], CultureInfo.InvariantCulture), Convert.ToInt32(array[2], CultureInfo.InvariantCulture), Convert.ToInt32(array[3], CultureInfo.InvariantCulture));
+							return new ArcRadius(Convert.ToInt32(parts[0], CultureInfo.InvariantCulture), Convert.ToInt32(parts[1], CultureInfo.InvariantCulture), Convert.ToInt32(parts[2], CultureInfo.InvariantCulture), Convert.ToInt32(parts[3], CultureInfo.InvariantCulture));
 						}
 					}
 					catch

@@ -327,8 +327,8 @@ namespace Framework.Extension
                     var text = control.Text;
                     if (!string.IsNullOrEmpty(text))
                     {
-                        var font1 = control.Font;
-                        var num = control.ClientRectangle.Width - reservedWidth;
+                        var font = control.Font;
+                        var maxWidth = control.ClientRectangle.Width - reservedWidth;
                         var graphics = control.CreateGraphics();
                         try
                         {
@@ -338,19 +338,19 @@ namespace Framework.Extension
                             // width under 168.
                             for (var em = 24f; em > 0f; em -= 0.5f)
                             {
-                                var font2 = new Font(font1.FontFamily, em, font1.Style,
-                                    font1.Unit, font1.GdiCharSet, font1.GdiVerticalFont);
+                                var trialFont = new Font(font.FontFamily, em, font.Style,
+                                    font.Unit, font.GdiCharSet, font.GdiVerticalFont);
                                 try
                                 {
-                                    var sizeF = graphics.MeasureString(text, font2);
-                                    if (sizeF.Width < num)
+                                    var sizeF = graphics.MeasureString(text, trialFont);
+                                    if (sizeF.Width < maxWidth)
                                     {
-                                        return font2.Size;
+                                        return trialFont.Size;
                                     }
                                 }
                                 finally
                                 {
-                                    font2?.Dispose();
+                                    trialFont?.Dispose();
                                 }
                             }
                         }
@@ -399,9 +399,9 @@ namespace Framework.Extension
                 if (FreezeCounters[control] == 0)
                     return;
 
-                var num = FreezeCounters[control] - 1;
-                FreezeCounters[control] = num;
-                if (num == 0)
+                var count = FreezeCounters[control] - 1;
+                FreezeCounters[control] = count;
+                if (count == 0)
                 {
                     NativeMethods.SendMessage(new HandleRef(control, control.Handle),
                         NativeMethods.WindowMessages.WM_SETREDRAW, new IntPtr(1), IntPtr.Zero);
@@ -418,14 +418,14 @@ namespace Framework.Extension
         {
             // Reading Handle creates the window handle if it does not exist yet.
             var handleRef = new HandleRef(control, control.Handle);
-            var str = watermark;
+            var text = watermark;
             if (watermark == null)
             {
-                str = string.Empty;
+                text = string.Empty;
             }
             // With showFocused true, the hint stays visible while the box has focus. A null
             // watermark sends empty text, which removes the hint.
-            NativeMethods.SendMessage(handleRef, (NativeMethods.WindowMessages) EmSetCueBanner, showFocused, str);
+            NativeMethods.SendMessage(handleRef, (NativeMethods.WindowMessages) EmSetCueBanner, showFocused, text);
         }
     }
 }

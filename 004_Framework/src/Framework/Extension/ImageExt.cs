@@ -98,19 +98,19 @@ namespace Framework.Extension
                     matrixItems[0] = new float[5];
                     matrixItems[0][0] = 1;
 
-                    float[] array = new float[5];
-                    array[1] = 1;
-                    matrixItems[1] = array;
+                    float[] greenRow = new float[5];
+                    greenRow[1] = 1;
+                    matrixItems[1] = greenRow;
 
-                    float[] array2 = new float[5];
-                    array2[2] = 1;
-                    matrixItems[2] = array2;
+                    float[] blueRow = new float[5];
+                    blueRow[2] = 1;
+                    matrixItems[2] = blueRow;
 
-                    float[] array3 = new float[5];
+                    float[] alphaRow = new float[5];
                     // Alpha is clamped to 0..255 and scaled to a 0..1 factor on the source alpha,
                     // e.g. 128 gives about 0.502 opacity and 255 leaves alpha as it is.
-                    array3[3] = MathExt.EnsureRange(alpha, 0, 0xff) / 0xff;
-                    matrixItems[3] = array3;
+                    alphaRow[3] = MathExt.EnsureRange(alpha, 0, 0xff) / 0xff;
+                    matrixItems[3] = alphaRow;
 
                     matrixItems[4] = new float[] { 0, 0, 0, 0, 1 };
 

@@ -113,9 +113,9 @@ namespace Framework.Extension
                     valid = Path.Combine(dir, string.Format(GetResourceString(6696), name, ext, index + 1));
                 }
             }
-            catch (Exception exception1)
+            catch (Exception exception)
             {
-                Log.W(new object[] { exception1 });
+                Log.W(new object[] { exception });
                 // On any failure the unnumbered path is returned, even though it may already
                 // exist.
                 valid = Path.Combine(dir, string.Format(GetResourceString(6680), name, ext));
@@ -125,15 +125,15 @@ namespace Framework.Extension
         
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static string GetValidPathname(this string str) {
-            string a;
+            string result;
             try {
                 // Null, empty and whitespace-only input all give an empty string.
                 if (string.IsNullOrEmpty(str)) {
-                    a = string.Empty;
+                    result = string.Empty;
                 } else {
                     str = str.Trim();
                     if (string.IsNullOrEmpty(str)) {
-                        a = string.Empty;
+                        result = string.Empty;
                     } else {
                         str = str.Replace('/', Path.DirectorySeparatorChar);
                         string separator = new string(Path.DirectorySeparatorChar, 1);
@@ -156,17 +156,17 @@ namespace Framework.Extension
                                 .Select(s => string.Join(GetResourceString(8130), s.Split(Path.GetInvalidFileNameChars())))
                                 .ToArray());
                         }
-                        a = string.IsNullOrEmpty(root) ? relative : root + separator + relative;
+                        result = string.IsNullOrEmpty(root) ? relative : root + separator + relative;
                     }
                 }
-            } catch (Exception exception1)
+            } catch (Exception exception)
             {
-                Log.W(new object[] { exception1 });
+                Log.W(new object[] { exception });
                 // Returns str as far as it got before the failure, possibly trimmed and with '/'
                 // already replaced.
-                a = str;
+                result = str;
             }
-            return a;
+            return result;
         }
         
         /// <summary>
@@ -184,7 +184,7 @@ namespace Framework.Extension
         /// <returns>The temp file path.</returns>
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static string GetTempFilePath(this string ext) {
-            string a;
+            string path;
             do {
                 string extension;
                 if (string.IsNullOrEmpty(ext)) {
@@ -194,9 +194,9 @@ namespace Framework.Extension
                 } else {
                     extension = GetResourceString(6674) + ext;
                 }
-                a = Path.Combine(Path.GetTempPath(), string.Format(GetResourceString(6730), Guid.NewGuid(), extension));
-            } while (File.Exists(a) || Directory.Exists(a));
-            return a;
+                path = Path.Combine(Path.GetTempPath(), string.Format(GetResourceString(6730), Guid.NewGuid(), extension));
+            } while (File.Exists(path) || Directory.Exists(path));
+            return path;
         }
         
         [MethodImpl(MethodImplOptions.NoInlining)]

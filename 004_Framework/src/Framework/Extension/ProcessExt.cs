@@ -85,27 +85,27 @@ namespace Framework.Extension
         }
 
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
-        internal static object GetProcessById(int a)
+        internal static object GetProcessById(int processId)
         {
-            return Process.GetProcessById(a);
+            return Process.GetProcessById(processId);
         }
 
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
-        internal static object GetProcessName(object a)
+        internal static object GetProcessName(object process)
         {
-            return ((Process)a).ProcessName;
+            return ((Process)process).ProcessName;
         }
 
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
-        internal static object FindProcessesByName(object a)
+        internal static object FindProcessesByName(object processName)
         {
-            return Process.GetProcessesByName((string)a);
+            return Process.GetProcessesByName((string)processName);
         }
 
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
-        internal static object ResolveString(int a)
+        internal static object ResolveString(int id)
         {
-            return Localization.StringLookup.GetString(a);
+            return Localization.StringLookup.GetString(id);
         }
 
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
@@ -115,27 +115,27 @@ namespace Framework.Extension
         }
 
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
-        internal static float ReadNextValue(object a)
+        internal static float ReadNextValue(object counter)
         {
-            return ((PerformanceCounter)a).NextValue();
+            return ((PerformanceCounter)counter).NextValue();
         }
 
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
-        internal static int GetProcessId(object a)
+        internal static int GetProcessId(object process)
         {
-            return ((Process)a).Id;
+            return ((Process)process).Id;
         }
 
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
-        internal static object ResolveProcessNameAsObject(int a)
+        internal static object ResolveProcessNameAsObject(int processId)
         {
-            return GetInstanceName(a);
+            return GetInstanceName(processId);
         }
 
         [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
-        internal static object GetCreatorProcessAsObject(object a)
+        internal static object GetCreatorProcessAsObject(object instanceName)
         {
-            return GetProcessByInstance(a);
+            return GetProcessByInstance(instanceName);
         }
     }
 }

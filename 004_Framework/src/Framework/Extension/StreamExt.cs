@@ -166,11 +166,11 @@ namespace Framework.Extension
 
                 UniversalDetector det = new UniversalDetector(null);
 
-                int num = 0;
+                int totalRead = 0;
 
                 // Reading stops after at least 262144 bytes (32 reads of 8192) or once the
                 // detector is done. The stream position is not restored.
-                while (num < 262144 && !det.IsDone())
+                while (totalRead < 262144 && !det.IsDone())
                 {
                     int len = stream.Read(data, 0, data.Length);
 
@@ -179,7 +179,7 @@ namespace Framework.Extension
                         break;
                     }
 
-                    num = checked(num + len);
+                    totalRead = checked(totalRead + len);
                     det.HandleData(data, 0, len);
                 }
 

@@ -67,19 +67,19 @@ namespace Framework.Tests
         {
             var adapter = new BinaryStreamAdapter(new byte[] { 0, 5, 6, 0 }, 1, 2);
 
-            Assert.Equal(5, adapter.ReadByte2());
+            Assert.Equal(5, adapter.ReadByte());
             Assert.True(adapter.ReadBoolean());
-            Assert.Throws<OverflowException>(() => adapter.ReadByte2());
-            Assert.Throws<NotSupportedException>(() => adapter.WriteByte2(1));
+            Assert.Throws<OverflowException>(() => adapter.ReadByte());
+            Assert.Throws<NotSupportedException>(() => adapter.WriteByte(1));
             Assert.Throws<ArgumentOutOfRangeException>(() => adapter.ReadBytes(-1));
             Assert.Throws<ArgumentNullException>(() => adapter.WriteBuffer(null));
             adapter.Reset();
-            adapter.WriteByte2(4);
-            adapter.SetLength2(3);
+            adapter.WriteByte(4);
+            adapter.SetLength(3);
             Assert.Equal(3, adapter.GetLength());
-            Assert.Equal(0, adapter.Seek3(0, SeekOrigin.Begin));
-            Assert.Equal(4, adapter.ReadByte2());
-            adapter.Close2();
+            Assert.Equal(0, adapter.Seek(0, SeekOrigin.Begin));
+            Assert.Equal(4, adapter.ReadByte());
+            adapter.Close();
             Assert.Throws<ObjectDisposedException>(() => adapter.GetLength());
         }
     }

@@ -72,7 +72,7 @@ namespace BinaryIO
         [MethodImpl(MethodImplOptions.NoInlining)]
         public void Reset()
         {
-            // Close2 disposes the current stream, so a new empty expandable stream takes its
+            // Close disposes the current stream, so a new empty expandable stream takes its
             // place. An instance built over a byte array becomes writable and growable after this
             // call.
             CloseInstance(this);
@@ -80,7 +80,7 @@ namespace BinaryIO
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
-        public virtual void Close2()
+        public virtual void Close()
         {
             DisposeInstance(this, true);
         }
@@ -94,13 +94,13 @@ namespace BinaryIO
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
-        public virtual void Flush2()
+        public virtual void Flush()
         {
             FlushStream(BaseStream);
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
-        public virtual long Seek3(int offset, SeekOrigin origin)
+        public virtual long Seek(int offset, SeekOrigin origin)
         {
             // The int offset is widened to long, so a single seek moves at most int.MaxValue
             // bytes.
@@ -108,7 +108,7 @@ namespace BinaryIO
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
-        public virtual void SetLength2(long length)
+        public virtual void SetLength(long length)
         {
             SetStreamLength(BaseStream, length);
         }
@@ -135,7 +135,7 @@ namespace BinaryIO
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
-        public void WriteByte2(byte value)
+        public void WriteByte(byte value)
         {
             WriteStreamByte(BaseStream, value);
         }
@@ -148,7 +148,7 @@ namespace BinaryIO
             // passes int.MaxValue.
             int savedPosition = checked((int)GetStreamPosition(BaseStream));
             SeekInstance(this, offset, SeekOrigin.Begin);
-            WriteByte2(value);
+            WriteByte(value);
             SeekInstance(this, savedPosition, SeekOrigin.Begin);
         }
 
@@ -256,11 +256,11 @@ namespace BinaryIO
         public bool ReadBoolean()
         {
             // Any nonzero byte reads as true, while WriteBoolean only ever writes 1 or 0.
-            return ReadByte2() != 0;
+            return ReadByte() != 0;
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
-        public byte ReadByte2()
+        public byte ReadByte()
         {
             // At end of stream ReadByte returns -1, which fails this checked cast with
             // OverflowException instead of returning a value.
@@ -272,7 +272,7 @@ namespace BinaryIO
         {
             int savedPosition = checked((int)GetStreamPosition(BaseStream));
             SeekInstance(this, offset, SeekOrigin.Begin);
-            byte value = ReadByte2();
+            byte value = ReadByte();
             SeekInstance(this, savedPosition, SeekOrigin.Begin);
             return value;
         }
@@ -312,7 +312,7 @@ namespace BinaryIO
         public ushort ReadUInt16()
         {
             // The combined value is at most 0xFFFF, so this checked cast never overflows.
-            return checked((ushort)(ReadByte2() << 8 | ReadByte2()));
+            return checked((ushort)(ReadByte() << 8 | ReadByte()));
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
@@ -331,7 +331,7 @@ namespace BinaryIO
             // C# evaluates operands left to right, so the first byte read becomes the most
             // significant. Bytes are promoted to int, so a first byte of 0x80 or above makes the
             // result negative: 80 00 00 01 gives -2147483647.
-            return ReadByte2() << 24 | ReadByte2() << 16 | ReadByte2() << 8 | ReadByte2();
+            return ReadByte() << 24 | ReadByte() << 16 | ReadByte() << 8 | ReadByte();
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
@@ -428,7 +428,7 @@ namespace BinaryIO
         [MethodImpl(MethodImplOptions.NoInlining)]
         internal static void CloseInstance(object instance)
         {
-            ((BinaryStreamAdapter)instance).Close2();
+            ((BinaryStreamAdapter)instance).Close();
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
@@ -494,7 +494,7 @@ namespace BinaryIO
         [MethodImpl(MethodImplOptions.NoInlining)]
         internal static long SeekInstance(object instance, int offset, SeekOrigin origin)
         {
-            return ((BinaryStreamAdapter)instance).Seek3(offset, origin);
+            return ((BinaryStreamAdapter)instance).Seek(offset, origin);
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]

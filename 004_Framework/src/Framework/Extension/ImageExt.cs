@@ -127,10 +127,10 @@ namespace Framework.Extension
             Image img;
 
             RectangleF srcRect = new Rectangle(Point.Empty, image.Size);
-            var size2 = image.Size;
+            var imageSize = image.Size;
 
             // A matching size always returns a clone, whatever the layout mode.
-            if (size2 == size)
+            if (imageSize == size)
             {
                 return image.Clone() as Image;
             }
@@ -140,20 +140,20 @@ namespace Framework.Extension
             {
                 case ImageLayout.None:
                     // None copies the top-left overlap without scaling.
-                    srcRect = new RectangleF(0, 0, Math.Min(size2.Width, size.Width), Math.Min(size2.Height, size.Height));
-                    dstRect = new RectangleF(0, 0, Math.Min(size2.Width, size.Width), Math.Min(size2.Height, size.Height));
+                    srcRect = new RectangleF(0, 0, Math.Min(imageSize.Width, size.Width), Math.Min(imageSize.Height, size.Height));
+                    dstRect = new RectangleF(0, 0, Math.Min(imageSize.Width, size.Width), Math.Min(imageSize.Height, size.Height));
                     break;
                 case ImageLayout.Tile:
                     throw new NotSupportedException("Not Supported");
                 case ImageLayout.Center:
                     // Center crops the middle when the source is larger and pads when it is
                     // smaller, e.g. a 300 px width into 200 reads from x = 50 and draws at 0.
-                    var x = (size2.Width <= size.Width) ? 0 : (size2.Width - size.Width) / 2.0f;
-                    var y = (size2.Height <= size.Height) ? 0 : (size2.Height - size.Height) / 2.0f;
-                    srcRect = new RectangleF(x, y, Math.Min(size2.Width, size.Width), Math.Min(size2.Height, size.Height));
-                    var d_x = (size2.Width >= size.Width) ? 0 : (size.Width - size2.Width) / 2.0f;
-                    var d_y = (size2.Height >= size.Height) ? 0 : (size.Height - size2.Height) / 2.0f;
-                    dstRect = new RectangleF(d_x, d_y, Math.Min(size2.Width, size.Width), Math.Min(size2.Height, size.Height));
+                    var x = (imageSize.Width <= size.Width) ? 0 : (imageSize.Width - size.Width) / 2.0f;
+                    var y = (imageSize.Height <= size.Height) ? 0 : (imageSize.Height - size.Height) / 2.0f;
+                    srcRect = new RectangleF(x, y, Math.Min(imageSize.Width, size.Width), Math.Min(imageSize.Height, size.Height));
+                    var d_x = (imageSize.Width >= size.Width) ? 0 : (size.Width - imageSize.Width) / 2.0f;
+                    var d_y = (imageSize.Height >= size.Height) ? 0 : (size.Height - imageSize.Height) / 2.0f;
+                    dstRect = new RectangleF(d_x, d_y, Math.Min(imageSize.Width, size.Width), Math.Min(imageSize.Height, size.Height));
                     break;
                 case ImageLayout.Stretch:
                     dstRect = new Rectangle(Point.Empty, size);
@@ -161,12 +161,12 @@ namespace Framework.Extension
                 case ImageLayout.Zoom:
                     // Zoom keeps the aspect ratio by using the smaller factor, e.g. 200x100 into
                     // 100x100 gives factors 0.5 and 1, so it draws 100x50 at y = 25.
-                    var i_x = (float)(size.Width) / size2.Width;
-                    var i_y = (float)(size.Height) / size2.Height;
-                    var n_x = i_x < i_y ? 0.0f : (size.Width - size2.Width * i_y) / 2.0f;
-                    var n_y = i_x < i_y ? (size.Height - size2.Height * i_x) / 2.0f : 0.0f;
-                    var n_width = i_x < i_y ? size.Width : size2.Width * i_y;
-                    var n_height = i_x < i_y ? size2.Height * i_x : size.Height;
+                    var i_x = (float)(size.Width) / imageSize.Width;
+                    var i_y = (float)(size.Height) / imageSize.Height;
+                    var n_x = i_x < i_y ? 0.0f : (size.Width - imageSize.Width * i_y) / 2.0f;
+                    var n_y = i_x < i_y ? (size.Height - imageSize.Height * i_x) / 2.0f : 0.0f;
+                    var n_width = i_x < i_y ? size.Width : imageSize.Width * i_y;
+                    var n_height = i_x < i_y ? imageSize.Height * i_x : size.Height;
                     dstRect = new RectangleF(n_x, n_y, n_width, n_height);
                     break;
                 default:

@@ -57,14 +57,7 @@ namespace Framework.Component
         /// <param name="e">A ListChangedEventArgs that contains the event data.</param>
         protected override void OnListChanged(ListChangedEventArgs e)
         {
-            bool result = default;
-
             if (this.SynchronizationContext != null)
-            {
-                result = true;
-            }
-
-            if (result)
             {
                 try
                 {
